@@ -1,0 +1,60 @@
+using System.Timers;
+
+/// <summary>
+/// Receive callbacks take the common control block and the message-specific parameters by ref and
+/// report their outcome as an e_returnType_tag.
+/// </summary>
+public delegate e_returnType_tag LumaCAN_API_CB_PropertyWritePtr(ref ObvavanCAN_ApplicationCallbackTypes_tag controlPtr, ref LumaCAN_API_PropertyWriteRequest_ParamTypes_tag paramPtr);
+
+public delegate e_returnType_tag LumaCAN_API_CB_ReceiveAppCodeMemTransferAckPtr(ref ObvavanCAN_ApplicationCallbackTypes_tag controlPtr, ref LumaCAN_API_AppMemoryTransferAckResponse_ParamTypes_tag paramPtr);
+
+public delegate e_returnType_tag LumaCAN_API_CB_ReceiveAppCodeMemTransferRequestPtr(ref ObvavanCAN_ApplicationCallbackTypes_tag controlPtr, ref LumaCAN_API_AppMemoryTransferRequest_ParamTypes_tag paramPtr);
+
+public delegate e_returnType_tag LumaCAN_API_CB_ReceiveBehaviorPublishPtr(ref ObvavanCAN_ApplicationCallbackTypes_tag controlPtr, ref LumaCAN_API_SystemBehaviorPublish_ParamTypes_tag paramPtr);
+
+public delegate e_returnType_tag LumaCAN_API_CB_ReceiveBehaviorQueryPtr(ref ObvavanCAN_ApplicationCallbackTypes_tag controlPtr, ref LumaCAN_API_SystemBehaviorRequest_ParamTypes_tag paramPtr);
+
+public delegate e_returnType_tag LumaCAN_API_CB_ReceiveDateQueryPtr(ref ObvavanCAN_ApplicationCallbackTypes_tag controlPtr, ref LumaCAN_API_SystemDateRequest_ParamTypes_tag paramPtr);
+
+public delegate e_returnType_tag LumaCAN_API_CB_ReceiveDateResponsePtr(ref ObvavanCAN_ApplicationCallbackTypes_tag ControlPtr, ref LumaCAN_API_SystemDateResponse_ParamTypes_tag paramPtr);
+
+public delegate e_returnType_tag LumaCAN_API_CB_ReceiveFileMemTransferAckPtr(ref ObvavanCAN_ApplicationCallbackTypes_tag controlPtr, ref LumaCAN_API_FileMemoryTransferAckResponse_ParamTypes_tag paramPtr);
+
+public delegate e_returnType_tag LumaCAN_API_CB_ReceiveFileMemTransferRequestPtr(ref ObvavanCAN_ApplicationCallbackTypes_tag controlPtr, ref LumaCAN_API_FileMemoryTransferRequest_ParamTypes_tag paramPtr);
+
+public delegate e_returnType_tag LumaCAN_API_CB_ReceiveInputDevicePublishPtr(ref ObvavanCAN_ApplicationCallbackTypes_tag controlPtr, ref LumaCAN_API_InputDevicePublish_ParamTypes_tag paramPtr);
+
+public delegate e_returnType_tag LumaCAN_API_CB_ReceiveInputDeviceQueryPtr(ref ObvavanCAN_ApplicationCallbackTypes_tag controlPtr, ref LumaCAN_API_InputDeviceRequest_ParamTypes_tag paramPtr);
+
+public delegate e_returnType_tag LumaCAN_API_CB_ReceiveLocalDeviceUpdateAckPtr(ref ObvavanCAN_ApplicationCallbackTypes_tag controlPtr, ref LumaCAN_API_LocalDeviceUpdateAck_ParamTypes_tag paramPtr);
+
+public delegate e_returnType_tag LumaCAN_API_CB_ReceiveLocalDeviceUpdateRequestPtr(ref ObvavanCAN_ApplicationCallbackTypes_tag controlPtr, ref LumaCAN_API_LocalDeviceUpdateRequest_ParamTypes_tag paramPtr);
+
+public delegate e_returnType_tag LumaCAN_API_CB_ReceiveMemBlockTransferAckPtr(ref ObvavanCAN_ApplicationCallbackTypes_tag controlPtr, ref LumaCAN_API_MemoryBlockTransferAckResponse_ParamTypes_tag paramPtr);
+
+public delegate e_returnType_tag LumaCAN_API_CB_ReceiveMemBlockTransferRequestPtr(ref ObvavanCAN_ApplicationCallbackTypes_tag controlPtr, ref LumaCAN_API_MemoryBlockTransferRequest_ParamTypes_tag paramPtr);
+
+public delegate e_returnType_tag LumaCAN_API_CB_ReceiveNodeIdQueryPtr(ref ObvavanCAN_ApplicationCallbackTypes_tag controlPtr, ref LumaCAN_API_NodeIdRequest_ParamTypes_tag paramPtr);
+
+public delegate e_returnType_tag LumaCAN_API_CB_ReceiveNodeIdResponsePtr(ref ObvavanCAN_ApplicationCallbackTypes_tag controlPtr, ref LumaCAN_API_NodeIdResponse_ParamTypes_tag paramPtr);
+
+public delegate e_returnType_tag LumaCAN_API_CB_ReceiveNodeLocatePtr(ref ObvavanCAN_ApplicationCallbackTypes_tag controlPtr, ref LumaCAN_API_NodeLocate_ParamTypes_tag paramPtr);
+
+public delegate e_returnType_tag LumaCAN_API_CB_ReceiveSubnetPublishPtr(ref ObvavanCAN_ApplicationCallbackTypes_tag controlPtr, ref LumaCAN_API_SubnetPublish_ParamTypes_tag paramPtr);
+
+public delegate e_returnType_tag LumaCAN_API_CB_ReceiveSubnetQueryPtr(ref ObvavanCAN_ApplicationCallbackTypes_tag controlPtr, ref LumaCAN_API_SubnetQuery_ParamTypes_tag paramPtr);
+
+public delegate e_returnType_tag LumaCAN_API_CB_ReceiveTimeQueryPtr(ref ObvavanCAN_ApplicationCallbackTypes_tag controlPtr, ref LumaCAN_API_SystemTimeRequest_ParamTypes_tag paramPtr);
+
+public delegate e_returnType_tag LumaCAN_API_CB_ReceiveTimeResponsePtr(ref ObvavanCAN_ApplicationCallbackTypes_tag controlPtr, ref LumaCAN_API_SystemTimeResponse_ParamTypes_tag paramPtr);
+
+/// <summary>
+/// Unlike the other callbacks, the multicast status callback's return value selects how retrying
+/// goes on: continue, complete, or restart the timing.
+/// </summary>
+public delegate e_appStatusCmdType_tag LumaCAN_API_CB_StackMulticastStatusPtr(ref ObvavanCAN_ApplicationReceiveMultiStatusTypes_tag paramPtr);
+
+/// <summary>
+/// The unicast status callback returns nothing, so it cannot steer retries.
+/// </summary>
+public delegate void LumaCAN_API_CB_StackUnicastStatusPtr(ref ObvavanCAN_ApplicationReceiveUnicastStatusTypes_tag paramPtr);

@@ -1,0 +1,12 @@
+using System.Runtime.InteropServices;
+
+/// <summary>
+/// Full and Split overlay the same bytes at offset zero, so writing one changes what the other
+/// reads.
+/// </summary>
+[StructLayout(LayoutKind.Explicit)]
+public struct LumaCAN_AdrType_tag
+{
+    [FieldOffset(0)] public ushort Full;
+    [FieldOffset(0)] public Anonymous_ba7ea99c_0008_4a37_a2c5_a082999fc82f Split;
+}

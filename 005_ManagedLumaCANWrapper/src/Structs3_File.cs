@@ -1,0 +1,103 @@
+using System;
+using System.Runtime.InteropServices;
+
+
+/// <summary>
+/// Four one-byte address parts, 4 bytes in total.
+/// </summary>
+[StructLayout(LayoutKind.Sequential)]
+public struct Anonymous_a46efbc3_9dff_4fd0_b832_0d623d020c51 
+{
+    public System.Byte SourceSubnet;
+    public System.Byte SourceNode;
+    public System.Byte DestinationSubnet;
+    public System.Byte DestinationNode;
+
+
+}
+
+/// <summary>
+/// Two LumaCAN_AdrType_tag values, source then destination.
+/// </summary>
+[StructLayout(LayoutKind.Sequential)]
+public struct Anonymous_8f3a60fb_78e7_4954_89ef_d20bec821c98 
+{
+    public LumaCAN_AdrType_tag Source;
+    public LumaCAN_AdrType_tag Destination;
+
+
+}
+
+/// <summary>
+/// Union: D8, D16 and D32 all start at offset 0. Writing one view changes what the others read.
+/// </summary>
+[StructLayout(LayoutKind.Explicit)]
+public struct ObvavanCAN_Layer5SourceDestTypes_tag
+{
+    [FieldOffset(0)]public Anonymous_a46efbc3_9dff_4fd0_b832_0d623d020c51 D8;
+    [FieldOffset(0)]public Anonymous_8f3a60fb_78e7_4954_89ef_d20bec821c98 D16;
+    [FieldOffset(0)]public System.UInt32 D32;
+
+
+}
+
+
+
+/// <summary>
+/// Sequential layout: the acknowledgement number comes first, followed by its status.
+/// </summary>
+[StructLayout(LayoutKind.Sequential)]
+public struct ObvavanCAN_ApplicationReceiveUnicastStatusTypes_tag
+{
+    public System.UInt32 acknumber;
+    public e_NetAckType_tag status;
+
+
+}
+
+
+
+/// <summary>
+/// The field order follows the native struct. Padding before responses and after attempts comes
+/// from the default sequential packing.
+/// </summary>
+[StructLayout(LayoutKind.Sequential)]
+public struct ObvavanCAN_ApplicationReceiveMultiStatusTypes_tag
+{
+    public System.UInt32 acknumber;
+    public LumaCAN_AdrType_tag address;
+    public e_NetAckType_tag status;
+    public System.UInt32 responses;
+    public System.Byte attempts;
+
+
+}
+
+
+
+/// <summary>
+/// Pairs a message number with the delegate that parses it. The delegate is marshaled as a function
+/// pointer.
+/// </summary>
+[StructLayout(LayoutKind.Sequential)]
+public struct ObvavanCAN_MessageDispatchType_tag
+{
+    public System.Byte messageNumber;
+    public ParseFunctionType messageHandler;
+
+
+}
+
+
+
+/// <summary>
+/// Two one-byte fields, subnet then node.
+/// </summary>
+[StructLayout(LayoutKind.Sequential)]
+public struct Anonymous_ba7ea99c_0008_4a37_a2c5_a082999fc82f 
+{
+    public System.Byte Subnet;
+    public System.Byte Node;
+
+
+}

@@ -1,0 +1,10 @@
+namespace MindFusion.Scheduling.Compact
+{
+	internal enum RightToLeft
+	{
+		/// <summary>
+		/// Single member with value 0.
+		/// </summary>
+		WhoCares
+	}
+}
