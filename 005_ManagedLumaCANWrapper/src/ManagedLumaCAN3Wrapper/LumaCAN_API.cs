@@ -2,8 +2,6 @@ using System;
 using System.Collections.Generic;
 using System.Runtime.InteropServices; // StructLayout
 
-namespace ManagedLumaCAN3Wrapper 
-{
     // Data structure to be shared in API.
     [StructLayout(LayoutKind.Sequential)] // This is really important!  Make a tag for easier searching
     public struct LumaCAN_API_SystemDateResponse_ParamTypes_tag
@@ -524,4 +522,3 @@ namespace ManagedLumaCAN3Wrapper
 
 
 
-}

@@ -410,7 +410,7 @@ namespace ManagedLumaCANWrapper
         /// </summary>
         private void HandleStackAssert(IntPtr ErrString, uint LineNumber, IntPtr Filename)
         {
-            ErrorEventReporter("CANStack ASSERT: " + StringMarshal.PtrToStingAnsi(ErrString)+" At "+LineNumber.ToString()+" In "+StringMarshal.PtrToStingAnsi(Filename), 0);
+            ErrorEventReporter("CANStack ASSERT: " + Marshal.PtrToStringAnsi(ErrString)+" At "+LineNumber.ToString()+" In "+Marshal.PtrToStringAnsi(Filename), 0);
         }
 
         /// <summary>
