@@ -1,0 +1,103 @@
+using System;
+using System.Collections.Generic;
+using System.Windows.Forms;
+using PCconfigToolApp.Entities;
+using PCconfigToolApp.Exceptions;
+using PCconfigToolApp.UI.Base;
+
+namespace PCconfigToolApp.UI.Configuring.Areas
+{
+    /// <summary>
+    /// Lists the occupancy sensors assigned to ConfigurationMgr.CurrentArea.
+    /// </summary>
+    public partial class AreaOccSensorListForm : PCconfigToolBaseForm
+    {
+        public AreaOccSensorListForm()
+        {
+            InitializeComponent();
+            if (ConfigurationMgr.CurrentArea != null)
+            {
+                lblArea.Text += ConfigurationMgr.CurrentArea.Description;
+            }
+        }
+
+        private void PopulateOccSensors()
+        {
+            // A copy of the area's cached list, so unassigning does not change the bound list.
+            List<OccSensor> list = new List<OccSensor>();
+            if (ConfigurationMgr.CurrentArea != null)
+            {
+                list.AddRange(ConfigurationMgr.CurrentArea.OccSensors);
+            }
+            bindingSourceOccSensors.DataSource = list;
+            bindingSourceOccSensors.ResetBindings(false);
+
+            DataGridTableStyle tableStyle = new DataGridTableStyle();
+            // Must match the bound item type's name, or the grid ignores this style.
+            tableStyle.MappingName = "OccSensor";
+
+            DataGridTextBoxColumn idStyle = new DataGridTextBoxColumn();
+            idStyle.MappingName = "UserDefinedId";
+            idStyle.HeaderText = "ID";
+            idStyle.Width = 25;
+            idStyle.NullText = string.Empty;
+            tableStyle.GridColumnStyles.Add(idStyle);
+
+            DataGridTextBoxColumn descStyle = new DataGridTextBoxColumn();
+            descStyle.MappingName = "Description";
+            descStyle.HeaderText = "Description";
+            descStyle.NullText = string.Empty;
+            tableStyle.GridColumnStyles.Add(descStyle);
+
+            dgOccSensors.TableStyles.Clear();
+            dgOccSensors.TableStyles.Add(tableStyle);
+            ConfigurationMgrLocal.resizeDataGridCols(dgOccSensors, new bool[] { true, false });
+        }
+
+        private void DgOccSensors_Click(object sender, EventArgs e)
+        {
+            if (bindingSourceOccSensors.Count > 0)
+            {
+                AreaOccSensorDetailForm form = new AreaOccSensorDetailForm();
+                form.OccSensor = (OccSensor)bindingSourceOccSensors.Current;
+                openNewForm(this, form);
+            }
+        }
+
+        private void BtnDelete_Click(object sender, EventArgs e)
+        {
+            if (bindingSourceOccSensors.Count == 0)
+            {
+                return;
+            }
+
+            OccSensor selectedOccSensor = (OccSensor)bindingSourceOccSensors.Current;
+            try
+            {
+                ProcessWithIndeterminateProgress(delegate
+                {
+                    selectedOccSensor.UnAssignFromArea(ConfigurationMgr.CurrentArea);
+                });
+            }
+            catch (LumaCANMessageLostException)
+            {
+                MessageBoxHelper.PrepToCenterMessageBoxOnForm(this);
+                MessageBox.Show(ConfigurationMgr.GetLumaCanErrorMessage(), string.Empty, MessageBoxButtons.OK,
+                    MessageBoxIcon.Error, MessageBoxDefaultButton.Button1);
+                return;
+            }
+            PopulateOccSensors();
+        }
+
+        private void dgOccSensors_Resize(object sender, EventArgs e)
+        {
+            ConfigurationMgrLocal.resizeDataGridCols(dgOccSensors, new bool[] { true, false });
+        }
+
+        private void AreaOccSensorListForm_Activated(object sender, EventArgs e)
+        {
+            // Reloads after the detail form closes, so edits show.
+            PopulateOccSensors();
+        }
+    }
+}
