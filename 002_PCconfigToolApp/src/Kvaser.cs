@@ -361,7 +361,7 @@ namespace PCconfigToolApp
         /// <param name="Identifier"></param>
         /// <param name="msg"></param>
         /// <param name="BodLength"></param>
-        private void ExecuteMsg(Int32 Identifier, byte[] msg, int BodLength)
+        public void ExecuteMsg(Int32 Identifier, byte[] msg, int BodLength)
         {
             //read out old
             setincomingmsg = null;
