@@ -537,7 +537,7 @@ namespace MindFusion.Scheduling
 		public static Stream ToStream(string s)
 		{
 			// Invalid Base64 throws; the resulting stream is read-only.
-			byte[] buffer = Convert.FromBase64String(s);
+			byte[] buffer = System.Convert.FromBase64String(s);
 			MemoryStream ms = new MemoryStream(buffer,false);
 
 			return ms;
@@ -556,7 +556,7 @@ namespace MindFusion.Scheduling
 			val.Seek(0, SeekOrigin.Begin);
 			val.Read(buffer, 0, length);
 	
-			return Convert.ToBase64String(buffer, 0, buffer.Length);
+			return System.Convert.ToBase64String(buffer, 0, buffer.Length);
 		}
 
 		#endregion

@@ -67,10 +67,10 @@ namespace MindFusion.Scheduling
 		public void SaveTo(XmlWriter writer, SerializationContext context)
 		{
 			writer.WriteElementString("type", _type.ToString());
-			writer.WriteElementString("timeInterval", Convert.FromInt64(_timeInterval.Ticks));
-			writer.WriteElementString("date", Convert.FromInt64(_time.Ticks));
+			writer.WriteElementString("timeInterval", MindFusion.Convert.FromInt64(_timeInterval.Ticks));
+			writer.WriteElementString("date", MindFusion.Convert.FromInt64(_time.Ticks));
 			writer.WriteElementString("message", _message);
-			writer.WriteElementString("playSound", Convert.FromBoolean(_playSound));
+			writer.WriteElementString("playSound", MindFusion.Convert.FromBoolean(_playSound));
 			writer.WriteElementString("soundFileName", _soundFileName);
 		}
 
@@ -97,7 +97,7 @@ namespace MindFusion.Scheduling
 		{
 			// The XmlReader overload reads elements in a fixed order, so it must match the
 			// obsolete SaveTo exactly.
-			_type = (ReminderType) Convert.ToEnum(typeof(ReminderType), reader.ReadElementString("type"), false);
+			_type = (ReminderType) MindFusion.Convert.ToEnum(typeof(ReminderType), reader.ReadElementString("type"), false);
 			_timeInterval = new TimeSpan(Convert.ToInt64(reader.ReadElementString("timeInterval")));
 			_time = new DateTime(Convert.ToInt64(reader.ReadElementString("date")));
 			_message = reader.ReadElementString("message");

@@ -1,6 +1,5 @@
 using System;
 using System.Collections;
-using MindFusion.Collections;
 using System.Collections.Specialized;
 using System.Security.Permissions;
 

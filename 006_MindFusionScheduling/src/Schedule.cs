@@ -618,10 +618,9 @@ namespace MindFusion.Scheduling
 			document.Save(stream);
 
 			// The stream must be rewound before reading, or ReadToEnd returns nothing. The bytes
-			// are decoded as UTF-16, so the output is expected to match what document.Save
-			// produced.
+			// are decoded as UTF-8, the encoding document.Save writes.
 			stream.Position = 0;
-			StreamReader reader = new StreamReader(stream, System.Text.Encoding.Unicode);
+			StreamReader reader = new StreamReader(stream, System.Text.Encoding.UTF8);
 
 			return reader.ReadToEnd();
 		}

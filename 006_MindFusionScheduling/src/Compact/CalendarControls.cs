@@ -2,8 +2,6 @@ using System;
 using System.Drawing;
 using System.Windows.Forms;
 
-using MindFusion.Common;
-using MFC = MindFusion.Common.Compact;
 
 namespace MindFusion.Scheduling.Compact
 {
@@ -318,16 +316,16 @@ namespace MindFusion.Scheduling.Compact
 
 			if( view == CalendarView.SingleMonth )
 			{
-				if( ( monthSettings.HeaderStyle & HeaderStyle.MonthControl ) > 0 &&
+				if( ( monthSettings.HeaderStyle & MonthHeaderStyles.MonthButtons ) > 0 &&
 					monthSettings.CellLayout != MonthCellLayout.Linear )
 					arrowButtons = true;
 
-				if( ( monthSettings.HeaderStyle & HeaderStyle.YearScroller ) > 0 )
+				if( ( monthSettings.HeaderStyle & MonthHeaderStyles.YearButtons ) > 0 )
 					fastArrowButtons = true;
 			}
 			else if( view == CalendarView.MonthRange )
 			{
-				if( ( rangeSettings.HeaderStyle & HeaderStyle.YearScroller ) > 0 )
+				if( ( rangeSettings.HeaderStyle & MonthRangeHeaderStyles.Buttons ) > 0 )
 					fastArrowButtons = true;
 			}
 			else if( view == CalendarView.Timetable )

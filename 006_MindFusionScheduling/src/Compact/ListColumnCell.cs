@@ -381,7 +381,7 @@ namespace MindFusion.Scheduling.Compact
 		/// </summary>
 		/// <param name="item">The item that is visualized by the rectangle.</param>
 		/// <returns>Rectangle, describing the item. If the item is not visualized, empty rectangle is returned.</returns>
-		public override Rectangle GetItemRectangle(MindFusion.Scheduling.Compact.Item item)
+		public override Rectangle GetItemRectangle(Item item)
 		{
 			ListViewSettings settings = Calendar.ListViewSettings;
 			SortedList items = Calendar.GetAllItems( GetFirstVisibleDate(), 

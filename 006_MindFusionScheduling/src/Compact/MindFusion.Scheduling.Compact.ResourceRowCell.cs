@@ -242,7 +242,7 @@ namespace MindFusion.Scheduling.Compact
 
             // In Group view style, each lane spans the whole contents height instead of one lane
             // size.
-            if (settings.ViewStyle == ViewStyle.Group)
+            if (settings.ViewStyle == ResourceViewStyle.Group)
             {
               bnds.Height = _contentsBounds.Height;
             }
@@ -986,7 +986,7 @@ namespace MindFusion.Scheduling.Compact
             {
               Rectangle bnds = new Rectangle(
                 _contentsBounds.X, laneY, _contentsBounds.Width, settings.LaneSize);
-              if (settings.ViewStyle == ViewStyle.Group)
+              if (settings.ViewStyle == ResourceViewStyle.Group)
               {
                 bnds.Height = _contentsBounds.Height;
               }
@@ -1154,7 +1154,7 @@ namespace MindFusion.Scheduling.Compact
           {
             Rectangle bnds = new Rectangle(
               _contentsBounds.X, laneY, _contentsBounds.Width, settings.LaneSize);
-            if (settings.ViewStyle == ViewStyle.Group)
+            if (settings.ViewStyle == ResourceViewStyle.Group)
             {
               bnds.Height = _contentsBounds.Height;
             }
@@ -1271,7 +1271,7 @@ namespace MindFusion.Scheduling.Compact
             if (bnds.Bottom > _contentsBounds.Bottom)
               bnds.Height = _contentsBounds.Bottom - bnds.Y;
 
-            if (settings.ViewStyle == ViewStyle.Group)
+            if (settings.ViewStyle == ResourceViewStyle.Group)
             {
               bnds.Height = _contentsBounds.Height;
             }
@@ -1597,7 +1597,7 @@ namespace MindFusion.Scheduling.Compact
       {
         // In Group view style a row is always reported as expanded, whatever the stored flag
         // holds.
-        if (this.Calendar.ResourceViewSettings.ViewStyle == ViewStyle.Group)
+        if (this.Calendar.ResourceViewSettings.ViewStyle == ResourceViewStyle.Group)
           return true;
 
         return _expanded;

@@ -35,6 +35,10 @@ namespace MindFusion.Scheduling.Compact
 		/// <summary>
 		/// The header contains buttons to change the current year.
 		/// </summary>
-		YearButtons = 0x20
+		YearButtons = 0x20,
+
+		PreviousButton = 0x2,
+
+		NextButton = 0x4
 	}
 }

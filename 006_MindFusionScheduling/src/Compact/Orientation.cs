@@ -16,6 +16,8 @@ namespace MindFusion.Scheduling.Compact
 		/// <summary>
 		/// The view is vertical.
 		/// </summary>
-		Vertical
+		Vertical,
+
+		Finite
 	}
 }

@@ -10,6 +10,7 @@ namespace MindFusion.Scheduling.Compact
 		Left,
 		Top,
 		Right,
-		Bottom
+		Bottom,
+		Hidden
 	}
 }

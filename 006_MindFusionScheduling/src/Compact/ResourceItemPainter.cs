@@ -111,7 +111,7 @@ namespace MindFusion.Scheduling.Compact
 			graphics.Clip = clip;
 
 			// draw the item via the default item viewer
-			IItemViewer viewer = new DefaultResourceItemViewer(painter);
+			DefaultResourceItemViewer viewer = new DefaultResourceItemViewer(painter);
 
 			viewer.Draw(new ItemDrawContext(Calendar, item,
 				graphics, fullRect, innerStyle, false, false, true, true, false));
@@ -142,7 +142,7 @@ namespace MindFusion.Scheduling.Compact
 				{
 					graphics.FillRectangle(Brushes.White, durationBorderRect);
 
-					Brush durationBrush = new SolidBrush(innerStyle.FillColor);
+					System.Drawing.Brush durationBrush = new System.Drawing.SolidBrush(innerStyle.FillColor);
 
 					graphics.FillRectangle(durationBrush, durationRect);
 					durationBrush.Dispose();
@@ -155,7 +155,7 @@ namespace MindFusion.Scheduling.Compact
 
 				if (isSelected)
 				{
-					Brush brush = new SolidBrush(innerStyle.FillColor);
+					System.Drawing.Brush brush = new System.Drawing.SolidBrush(innerStyle.FillColor);
 					Pen pen = new Pen(innerStyle.LineColor);
 
 					Rectangle leftBand = itemRect;

@@ -10,6 +10,8 @@ namespace MindFusion.Scheduling.Compact
 		/// <summary>
 		/// Lanes is 1, following General at 0.
 		/// </summary>
-		Lanes
+		Lanes,
+
+		Group
 	}
 }

@@ -7,6 +7,7 @@ namespace MindFusion.Scheduling.Compact
 		/// </summary>
 		Unspecified = -1,
 		Disabled,
-		Enabled
+		Enabled,
+		False = Disabled
     }
 }

@@ -7,6 +7,7 @@ namespace MindFusion.Scheduling.Compact
         /// </summary>
         Standard = 0,
         LightBlue = 1,
-        LightBrown = 2
+        LightBrown = 2,
+        WindowsXP = 3
 	}
 }

@@ -1,0 +1,88 @@
+using System;
+using System.Linq;
+using MindFusion.Scheduling;
+using Xunit;
+
+namespace PCconfigToolApp.Tests
+{
+    public class SchedulingTests
+    {
+        private static Appointment Weekly(DateTime start, DaysOfWeek days)
+        {
+            var item = new Appointment { HeaderText = "weekly", StartTime = start, EndTime = start.AddHours(1) };
+            item.Recurrence = new Recurrence { Pattern = RecurrencePattern.Weekly, DaysOfWeek = days, StartDate = start.Date };
+            return item;
+        }
+
+        private static DateTime[] Dates(ItemCollection items)
+        {
+            return items.Cast<Item>().Select(i => i.StartTime).ToArray();
+        }
+
+        [Fact]
+        public void SaveToStringAndLoadFromStringKeepTheItems()
+        {
+            var schedule = new Schedule();
+            schedule.Items.Add(new Appointment { HeaderText = "once", StartTime = new DateTime(2009, 3, 11, 8, 0, 0), EndTime = new DateTime(2009, 3, 11, 9, 30, 0) });
+            schedule.Items.Add(Weekly(new DateTime(2009, 3, 3, 9, 0, 0), DaysOfWeek.Tuesday));
+
+            var loaded = new Schedule();
+            loaded.LoadFromString(schedule.SaveToString());
+
+            Assert.Equal(2, loaded.Items.Count);
+            for (int i = 0; i < 2; i++)
+            {
+                Assert.Equal(schedule.Items[i].Id, loaded.Items[i].Id);
+                Assert.Equal(schedule.Items[i].HeaderText, loaded.Items[i].HeaderText);
+                Assert.Equal(schedule.Items[i].StartTime, loaded.Items[i].StartTime);
+                Assert.Equal(schedule.Items[i].EndTime, loaded.Items[i].EndTime);
+            }
+            Assert.Null(loaded.Items[0].Recurrence);
+            Assert.Equal(RecurrenceState.Master, loaded.Items[1].RecurrenceState);
+            Assert.Equal(DaysOfWeek.Tuesday, loaded.Items[1].Recurrence.DaysOfWeek);
+        }
+
+        [Fact]
+        public void GenerateItemsGivesEveryWeekdayOfTheMonthAtTheMastersTime()
+        {
+            var item = Weekly(new DateTime(2009, 3, 3, 9, 0, 0), DaysOfWeek.Tuesday | DaysOfWeek.Thursday);
+
+            var dates = Dates(item.Recurrence.GenerateItems(new DateTime(2009, 3, 1), new DateTime(2009, 3, 31)));
+
+            int[] days = { 3, 5, 10, 12, 17, 19, 24, 26, 31 };
+            Assert.Equal(days.Select(d => new DateTime(2009, 3, d, 9, 0, 0)), dates);
+        }
+
+        [Fact]
+        public void GenerateItemsStopsAfterNumOccurrences()
+        {
+            var item = Weekly(new DateTime(2009, 3, 3, 9, 0, 0), DaysOfWeek.Tuesday);
+            item.Recurrence.RecurrenceEnd = RecurrenceEnd.NumOccurrences;
+            item.Recurrence.NumOccurrences = 2;
+
+            var dates = Dates(item.Recurrence.GenerateItems(new DateTime(2009, 3, 1), new DateTime(2009, 3, 31)));
+
+            Assert.Equal(new[] { new DateTime(2009, 3, 3, 9, 0, 0), new DateTime(2009, 3, 10, 9, 0, 0) }, dates);
+        }
+
+        [Fact]
+        public void GenerateItemsLeavesOutADeletedOccurrence()
+        {
+            var item = Weekly(new DateTime(2009, 3, 3, 9, 0, 0), DaysOfWeek.Tuesday);
+            var second = item.Recurrence.GenerateItems(new DateTime(2009, 3, 1), new DateTime(2009, 3, 31))[1];
+            item.Recurrence.MarkException(second, true);
+
+            var dates = Dates(item.Recurrence.GenerateItems(new DateTime(2009, 3, 1), new DateTime(2009, 3, 31)));
+
+            Assert.DoesNotContain(new DateTime(2009, 3, 10, 9, 0, 0), dates);
+            Assert.Equal(4, dates.Length);
+        }
+
+        [Fact]
+        public void LoadFromStringRejectsAnUnsupportedVersion()
+        {
+            var schedule = new Schedule();
+            Assert.Throws<Exception>(() => schedule.LoadFromString("<schedule version=\"3\"><items /></schedule>"));
+        }
+    }
+}
