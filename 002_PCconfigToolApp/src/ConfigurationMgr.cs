@@ -7,6 +7,7 @@ using System.Text.RegularExpressions;
 using System.Collections;
 using System.Security.Cryptography;
 using PCconfigToolApp.UI;
+using StringResources = PCconfigToolApp.UI.StringResources;
 using System.Windows.Forms;
 using System.Threading;
 using System.Diagnostics;
@@ -26,11 +27,6 @@ namespace PCconfigToolApp
     /// </summary>
     public static class ConfigurationMgr
     {
-        /// <summary>
-        /// The detected subnet and node ID of the last device to reply.
-        /// </summary>
-        public static Guid DetectedGuid = Guid.Empty;
-
         /// <summary>
         /// Lockout for multiple threads to avoid accidental instandiation of objects ConfigurationMgr
         /// </summary>
@@ -70,6 +66,17 @@ namespace PCconfigToolApp
         public const byte MaxAreaDevices = 16;
         public const byte MaxDeviceRelays = 8;
         public const byte MaxDeviceGroups = 1;
+
+        /// <summary>
+        /// The dimming relay types, numbered after the types GetRelayTypeDescription names.
+        /// </summary>
+        public enum relayType : byte
+        {
+            DimmmingDigital = 25,
+            DimmingRelayDigital_1_to_10Volt,
+            DefaultToDimmingGreenPower,
+            DefaultToDimmingGreenGlobes
+        }
 
         public static int totalNodesDetectedCount = 0;
         public static int newNodesDetectedCount = 0;
@@ -1628,7 +1635,7 @@ namespace PCconfigToolApp
                     {
                         for (int i = relayPanelsToDelete.Count - 1; i >= 0; i--)
                         {
-                            List<Group> groups = RelayPanel.GetAllChannelGroups(relayPanelsToDelete[i].Id);
+                            List<Entities.Group> groups = RelayPanel.GetAllChannelGroups(relayPanelsToDelete[i].Id);
 
                             if (groups.Count > 0)
                             {

@@ -6,14 +6,11 @@ using System.Windows.Forms;
 using PCconfigToolApp.UI;
 using PCconfigToolApp.UI.StringResources;
 using PCconfigToolApp.Entities;
-using PCconfigToolApp.BaseClasses;
 using System.IO.Ports;
 using System.Data;
-using LumaCANNode;
 using System.Text.RegularExpressions;
 using PCconfigToolApp.UI.Base;
 using System.Security.Cryptography;
-using PocketPlanner;
 
 namespace PCconfigToolApp
 {
@@ -24,7 +21,7 @@ namespace PCconfigToolApp
       internal static int[] aIBoardSizes = new int[] { 8, 16 };
       internal static int[] dsButtonCounts = new int[] { 1, 2, 4, 8, 3 }; // 3 is used when bedside module DS buttons are used
 
-      internal static void resizeDataGridCols(PCconfigToolBaseDataGrid dataGrid, bool[] columnNotResized)
+      internal static void resizeDataGridCols(PCconfigToolBaseDataGrid dataGrid, params bool[] columnNotResized)
       {
          int columnsNotResizedWidth = 0;
          int columnsNotResizedCount = 0;

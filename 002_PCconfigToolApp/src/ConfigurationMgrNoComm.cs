@@ -14,7 +14,6 @@ namespace PCconfigToolApp
     public static class ConfigurationMgrNoComm
     {
         #region Variables
-        public static Guid DetectedGuid = Guid.Empty;
         public const Int16 MaxAreas = 2048;
         public const byte MaxAreaRelays = 32;
         public const byte MaxAreaDevices = 16;

@@ -465,7 +465,7 @@ namespace PCconfigToolApp
 
                 if (stat == (int)canlibCLSNET.Canlib.canStatus.canOK)
                 {
-                    if (Flags != 0)
+                    if ((Flags & canlibCLSNET.Canlib.canMSG_EXT) != 0)
                     {
                         LastTime = Current_Time;
                         // Handlers get a copy trimmed to dlc, because the next read overwrites the
@@ -475,17 +475,17 @@ namespace PCconfigToolApp
                         ce(id, temp);
                     }
                     //handling errors
-                    if (Flags != 0)
+                    if ((Flags & canlibCLSNET.Canlib.canMSG_ERROR_FRAME) != 0)
                     {
                         CanStackError("CanMsg_Error_Frame", 32);
                         canlibCLSNET.Canlib.canClose(stat);
                     }
-                    if (Flags != 0)
+                    if ((Flags & canlibCLSNET.Canlib.canMSG_HW_OVERRUN) != 0)
                     {
                         CanStackError("HardWareOverrun", 32);
                         canlibCLSNET.Canlib.canClose(stat);
                     }
-                    if (Flags != 0)
+                    if ((Flags & canlibCLSNET.Canlib.canMSG_SW_OVERRUN) != 0)
                     {
                         CanStackError("SoftwareOverrun", 32);
                         canlibCLSNET.Canlib.canClose(stat);

@@ -31,7 +31,11 @@ namespace PCconfigToolApp
 
         // Other
         KeySwitchButton = 0x11,
-        LoadShedTrigger = 0x12
+        LoadShedTrigger = 0x12,
+
+        // DRC relays
+        OffOnDRC = 0x13,
+        DimmableDRC = 0x14
     }
 
     /// <summary>

@@ -3,7 +3,6 @@ namespace PCconfigToolApp.Entities
    using System;
    using System.Collections.Generic;
    using PCconfigToolApp.DataAccess;
-   using PCconfigToolApp.UI.Dialogs;
    using System.Data.SqlServerCe;
 
    /// <summary>

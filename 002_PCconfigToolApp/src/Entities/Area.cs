@@ -7,7 +7,6 @@ using PCconfigToolApp.DataAccess;
 using PrinoNo;
 using System.Text.RegularExpressions;
 using LumaCan.LumaCANTranslate;
-using PocketPlanner;
 using System.Collections;
 
 #endregion USINGS

@@ -62,7 +62,7 @@ namespace PCconfigToolApp.Entities
         {
             // Returns the sensor's device type byte as text followed by one space. For example, a
             // type value of 5 gives "5 ". It is used as a string prefix, not as a number.
-            return ((byte)DeviceType.OccSensor).ToString() + ' ';
+            return ((byte)DeviceType.OccupancySensor).ToString() + ' ';
         }
 
         /// <summary>
@@ -260,7 +260,7 @@ namespace PCconfigToolApp.Entities
 	                              AIBoard ON OccupancySensor.AIBoardId = AIBoard.AIBoardId
                            WHERE  OccupancySensorId NOT IN (SELECT DeviceId 
                                                             FROM AreaDevices
-                                                            WHERE DeviceType = " + (byte)DeviceType.OccSensor + ")";
+                                                            WHERE DeviceType = " + (byte)DeviceType.OccupancySensor + ")";
 
                 using (SqlCeDataReader rdr = PCconfigToolApp.DataAccess.DBMgr.GetQueryReader(sql, new List<SqlCeParameter>()))
                 {
@@ -289,7 +289,7 @@ namespace PCconfigToolApp.Entities
 	                              AIBoard ON OccupancySensor.AIBoardId = AIBoard.AIBoardId
                            WHERE  OccupancySensorId NOT IN (SELECT DeviceId 
                                                             FROM AreaDevices
-                                                            WHERE DeviceType = " + (byte)DeviceType.OccSensor + ")";
+                                                            WHERE DeviceType = " + (byte)DeviceType.OccupancySensor + ")";
 
                 using (SqlCeDataReader rdr = PCconfigToolApp.DataAccess.DBMgr.GetQueryReader(sql, new List<SqlCeParameter>()))
                 {
@@ -679,7 +679,7 @@ namespace PCconfigToolApp.Entities
                            VALUES (@AreaId, @DeviceId, @DeviceType, @EmbeddedDBEntryNumber)";
             List<string> parms = new List<string>() { "@AreaId", "@DeviceId", "@DeviceType", "@EmbeddedDBEntryNumber" };
             // Ids are narrowed to short to match the AreaDevices columns.
-            List<object> vals = new List<object>() { (short)areaToAssignTo.Id, (short)this.Id, (byte)DeviceType.OccSensor, embeddedEntryNumber };
+            List<object> vals = new List<object>() { (short)areaToAssignTo.Id, (short)this.Id, (byte)DeviceType.OccupancySensor, embeddedEntryNumber };
             DBMgr.ExecNonQuery(sql, parms, vals);
             areaToAssignTo.OccSensors.Add(this);
         }
@@ -716,7 +716,7 @@ namespace PCconfigToolApp.Entities
                                   AreaId = @areaId AND
                                   DeviceType = @deviceType";
             List<string> parms = new List<string>() { "@OccupancySensorId", "@areaId", "@deviceType" };
-            List<object> vals = new List<object>() { this.Id, areaToUnassignFrom.Id, (byte)DeviceType.OccSensor };
+            List<object> vals = new List<object>() { this.Id, areaToUnassignFrom.Id, (byte)DeviceType.OccupancySensor };
             DBMgr.ExecNonQuery(sql, parms, vals);
             
             sql = @"DELETE OccSensorRelays WHERE OccupancySensorId = @id";

@@ -5,6 +5,8 @@ using System.Data.SqlServerCe;
 using System.Linq;
 using System.Text;
 using PrinoNo;
+using SystemConfigDBSubProps = PrinoNo.LumaCANTranslate.SystemConfigDBSubProps;
+using SystemConfigMetaDBSubProps = PrinoNo.LumaCANTranslate.SystemConfigMetaDBSubProps;
 
 namespace PCconfigToolApp.Entities
 {

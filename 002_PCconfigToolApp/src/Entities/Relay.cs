@@ -7,8 +7,6 @@ using System.Windows.Forms;
 
 using PCconfigToolApp.UI.StringResources;
 using PCconfigToolApp.DataAccess;
-using GSBackend.Communication;
-using GSBackend.Configuration;
 
 namespace PCconfigToolApp.Entities
 {
@@ -962,7 +960,7 @@ namespace PCconfigToolApp.Entities
                     int index = 0;
                     foreach (LoadShedStrategy lss in loadShedSettingsForThisRelay)
                     {
-                        if(lss.type == (Byte)ConfigurationMgr.loadShedType.NonDimming){
+                        if(lss.type == (Byte)LoadShed.strategyType.NonDimming){
                             index++;
                             LoadShedStrategies[index] = lss.shedSetting;
                         }
@@ -990,7 +988,7 @@ namespace PCconfigToolApp.Entities
                     int index = 0;
                     foreach (LoadShedStrategy lss in loadShedSettingsForThisRelay)
                     {
-                        if(lss.type == (Byte)ConfigurationMgr.loadShedType.Dimming){
+                        if(lss.type == (Byte)LoadShed.strategyType.Dimming){
                             index++;
                             LoadShedStrategies[index] = lss.shedSetting;
                         }

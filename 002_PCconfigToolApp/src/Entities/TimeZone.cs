@@ -361,7 +361,7 @@ namespace PCconfigToolApp.Entities
             // values are logged and rejected with an exception.
             if (Occurence == 0 || Occurence > 5)
             {
-                Logger.LogMessage("Invalid CommunicationMgr.FindDay occurence parameter:");
+                Logger.LogMessage("Invalid TimeZone.FindDay occurence parameter:");
                 Logger.LogMessage("Year " + Year + " Month " + Month + " DayofWeek " + Day + " Occurence " + Occurence);
                 throw new Exception("Invalid Daylight Savings Parameters");
             }

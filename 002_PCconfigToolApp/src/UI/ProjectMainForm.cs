@@ -1,9 +1,7 @@
 using System;
 using System.Windows.Forms;
 using PCconfigToolApp.UI.Base;
-using GreenSwitch.Utility;
 using PCconfigToolApp.Entities;
-using PCconfigToolApp.UI.Monitoring;
 using PCconfigToolApp.UI.Configuring;
 using PCconfigToolApp.Exceptions;
 

@@ -84,7 +84,7 @@ namespace PCconfigToolApp.UI.Base
         /// This method is used to get the standard shade of green used as the Add Device
         /// BackColor.
         /// </summary>
-        protected Color ShadeAddDeviceBackcolor
+        protected static Color ShadeAddDeviceBackcolor
         {
             get
             {
@@ -185,6 +185,13 @@ namespace PCconfigToolApp.UI.Base
             panelIndeterminateBorder.Visible = false;
             panelIndeterminateProgress.Visible = false;
             this.Refresh();
+
+            // A message lost in the worker is raised here, on the caller's thread.
+            if (throwLostMessageException)
+            {
+                throwLostMessageException = false;
+                throw new LumaCANMessageLostException();
+            }
         }
         
         #endregion Internals

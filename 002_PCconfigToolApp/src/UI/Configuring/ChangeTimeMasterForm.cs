@@ -3,7 +3,6 @@ using System.Collections.Generic;
 using System.ComponentModel;
 using System.Windows.Forms;
 using PrinoNo;
-using PCconfigToolApp.Constants;
 using PCconfigToolApp.Entities;
 
 using PCconfigToolApp.Exceptions;

@@ -4,7 +4,6 @@ using System.ComponentModel;
 using System.Drawing;
 using System.Windows.Forms;
 using PCconfigToolApp.Entities;
-using PCconfigToolApp.ChannelServices;
 using PCconfigToolApp.UI.Base;
 using PCconfigToolApp.UI.StringResources;
 using PCconfigToolApp.Exceptions;

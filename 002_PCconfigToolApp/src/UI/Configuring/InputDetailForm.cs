@@ -3,7 +3,6 @@ using System.Windows.Forms;
 using System.Drawing;
 using System.Data;
 using System.Collections.Generic;
-using PCconfigToolApp.UI.Helpers;
 using PCconfigToolApp.Entities;
 using PCconfigToolApp.UI.StringResources;
 using PCconfigToolApp.Exceptions;
@@ -228,7 +227,7 @@ namespace PCconfigToolApp.UI.Configuring
             DeviceType type = (DeviceType)Enum.Parse(typeof(DeviceType), dataRowView.Row.ItemArray[5].ToString());
             switch (type)
             {
-                case DeviceType.None:
+                case DeviceType.Undefined:
                     // Empty ports have no Id, so the placeholder is rebuilt from the Port column.
                     device = new EmptyDevice { Port = (byte)Convert.ToInt16(dataRowView.Row.ItemArray[0]) };
                     break;
@@ -333,7 +332,7 @@ namespace PCconfigToolApp.UI.Configuring
                 DeviceType type = (DeviceType)Enum.Parse(typeof(DeviceType), dataRowView.Row.ItemArray[5].ToString());
                 switch (type)
                 {
-                    case DeviceType.None:
+                    case DeviceType.Undefined:
                         // An empty port has nothing to delete.
                         return;
                     default:

@@ -1,9 +1,7 @@
 using System;
 using System.Windows.Forms;
-using PCconfigToolApp.Commands;
 using PCconfigToolApp.Entities;
 using PCconfigToolApp.Exceptions;
-using PCconfigToolApp.SqlCompact;
 using System.Globalization;
 
 namespace PCconfigToolApp.UI.Configuring
@@ -447,7 +445,7 @@ namespace PCconfigToolApp.UI.Configuring
                     {
                         var tempSwitchButton = SwitchButton.CreateLVSwitchButton(
                             AIBoard, lightingControlModuleSwitch.LVSwitchId, Item.Port, buttonNumber, description,
-                            userDefinedId, type);
+                            userDefinedId, type, null, 50, null);
                         // Item is swapped for the saved device only after creation succeeds; if
                         // the message is lost, Item stays an EmptyDevice.
                         Item = tempSwitchButton;
@@ -567,7 +565,7 @@ namespace PCconfigToolApp.UI.Configuring
                     // New Photocell square was clicked on
                     if (Item is EmptyDevice)
                     {
-                        Photocell tempPhotoCell = Photocell.Create(AIBoard, Item.Port, description, 0, userDefinedId, type);
+                        Photocell tempPhotoCell = Photocell.Create(AIBoard, Item.Port, description, 0, userDefinedId, type, null, null, null, null);
                         Item = tempPhotoCell;
                         AIBoard.Photocells.Add(tempPhotoCell);
                     }

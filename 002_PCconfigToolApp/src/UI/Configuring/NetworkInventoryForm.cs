@@ -1,5 +1,4 @@
 using PacketSniffer;
-using PCconfigToolApp.Component.DAL;
 using PCconfigToolApp.Entities;
 using PCconfigToolApp.Exceptions;
 using PCconfigToolApp.UI.Base;
@@ -920,9 +919,9 @@ namespace PCconfigToolApp.UI.Configuring
                     // Query Relays for RelayPanels and RelayBoards
                     foreach (NetworkInventoryDevice networkInventoryDevice in allNodesDetected)
                     {
-                        switch (networkInventoryDevice.Type)
+                        switch ((LumaCANTranslate.LumaCANDeviceType)networkInventoryDevice.Type)
                         {
-                            case DeviceType.MPU:
+                            case LumaCANTranslate.LumaCANDeviceType.GreenMPU:
                                 {
                                     foreach (RelayPanel panel in activeRelayPanels)
                                     {
@@ -1222,7 +1221,7 @@ namespace PCconfigToolApp.UI.Configuring
                                     }
                                     break;
                                 }
-                            case DeviceType.DRCSmartPack:
+                            case LumaCANTranslate.LumaCANDeviceType.GreenDRC:
                                 {
                                     List<DRCSmartPack> allSmartPacks = DRCSmartPack.GetAllSmartPacks();
                                     foreach (DRCSmartPack drcSP in allSmartPacks)

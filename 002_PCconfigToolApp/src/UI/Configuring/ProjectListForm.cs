@@ -3,7 +3,6 @@ using PCconfigToolApp.UI;
 using PCconfigToolApp.UI.Base;
 using PCconfigToolApp.UI.StringResources;
 using GSBackend;
-using GSBackend.Communications;
 using PCconfigToolApp.DataAccess;
 using System;
 using System.Drawing;
@@ -516,7 +515,7 @@ namespace PCconfigToolApp.UI.Configuring
                     // set explicitly from the values just used.
                     Project.currentProject = new Project();
                     Project.LoadProject(newProjectId);
-                    ConfigurationMgr.DetectedGuid = newProjectId;
+                    CommunicationMgr.DetectedGuid = newProjectId;
                     Project.currentProject.Id = newProjectId;
                     Project.currentProject.Name = createRenameProjectUC.txtProjName.Text.Trim();
                     // With communications ready, the next step is network inventory. Without them,

@@ -1,6 +1,5 @@
 #region Using Directives
 
-using PCconfigToolApp.Configuration;
 using PCconfigToolApp.Entities;
 using PCconfigToolApp.UI.Base;
 using PCconfigToolApp.UI.StringResources;

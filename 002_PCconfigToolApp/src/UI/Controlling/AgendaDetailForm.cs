@@ -6,10 +6,8 @@ namespace PCconfigToolApp.UI.Controlling
     using PCconfigToolApp.Entities;
     using PCconfigToolApp.Exceptions;
     using PCconfigToolApp.UI.Base;
-    using PCconfigToolApp.Utilities;
     using PCconfigToolApp.UI.StringResources;
     using System.Collections.Generic;
-    using PCconfigToolApp.Database;
 
     /// <summary>
 	/// Summary description for AgendaDetailForm.

@@ -57,15 +57,15 @@ namespace PCconfigToolApp.UI.UserControls
 
 
         /// <summary>
-        /// If a form is registered under "SystemToolsForm", it is shown and the current form is
+        /// If a form is registered under "ProjectToolsForm", it is shown and the current form is
         /// only hidden. Otherwise a new ProjectToolsForm opens and the current form closes.
         /// </summary>
         private void BtnTools_Click(object sender, System.EventArgs e)
         {
-            if(KeypadMgr.OpenForms.ContainsKey("SystemToolsForm"))
+            if(KeypadMgr.OpenForms.ContainsKey("ProjectToolsForm"))
             {
                 parentForm.Hide();
-                KeypadMgr.OpenForms["SystemToolsForm"].Show();
+                KeypadMgr.OpenForms["ProjectToolsForm"].Show();
                 return;
             }
             ProjectToolsForm configForm = new ProjectToolsForm();

@@ -53,9 +53,9 @@ namespace PCconfigToolApp.UI.UserControls
         /// </summary>
         private void BtnMain_Click(object sender, EventArgs e)
         {            
-            if (KeypadMgr.OpenForms.ContainsKey("ControllingMainForm"))
+            if (KeypadMgr.OpenForms.ContainsKey("SetClockForm"))
             {
-                KeypadMgr.OpenForms["ControllingMainForm"].Show();                
+                KeypadMgr.OpenForms["SetClockForm"].Show();                
             }
             else
             {

@@ -4,12 +4,9 @@ using System.ComponentModel;
 using System.Drawing;
 using System.Globalization;
 using System.Windows.Forms;
-using LumaCANInterface;
-using PCconfigToolApp.Configuration;
 using PCconfigToolApp.Entities;
 using PCconfigToolApp.Exceptions;
 using PCconfigToolApp.UI.Base;
-using PCconfigToolApp.UI.Graph.Base;
 using PCconfigToolApp.UI.StringResources;
 
 namespace PCconfigToolApp.UI.Configuring.Areas
