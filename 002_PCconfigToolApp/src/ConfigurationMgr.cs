@@ -537,16 +537,16 @@ namespace PCconfigToolApp
 
                     switch ((LumaCANTranslate.GreenMPU_DeviceSubType)subType)
                     {
-                        case LumaCANTranslate.GreenMPU_DeviceSubType.GreenMPU_8PortSM:
+                        case LumaCANTranslate.GreenMPU_DeviceSubType.StandAlone:
                             detectedMpus_8Port.Add(tmpLumaAddr);
                             break;
-                        case LumaCANTranslate.GreenMPU_DeviceSubType.GreenMPU_16Port:
+                        case LumaCANTranslate.GreenMPU_DeviceSubType.Networked_16:
                             detectedMpus_16Port.Add(tmpLumaAddr);
                             break;
-                        case LumaCANTranslate.GreenMPU_DeviceSubType.GreenMPU_32Port:
+                        case LumaCANTranslate.GreenMPU_DeviceSubType.Networked_32:
                             detectedMpus_32Port.Add(tmpLumaAddr);
                             break;
-                        case LumaCANTranslate.GreenMPU_DeviceSubType.GreenMPU_48Port:
+                        case LumaCANTranslate.GreenMPU_DeviceSubType.Networked_48:
                             detectedMpus_48Port.Add(tmpLumaAddr);
                             break;
                     }
@@ -567,10 +567,10 @@ namespace PCconfigToolApp
 
                     switch ((LumaCANTranslate.GreenAIBoard_DeviceSubType)subType)
                     {
-                        case LumaCANTranslate.GreenAIBoard_DeviceSubType.GreenAIBoard_8Inputs:
+                        case LumaCANTranslate.GreenAIBoard_DeviceSubType.EightInput:
                             detectedAIBoards_8Port.Add(tmpLumaAddr);
                             break;
-                        case LumaCANTranslate.GreenAIBoard_DeviceSubType.GreenAIBoard_16Inputs:
+                        case LumaCANTranslate.GreenAIBoard_DeviceSubType.SixteenInput:
                             detectedAIBoards_16Port.Add(tmpLumaAddr);
                             break;
                     }
@@ -603,7 +603,7 @@ namespace PCconfigToolApp
                         case LumaCANTranslate.GreenDigitalSwitch_DeviceSubType.GreenDigitalSwitch_3ButtonMaintain:
                             detectedDigitalSwitches_1Lock.Add(tmpLumaAddr);
                             break;
-                        case LumaCANTranslate.GreenDigitalSwitch_DeviceSubType.GreenDigitalSwitch_8ButtonGT:
+                        case LumaCANTranslate.GreenDigitalSwitch_DeviceSubType.EightButtonGreenTouch:
                             detectedDigitalSwitches_8ButtonGT.Add(tmpLumaAddr);
                             break;
                         default:
@@ -2452,7 +2452,7 @@ namespace PCconfigToolApp
                 switch (subDevType)
                 {
                     #region Size
-                    case LumaCANTranslate.GreenMPU_DeviceSubType.GreenMPU_8PortSM:
+                    case LumaCANTranslate.GreenMPU_DeviceSubType.StandAlone:
                         size = 8;
                         detectedMpus_8Port.Add(tmpLumaAddr);
                         allDetectedMpus.Add(tmpLumaAddr);
@@ -2465,7 +2465,7 @@ namespace PCconfigToolApp
                             }
                         }
                         break;
-                    case LumaCANTranslate.GreenMPU_DeviceSubType.GreenMPU_16Port:
+                    case LumaCANTranslate.GreenMPU_DeviceSubType.Networked_16:
                         size = 16;
                         detectedMpus_16Port.Add(tmpLumaAddr);
                         allDetectedMpus.Add(tmpLumaAddr);
@@ -2478,7 +2478,7 @@ namespace PCconfigToolApp
                             }
                         }
                         break;
-                    case LumaCANTranslate.GreenMPU_DeviceSubType.GreenMPU_32Port:
+                    case LumaCANTranslate.GreenMPU_DeviceSubType.Networked_32:
                         size = 32;
                         detectedMpus_32Port.Add(tmpLumaAddr);
                         allDetectedMpus.Add(tmpLumaAddr);
@@ -2491,7 +2491,7 @@ namespace PCconfigToolApp
                             }
                         }
                         break;
-                    case LumaCANTranslate.GreenMPU_DeviceSubType.GreenMPU_48Port:
+                    case LumaCANTranslate.GreenMPU_DeviceSubType.Networked_48:
                         size = 48;
                         detectedMpus_48Port.Add(tmpLumaAddr);
                         allDetectedMpus.Add(tmpLumaAddr);
@@ -2538,7 +2538,7 @@ namespace PCconfigToolApp
                 switch (subDevType)
                 {
                     #region Size
-                    case LumaCANTranslate.GreenAIBoard_DeviceSubType.GreenAIBoard_8Inputs:
+                    case LumaCANTranslate.GreenAIBoard_DeviceSubType.EightInput:
                         size = 8;
                         detectedAIBoards_8Port.Add(tmpLumaAddr);
                         foreach (var item in previouslyStoredAIBoards_8Port.Keys)
@@ -2550,7 +2550,7 @@ namespace PCconfigToolApp
                             }
                         }
                         break;
-                    case LumaCANTranslate.GreenAIBoard_DeviceSubType.GreenAIBoard_16Inputs:
+                    case LumaCANTranslate.GreenAIBoard_DeviceSubType.SixteenInput:
                         size = 16;
                         detectedAIBoards_16Port.Add(tmpLumaAddr);
                         foreach (var item in previouslyStoredAIBoards_16Port.Keys)
@@ -2641,7 +2641,7 @@ namespace PCconfigToolApp
                             }
                         }
                         break;
-                    case LumaCANTranslate.GreenDigitalSwitch_DeviceSubType.GreenDigitalSwitch_8ButtonGT:
+                    case LumaCANTranslate.GreenDigitalSwitch_DeviceSubType.EightButtonGreenTouch:
                         size = 8;
                         detectedDigitalSwitches_8ButtonGT.Add(tmpLumaAddr);
                         foreach (var item in previouslyStoredDigitalSwitches_8ButtonGT.Keys)

@@ -56,8 +56,8 @@ namespace PCconfigToolApp
         /// instance. The receive thread invokes it without a null check, so subscribe before frames
         /// can arrive; otherwise the call throws and ends that thread.
         /// </summary>
-        private IPhysical.NewMessageArrivalEventHandler ce;
-        public event IPhysical.NewMessageArrivalEventHandler NewMessageArrival
+        private ManagedLumaCANWrapper.NewMessageArrivalEventHandler ce;
+        public event ManagedLumaCANWrapper.NewMessageArrivalEventHandler NewMessageArrival
         {
             [System.Runtime.CompilerServices.MethodImpl(System.Runtime.CompilerServices.MethodImplOptions.Synchronized)]
             add
@@ -75,8 +75,8 @@ namespace PCconfigToolApp
         /// Backing delegate for Peek. ExecuteMsg invokes it after each write without a null check,
         /// so a subscriber must exist before sending.
         /// </summary>
-        private IPhysical.PeekEventHandler cf;
-        public event IPhysical.PeekEventHandler Peek
+        private ManagedLumaCANWrapper.PeekEventHandler cf;
+        public event ManagedLumaCANWrapper.PeekEventHandler Peek
         {
             [System.Runtime.CompilerServices.MethodImpl(System.Runtime.CompilerServices.MethodImplOptions.Synchronized)]
             add

@@ -46,9 +46,9 @@ Public Class GenericFilter
     Dim filtered_pkts As New Queue(Of GenericPacket)
     Friend nofilter As Integer
     Friend breakallow As Boolean ' not used at this time
-    Friend run As Boolean
-    Friend Event eL3_rxpacket(ByVal packet As GenericPacket)
-    Friend filters As New List(Of filteritem)
+    Public run As Boolean
+    Public Event eL3_rxpacket(ByVal packet As GenericPacket)
+    Public filters As New List(Of filteritem)
     Public inclusive As Boolean
     Dim i_custom_filter As Boolean = False
     Friend Property custom_filter As Boolean
@@ -105,10 +105,10 @@ Public Class GenericFilter
                 End If
             End If
             Do While filtered_pkts.Count > 0
-                ' The queue is always emptied, but only the newest Me.prefire entries are raised,
+                ' The queue is always emptied, but only the newest prefire entries are raised,
                 ' oldest first. With 10 queued and prefire 3, seven are dropped and three are
                 ' shown.
-                If filtered_pkts.Count <= Me.prefire Then RaiseEvent eL3_rxpacket(filtered_pkts.Dequeue) Else filtered_pkts.Dequeue()
+                If filtered_pkts.Count <= prefire Then RaiseEvent eL3_rxpacket(filtered_pkts.Dequeue) Else filtered_pkts.Dequeue()
             Loop
             RaiseEvent eL3_rxpacket(packet)
         Else

@@ -76,7 +76,7 @@ Public Class GenericNetwork
 #End Region
     Friend WithEvents nodealliveTimer As System.Windows.Forms.Timer
     Friend WithEvents ProcTimer As System.Windows.Forms.Timer
-    Friend WithEvents SerialPort1 As System.IO.Ports.SerialPort
+    Public WithEvents SerialPort1 As System.IO.Ports.SerialPort
     Friend WithEvents BackgroundWorker1 As System.ComponentModel.BackgroundWorker
 
     Public No_TX As Exception

@@ -9,6 +9,14 @@ Public Class GenericPacket
         CMD_ERROR_PACKET = 3
         CMD_TEST_MESSAGE = 4
         CMD_UNKNOWN = 5
+        FRAME_ERROR = CMD_ERROR_PACKET
+        NO_QUERY = 6
+    End Enum
+
+    Public Enum command
+        break = t_cmd.CMD_BREAK
+        portname = t_cmd.CMD_OTHER_MSG
+        notifymsg = t_cmd.CMD_TEST_MESSAGE
     End Enum
 
     Public Enum check_type

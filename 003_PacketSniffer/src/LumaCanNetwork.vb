@@ -2,6 +2,8 @@ Public Class LumaCanNetwork
     Inherits GenericNetwork
     Private Ethernetif As System.Net.Sockets.UdpClient
     Public usingnetwork As Boolean
+    ' Where UDP mode sends its frames.
+    Public EthernetPeer As New Net.IPEndPoint(Net.IPAddress.Broadcast, 47808)
     Public usingkvasser As Boolean
     Dim My_lasttime As Long
     Dim time_lock As New Object
@@ -107,6 +109,7 @@ Public Class LumaCanNetwork
 
     Public Sub New(ByVal Container As System.ComponentModel.IContainer, ByVal nme As String)
         MyBase.New(Container, nme)
+        InitializeComponent()
     End Sub
     ''' <summary>
     ''' Running workers are cancelled and waited on while DoEvents pumps messages. IsBusy clears
@@ -318,7 +321,7 @@ Public Class LumaCanNetwork
 
                         ElseIf usingnetwork Then
                             Dim eventdata() As Byte = {&H81, 11, 0, 23, 1, 0, 16, 4, 9, &H6F, 25, 1, 46, 101, 7, 0, 0, 0, 0, 0}
-                            Dim Peer As Net.IPEndPoint = New System.Net.IPEndPoint(Net.IPAddress.Broadcast, 47808)
+                            Dim Peer As Net.IPEndPoint = EthernetPeer
                             ' Bytes 15..18 carry the identifier, most significant byte first. Byte
                             ' 19 holds the data length, the data starts at 20, and one trailing
                             ' byte follows.

@@ -97,7 +97,7 @@ Public Class LumaCanNode
                 ' Big-endian type from bytes 2 and 3, e.g. 01,2C gives 300; with no enum name a
                 ' nonzero type shows its number and zero keeps the empty text.
                 node_type = (pkt.pkt_Data(2) * 256) + pkt.pkt_Data(3)
-                node_type_text = [Enum].GetName(GetType(LumaCanPacket.t_devtype), node_type)
+                node_type_text = [Enum].GetName(GetType(t_devtype), node_type)
                 If node_type_text = "" Then
                     If node_type <> 0 Then
                         node_type_text = node_type.ToString

@@ -7,6 +7,7 @@ Public Class LumaNetwork
 
     Dim npc As NpcIF
     Public npcAddr As String
+    Public npcPort As Integer = 7020
 
     Public lastcmd As Byte
     Private hightimebyte As UInt32 = 0
@@ -165,6 +166,8 @@ Public Class LumaNetwork
                     ' Port 1 is interface A and port 2 is interface B.
                     If ifmode = i_ifmode.i_npc_a Then npc.LumaNetPort = 1
                     If ifmode = i_ifmode.i_npc_b Then npc.LumaNetPort = 2
+                    npc.npcPort = npcPort
+                    npc.OpenPort()
 
                     If BackgroundWorker1.IsBusy Then
                         BackgroundWorker1.CancelAsync()
@@ -346,9 +349,15 @@ Public Class LumaNetwork
                             Threading.Thread.Sleep(1)
                         Loop
                     Case i_ifmode.i_npc_a, i_ifmode.i_npc_b
-                        For Each b As Byte In npc.recieve_thread()
-                            rxchar(b)
-                        Next
+                        Do Until BackgroundWorker1.CancellationPending
+                            ' A one-byte array is recieve_thread's "no report".
+                            Dim report() As Byte = npc.recieve_thread()
+                            If report.Length > 1 Then
+                                For Each b As Byte In report
+                                    rxchar(b)
+                                Next
+                            End If
+                        Loop
                 End Select
             Catch ex As System.TimeoutException
                 MsgBox("RX Timeout")
@@ -514,8 +523,12 @@ Public Class LumaNetwork
                 ' Input is discarded on each line event, so a partly parsed packet loses its
                 ' remaining bytes.
                 SerialPort1.DiscardInBuffer()
+        End Select
+    End Sub
 
-            Case System.IO.Ports.SerialPinChange.CtsChanged
+    Private Sub SerialPort1_ErrorReceived(ByVal sender As Object, ByVal e As System.IO.Ports.SerialErrorReceivedEventArgs) Handles SerialPort1.ErrorReceived
+        Select Case e.EventType
+            Case System.IO.Ports.SerialError.Frame
                 portmsg("Framing Error")
                 SerialPort1.DiscardInBuffer()
 
@@ -533,6 +546,7 @@ Public Class LumaNetwork
 
     Public Sub New(ByVal Container As System.ComponentModel.IContainer, ByVal nme As String)
         MyBase.New(Container, nme)
+        InitializeComponent()
     End Sub
 
     Private Sub InitializeComponent()
@@ -570,7 +584,6 @@ Public Class LumaNetwork
                 ' is done.
                 SyncLock txque
                     Do While txque.Count > 0
-                        Dim Kvaser1 As Kvaser = Kvaser.GetObject
                         Dim lpacket As LumanetPacket = txque.Dequeue()
                         Select Case Me.ifmode
                             Case 7

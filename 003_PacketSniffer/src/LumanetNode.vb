@@ -2,7 +2,11 @@ Imports canlibCLSNET
 
 Public Class LumanetNode
     Inherits GenericNode
-    Public parent As LumaNetwork
+    Public Shadows ReadOnly Property parent() As LumaNetwork
+        Get
+            Return CType(MyBase.parent, LumaNetwork)
+        End Get
+    End Property
     Public respdata(255) As Byte
     Public respcount As Byte
     Public resptypdata(255) As Byte
@@ -735,10 +739,10 @@ Public Class LumanetNode
 
     Public Sub pushbutton(ByVal switch As key_press, ByVal press As Boolean, ByVal flags As Key_flags, ByVal hold As Byte)
         If press Then
-            parent.sendcmd(LumanetPacket.t_cmd.CMD_BUTTON_PRESS, GenericPacket.check_type.c_NONE, {&H5, node_id, switch, flags, hold})
+            parent.sendcmd(LumanetPacket.t_cmd.CMD_BUTTON_PRESS, GenericPacket.check_type.c_NONE, New Byte() {&H5, node_id, switch, flags, hold})
         Else
             ' A release is the key code plus &H80: PRESET_1 (5) is released as 133.
-            parent.sendcmd(LumanetPacket.t_cmd.CMD_BUTTON_PRESS, GenericPacket.check_type.c_NONE, {&H5, node_id, switch + &H80, flags, hold})
+            parent.sendcmd(LumanetPacket.t_cmd.CMD_BUTTON_PRESS, GenericPacket.check_type.c_NONE, New Byte() {&H5, node_id, switch + &H80, flags, hold})
         End If
     End Sub
 

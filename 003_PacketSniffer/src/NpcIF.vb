@@ -49,6 +49,7 @@ Friend Class NpcIF
 
     ' Protected variables visible from outside NpcIF
     Public npcIpAddr As String
+    Public npcPort As Integer = 7020
     Public LumaNetPort As Short
     Private Ret As Object
     Private Temp As String
@@ -224,7 +225,7 @@ Friend Class NpcIF
         npcsocket = New System.Net.Sockets.TcpClient()
         ' The request goes out right after connecting, so reports start without waiting for the
         ' first keep-alive.
-        npcsocket.Connect(hostname:=npcIpAddr, port:=7020)
+        npcsocket.Connect(hostname:=npcIpAddr, port:=npcPort)
         npcstream = npcsocket.GetStream()
 
         npcstream.Write(tcpReqMsg, 0, tcpReqMsg.Length)

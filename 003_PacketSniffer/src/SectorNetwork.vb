@@ -87,7 +87,7 @@ Public Class SectorNetwork
         End SyncLock
 
         ' Only the first three bytes of can_tx_data are passed to the controller.
-        tx_data = tempSectorPacket.can_tx_data
+        tx_data = tempSectorPacket.get_can_tx_data
         'Send the CAN sectornet message
         MyController.Send_Sectornet(tx_data(0), tx_data(1), tx_data(2))
     End Function

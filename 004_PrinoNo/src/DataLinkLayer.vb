@@ -406,7 +406,7 @@ Exitsub:
         End Try
     End Sub
 
-    Private Sub setretrytimeout()
+    Private Sub setretrytimeout(ByVal state As Object)
         ' Runs on a thread-pool thread. Setting rmTimeout wakes ProcessDLL, which does the retry
         ' work.
         setgetRetryFlag = eRetryMode.rmTimeout

@@ -14,3 +14,11 @@ Public Enum ClientType As Integer
     GreenPhoneHome = 2
     UseDefault = 3
 End Enum
+
+''' <summary>
+''' Error codes the physical layers pass with CanStackError.
+''' </summary>
+Public Enum CanStackErrorType As Integer
+    wait = 2
+    fault = 32
+End Enum

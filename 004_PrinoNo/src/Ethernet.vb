@@ -4,10 +4,7 @@
 Class Ethernet
     Implements IPhysical
 
-    ''' <summary>
-    ''' Shared, so handlers receive messages pushed by any Ethernet instance.
-    ''' </summary>
-    Public Shared Event NewMessageArrival(ByVal ID As Integer, ByVal MSGReply As Byte())
+    Public Event NewMessageArrival(ByVal ID As Integer, ByVal MSGReply As Byte()) Implements IPhysical.NewMessageArrival
 
     ''' <summary>
     ''' Shared across instances and widened to Int64 when read.
@@ -32,7 +29,7 @@ Class Ethernet
         End Get
     End Property
 
-    Public ReadOnly Property GetCurrent_Time() As Int64
+    Public ReadOnly Property GetCurrent_Time() As Int64 Implements IPhysical.GetCurrent_Time
         Get
         End Get
     End Property
@@ -42,11 +39,11 @@ Class Ethernet
 
 #Region "events"
 
-    Public Event CanStackError As IPhysical.CanStackErrorEventHandler Implements IPhysical.CanStackError
+    Public Event CanStackError As ManagedLumaCANWrapper.CanStackErrorEventHandler Implements IPhysical.CanStackError
 
-    Public Event Peek As IPhysical.PeekEventHandler Implements IPhysical.Peek
+    Public Event Peek As ManagedLumaCANWrapper.PeekEventHandler Implements IPhysical.Peek
 
-    Private Event NewMessageArrival1 As IPhysical.NewMessageArrivalEventHandler
+    Private Event NewMessageArrival1 As ManagedLumaCANWrapper.NewMessageArrivalEventHandler
 
 #End Region
 

@@ -253,6 +253,7 @@ Public Class LumaCANTranslate
         SectornetPhotocellIR
         SectornetBallast
         GreenAIBoard
+        GreenDRC
 
         MiniZ = 32
         NotKnown = 255
@@ -301,6 +302,10 @@ Public Class LumaCANTranslate
         FourButtonDaylighting
         OneLockKeySwitch
         EightButtonGreenTouch = 37
+        GreenDigitalSwitch_1ButtonMomentary
+        GreenDigitalSwitch_1ButtonOnOnly
+        GreenDigitalSwitch_1ButtonOffOnly
+        GreenDigitalSwitch_3ButtonMaintain
     End Enum
 
     Enum GreenAIBoard_DeviceSubType
@@ -597,6 +602,26 @@ Public Class LumaCANTranslate
         UserDefinedId
         SwitchButtonNumber
         Configured
+        ' 6 is the occupancy sensor curve family (GSBackend.Constants).
+        AdjustmentState = 7
+        DRCSmartPackCount
+        FlashProgramCount
+        Instructions
+        IsActive
+        Label
+        LogId
+        META_DIAG_CT2
+        META_DIAG_LOCKSTATUS
+        Name
+        Override3ByteValue
+        Recordspecificity
+        RelayPanelDescription
+        RelayPanelHasTimeMaster
+        UnicodeString
+        UnicodeValidFields
+        UserDefinedDeviceNumber
+        metaDBSCProp_Description
+        metaDBSCProp_UserConfigured
 
         BinaryPCZoneInfo = 36
         BinaryPCZoneDescription = 8
@@ -775,6 +800,75 @@ Public Class LumaCANTranslate
         BACnetDeviceDescription        ' Octet String
         BACnetDeviceLocation        ' Octet String
 
+        ' Further top-level sub-properties, numbered on from BACnetDeviceConfiguration.
+        AreaSchedules = 113
+        BACnetDevice
+        BACnetMode
+        BACnetServerDevicePortNumbers
+        BACnetServerIdentification
+        CAN_DATE_TIME
+        ClosedLoopTimeOutDelay
+        CommandStatus
+        ConfigureDone
+        DEVICEDRCBDOUTPUT
+        DEVICETIMEMASTERPRIMARY
+        DEVICETYPE
+        DOC_DEMAND_RESPONSE_BITMAP
+        DOC_DEMAND_RESPONSE_ENABLED
+        DOC_DEVICEENABLED
+        DOC_DEVICENUMBER
+        DOC_DEVICE_BLOCK
+        DOC_DIAG_OPTIONS
+        DOC_DIAG_RESETREASON
+        DOC_DIAG_TIMESTAMP
+        DOC_PORTGROUPS
+        DOC_PORTMATRIX_FIELD_CONFIG
+        DOC_PORTMAXLEVEL
+        DOC_PORT_DIMMING_MIN_LEVEL
+        DOC_TIMER_BLINKDELAYTICKS
+        DOC_TIMER_BLINKTIME
+        DOC_TIMER_BLINKWARNENABLED
+        DOC_TIMER_BLINKWARNTICKS
+        DevicePreferedHost
+        EmbeddedDeviceType
+        EnableDisable
+        EthernetSettings
+        InitialSwitchButtonLevel
+        InputTypeConfig
+        IsTimeMaster
+        LoopRate
+        NODECHANGEDFLAG
+        NODESTARTINGPORT
+        PORTNODECHANNEL
+        PhotocellDetails
+        PhotocellEnable
+        PhotocellTriggerPointOffDelay
+        PhotocellTriggerPointOnDelay
+        PhotocellTriggerPointZoneSingle
+        PhyDevType
+        RELAY_CONFIG
+        RPIsPermanentTimeMaster
+        RealTimeClockBcast
+        RelayPulseAppMode
+        RelayPulseBlockRelayBlinkWarnDelay
+        RelayPulseBlockRelayBlinkWarnEnabled
+        RelayPulseBlockRelayBlinkWarnOverride
+        RelayPulseBlockRelayBlinkWarnTime
+        RelayPulseEmergencyValue
+        RelayPulseUseLoadSheddingDimming
+        RelayPulseUseLoadSheddingNonDimming
+        RelayPulseUseLoadSheddingStrategiesDimming
+        RelayPulseUseLoadSheddingStrategiesNonDimming
+        Reserved0
+        ResetLatch
+        ScheduleAssignmentBitMask
+        SoftwareRev
+        SwitchButtonSchedules
+        SystemConfigAppSubType
+        SystemConfigAppType
+        Timer
+        UseLocalBlinkWarnBlockTech
+
     End Enum
 
     ''' <summary>
@@ -804,6 +898,58 @@ Public Class LumaCANTranslate
         Is24HourCLockUsed = 5
         SelectedCity
         TimezoneDescription
+        BuildingName
+        EnableSIAMessaging
+        HandleTimeZone
+        ProjectName
+        ProjectID
+        SYS_DB_MGMT_UUID
+        SrcMAC
+        StaticPressureObjectAdapterID
+        TimeMaster
+    End Enum
+
+    ''' <summary>
+    ''' A relay's application type; the numbers are those of ConfigResources.RelayTypeNN.
+    ''' </summary>
+    Enum RelayType
+        RELAY_NOT_IMPLEMENTED = 0
+        RELAY_DISABLED
+        OCCUPANCY_SENSOR_DRIVER
+        OPEN_LOOP_DAYLIGHTING_DRIVER
+        CLOSED_LOOP_DAYLIGHTING_DRIVER
+        WALL_SWITCH_DIM_LOW_DRIVER_0
+        WALL_SWITCH_DIM_LOW_DRIVER_1_LOCK
+        WALL_SWITCH_DIM_LOW_DRIVER_1_UNLOCK
+        WALL_SWITCH_DIM_LOW_DRIVER_2_LOCK
+        WALL_SWITCH_DIM_LOW_DRIVER_2_UNLOCK
+        WALL_SWITCH_DIM_LOW_DRIVER_3_LOCK
+        WALL_SWITCH_DIM_LOW_DRIVER_3_UNLOCK
+        TRIGGER_POINT_DAYLIGHTING_DRIVER
+        CATEGORY_A_DIM_LOW_DRIVER_LOCK
+        CATEGORY_A_DIM_LOW_DRIVER_UNLOCK
+        CATEGORY_B_DIM_LOW_DRIVER_LOCK
+        CATEGORY_B_DIM_LOW_DRIVER_UNLOCK
+        CATEGORY_C_DIM_LOW_DRIVER_LOCK
+        CATEGORY_C_DIM_LOW_DRIVER_UNLOCK
+        CATEGORY_D_DIM_LOW_DRIVER_LOCK
+        CATEGORY_D_DIM_LOW_DRIVER_UNLOCK
+        CATEGORY_E_DIM_LOW_DRIVER_LOCK
+        CATEGORY_E_DIM_LOW_DRIVER_UNLOCK
+        LIGHT_SHED_DRIVER_LOCKOUT
+        LIGHT_SHED_DRIVER_NON_LOCKOUT
+        CATEGORY_C_CONTROL
+        CATEGORY_D_CONTROL
+        CATEGORY_E_CONTROL
+        VACANCY_SENSOR_CONTROL
+        OPEN_LOOP_DAYLIGHTING_CONTROL
+        CLOSED_LOOP_DAYLIGHTING_CONTROL
+        CATEGORY_A_CONTROL = 31
+        WALL_SWITCH_DIM_LOW_CONTROL
+        CATEGORY_B_CONTROL = 33
+        TRIGGER_POINT_DAYLIGHTING_CONTROL
+        LIGHT_SHED_CONTROL = 36
+        NONE = 255
     End Enum
 
     Enum ScheduleProperties

@@ -294,8 +294,8 @@ Public Class NetworkInteraction ' SINGLETON
       AddressFromVal = value
       ' Setting this property moves the stack's own address immediately, with no duplicate check.
       ' Use CanSetAddressFrom when a check is needed.
-      netLayer.SetAddress(AddressFromVal.Subnet, _
-                          AddressFromVal.NodeId)
+      netLayer.SetAddress(AddressFromVal.NodeId, _
+                          AddressFromVal.Subnet)
     End Set
   End Property
 
@@ -370,7 +370,7 @@ Public Class NetworkInteraction ' SINGLETON
       ' The new address is kept even when a duplicate is then detected. A False result does not
       ' restore the previous address.
       AddressFromVal = AddressFrom
-      netLayer.SetAddress(AddressFromVal.Subnet, AddressFromVal.NodeId)
+      netLayer.SetAddress(AddressFromVal.NodeId, AddressFromVal.Subnet)
       ' While LockSectorNetCommands is set, no query is sent, so nothing can flag a duplicate and
       ' the function returns True.
       DAllBusDevices(AddressFrom)
@@ -539,7 +539,7 @@ Public Class NetworkInteraction ' SINGLETON
 
     ' Only the first entry of ChannelLevels is sent. An empty list throws
     ' ArgumentOutOfRangeException.
-    netLayer.ChannelFade(FadePriority, FadeTime, ChannelLevels.Item(0).Channel, ChannelLevels.Item(0).Level, LumaCANTranslate.MsgTypes.Noreply)
+    netLayer.ChannelFade(firstByte >> 4, (firstByte And &HF) << 8 Or secondByte, ChannelLevels.Item(0).Channel, ChannelLevels.Item(0).Level, LumaCANTranslate.MsgTypes.Noreply)
 
   End Sub
 
@@ -567,7 +567,7 @@ Public Class NetworkInteraction ' SINGLETON
     Dim timeFadeLevelTogetherBinaryString As String = _
       Convert.ToString(fadePriorityBytesAndFadeTime, 2)
     ' A combined value of zero sets both bytes to zero directly.
-    If fadePriorityBytesAndFadeTime = "0" Then
+    If fadePriorityBytesAndFadeTime = 0 Then
       firstByteString = "0"
       secondByteString = "0"
     Else
@@ -733,6 +733,23 @@ Public Class NetworkInteraction ' SINGLETON
 
 #End Region
   Private Shared IsCreated As Boolean = False
+
+  ''' <summary>
+  ''' The one instance; the first call sets the physical layer, client type and version it runs with.
+  ''' </summary>
+  Public Shared Function GetObject(ByVal PhysLayer As String, ByVal Client As ClientType, _
+                                   ByVal MajorVer As Integer, ByVal MinorVer As Integer, ByVal MaintVer As Integer) As NetworkInteraction
+    If IsCreated = False Then
+      IsCreated = True
+      PhysicalLayer = PhysLayer
+      clntType = Client
+      clientMajorVer = MajorVer
+      clientMinorVer = MinorVer
+      clientMaintVer = MaintVer
+      objSingle = New NetworkInteraction
+    End If
+    Return objSingle
+  End Function
 
   Public Sub Destroy()
     If IsCreated = True Then

@@ -13,7 +13,7 @@ Friend Class NetworkLayer
     Private Eventtracker As Integer = 0
     Private Shared Iscreated As Boolean = False
     Private Shared tracker As Integer = 0
-    Private Shared cs As New CRC4.clsCRC8
+    Private Shared cs As New CRC4.clsCRC4
     Private Shared objSingle As NetworkLayer
     Private tracer As Integer = 0
     Private LC3if As ManagedLumaCANWrapper.LumaCANStackEngine
@@ -54,6 +54,9 @@ Friend Class NetworkLayer
             Localobjsrecord = Nothing
 
             LC3if = ManagedLumaCANWrapper.LumaCANStackEngine.GetObj()
+            AddHandler LC3if.StackError, AddressOf MSGTypeErrorTrigger
+            LC3if.SetInterface(PhysicalLayer.Kvaser.GetObject())
+            dequeueTimer = New Threading.Timer(AddressOf DequeueMessages, Nothing, Timeout.Infinite, Timeout.Infinite)
             AddHandler objSubnets.SubnetCollectionStackError, AddressOf MSGTypeErrorTrigger
 
         Catch ex As Exception
@@ -78,7 +81,7 @@ Friend Class NetworkLayer
     Friend Event Peek(ByVal ID As Integer, ByVal MSGReply() As Byte)
 
     Public Sub SetAddress(ByVal NodeID As Byte, ByVal Subnet As Byte)
-        LC3if.SetAddress(Subnet, NodeID, New Byte() {})
+        LC3if.SetAddress(NodeID, Subnet, New Byte() {})
     End Sub
 
     Friend Sub MSGTypeErrorTrigger(ByVal MsgDesc As String, ByVal ErrorCode As Integer)
@@ -123,6 +126,16 @@ Friend Class NetworkLayer
             RaiseEvent StackError("Error in ProcessIncomingMessage(): " & ex.ToString, 0)
         End Try
 
+    End Sub
+
+    Private Sub DequeueMessages(ByVal state As Object)
+        SyncLock IncomingMessagesBuffer
+            While IncomingMessagesBuffer.Count > 0
+                RaiseEvent MessageDequeued(IncomingMessagesBuffer.Dequeue())
+            End While
+            MessageDequeueWorking = False
+            dequeueTimer.Change(Timeout.Infinite, Timeout.Infinite)
+        End SyncLock
     End Sub
 
     Friend Sub Timedaybroadcast(ByVal IsDaylightSavingsActive As Boolean, ByVal Time As Date)
@@ -352,9 +365,12 @@ Friend Class NetworkLayer
         sendPayload(0) = PropertyNumberByteOne
         sendPayload(1) = PropertyNumberByteTwo
         propValue.propertySubPropertyLength = CByte(sendPayload.Count)
-
+        Dim payloadPtr As IntPtr = Marshal.AllocHGlobal(sendPayload.Count)
+        Marshal.Copy(sendPayload, 0, payloadPtr, sendPayload.Count)
+        propValue.propertySubPropertiesPtr = payloadPtr
 
         LC3if.TransmitPropertyQuery(pakt, propValue)
+        Marshal.FreeHGlobal(payloadPtr)
     End Sub
     Public Sub TimeQuery(ByVal DestinationAddress As LumaCanAddress, ByVal ExpectedReplyAddresses As List(Of LumaCanAddress), _
                          ByVal PropertyNumberByteOne As Byte, ByVal PropertyNumberByteTwo As Byte)

@@ -4,7 +4,7 @@ using System.Linq;
 using System.Data.SqlServerCe;
 using PCconfigToolApp.DataAccess;
 using PCconfigToolApp.UI.StringResources;
-using LumaCan.LumaCANTranslate;
+using static PrinoNo.LumaCANTranslate;
 
 
 namespace PCconfigToolApp.Entities

@@ -6,7 +6,7 @@ using System.Data.SqlServerCe;
 using PCconfigToolApp.DataAccess;
 using PrinoNo;
 using System.Text.RegularExpressions;
-using LumaCan.LumaCANTranslate;
+using static PrinoNo.LumaCANTranslate;
 using System.Collections;
 
 #endregion USINGS

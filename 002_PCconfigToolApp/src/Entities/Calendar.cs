@@ -187,7 +187,7 @@ namespace PCconfigToolApp.Entities {
             // if we have records, we're toggling off
             if (entryNumber != 0) {
                 // update hardware
-                CommunicationMgr.UpdateCalendarEntry((byte)Id, entryNumber, MonthDayWildcard, MonthDayWildcard, YearWildcard, MonthDayWildcard, MonthDayWildcard, YearWildcard, LumaCANTranslate.DateRepresentationTypes.SpecificDate, new byte[] { });
+                CommunicationMgr.UpdateCalendarEntry((byte)Id, entryNumber, MonthDayWildcard, MonthDayWildcard, YearWildcard, MonthDayWildcard, MonthDayWildcard, YearWildcard, LumaCANTranslate.DateRepresentationTypes.Absolute, new byte[] { });
 
                 // delete the record in the database
                 query = @"DELETE CalendarDates 
@@ -206,7 +206,7 @@ namespace PCconfigToolApp.Entities {
                 entryNumber = GetNextCalendarEntryId();
 
                 // update hardware
-                CommunicationMgr.UpdateCalendarEntry((byte)Id, entryNumber, (byte)date.Month, (byte)date.Day, (ushort)date.Year, (byte)date.Month, (byte)date.Day, (ushort)date.Year, LumaCANTranslate.DateRepresentationTypes.SpecificDate, new byte[] { });
+                CommunicationMgr.UpdateCalendarEntry((byte)Id, entryNumber, (byte)date.Month, (byte)date.Day, (ushort)date.Year, (byte)date.Month, (byte)date.Day, (ushort)date.Year, LumaCANTranslate.DateRepresentationTypes.Absolute, new byte[] { });
 
                 // otherwise, add a new record
                 query = @"INSERT INTO CalendarDates (CalendarId, EmbeddedDBEntryNumber, EffectiveStartMonth, 
@@ -285,7 +285,7 @@ namespace PCconfigToolApp.Entities {
             byte calDateEntryNumber = GetNextCalendarEntryId();
 
             // update hardware
-            CommunicationMgr.UpdateCalendarEntry((byte)this.Id, calDateEntryNumber, startDate.Month ?? MonthDayWildcard, startDate.Day ?? MonthDayWildcard, startDate.Year == null ? YearWildcard : (ushort)(startDate.Year.Value), endDate.Month ?? MonthDayWildcard, endDate.Day ?? MonthDayWildcard, endDate.Year == null ? YearWildcard : (ushort)(endDate.Year.Value), LumaCANTranslate.DateRepresentationTypes.SpecificDate, new byte[] { });
+            CommunicationMgr.UpdateCalendarEntry((byte)this.Id, calDateEntryNumber, startDate.Month ?? MonthDayWildcard, startDate.Day ?? MonthDayWildcard, startDate.Year == null ? YearWildcard : (ushort)(startDate.Year.Value), endDate.Month ?? MonthDayWildcard, endDate.Day ?? MonthDayWildcard, endDate.Year == null ? YearWildcard : (ushort)(endDate.Year.Value), LumaCANTranslate.DateRepresentationTypes.Absolute, new byte[] { });
 
             // The row is written with representation type 0 and no relative fields, matching
             // SpecificDate above.
@@ -305,7 +305,7 @@ namespace PCconfigToolApp.Entities {
             byte calDateEntryNumber = GetNextCalendarEntryId();
 
             // update hardware
-            CommunicationMgr.UpdateCalendarEntry((byte)this.Id, calDateEntryNumber, startDate.Month ?? MonthDayWildcard, startDate.Day ?? MonthDayWildcard, startDate.Year == null ? YearWildcard : (ushort)(startDate.Year.Value), endDate.Month ?? MonthDayWildcard, endDate.Day ?? MonthDayWildcard, endDate.Year == null ? YearWildcard : (ushort)(endDate.Year.Value), LumaCANTranslate.DateRepresentationTypes.RelativeDate, new byte[] {dayOfWeek, weekOrDay, monthOrYear });
+            CommunicationMgr.UpdateCalendarEntry((byte)this.Id, calDateEntryNumber, startDate.Month ?? MonthDayWildcard, startDate.Day ?? MonthDayWildcard, startDate.Year == null ? YearWildcard : (ushort)(startDate.Year.Value), endDate.Month ?? MonthDayWildcard, endDate.Day ?? MonthDayWildcard, endDate.Year == null ? YearWildcard : (ushort)(endDate.Year.Value), LumaCANTranslate.DateRepresentationTypes.Relative, new byte[] {dayOfWeek, weekOrDay, monthOrYear });
 
             // Representation type 1 marks a relative entry in the database, matching RelativeDate
             // sent to the hardware above.

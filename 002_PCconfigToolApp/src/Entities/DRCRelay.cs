@@ -6,8 +6,8 @@ using System.Windows.Forms;
 
 using PCconfigToolApp.DataAccess;
 using PrinoNo;
-using SystemConfigDBSubProps = LumaCan.LumaCANTranslate.SystemConfigDBSubProps;
-using SystemConfigMetaDBSubProps = LumaCan.LumaCANTranslate.SystemConfigMetaDBSubProps;
+using SystemConfigDBSubProps = PrinoNo.LumaCANTranslate.SystemConfigDBSubProps;
+using SystemConfigMetaDBSubProps = PrinoNo.LumaCANTranslate.SystemConfigMetaDBSubProps;
 
 namespace PCconfigToolApp.Entities
 {

@@ -6,7 +6,7 @@ using System.Data.SqlServerCe;
 using PCconfigToolApp.UI.StringResources;
 using System.Windows.Forms;
 using PCconfigToolApp.Exceptions;
-using LumaCan.LumaCANTranslate;
+using static PrinoNo.LumaCANTranslate;
 
 namespace PCconfigToolApp.Entities
 {

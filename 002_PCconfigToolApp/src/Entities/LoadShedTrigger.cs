@@ -4,7 +4,7 @@ using System.Linq;
 using System.Text;
 using PCconfigToolApp.DataAccess;
 using System.Data.SqlServerCe;
-using LumaCan.LumaCANTranslate;
+using static PrinoNo.LumaCANTranslate;
 
 namespace PCconfigToolApp.Entities
 {

@@ -136,7 +136,8 @@ namespace PCconfigToolApp.Entities
         {
             List<Project> projects = new List<Project>();
             string prefix = folder.EndsWith("\\") || folder.EndsWith("/") ? folder : folder + "\\";
-            foreach (string file in Directory.GetFiles(folder, "*.sdf"))
+            // The folder is listed without its closing separator, which Mono's MONO_IOMAP can't list.
+            foreach (string file in Directory.GetFiles(folder.TrimEnd('\\', '/'), "*.sdf"))
             {
                 string fileName = Path.GetFileNameWithoutExtension(file);
                 Guid id;

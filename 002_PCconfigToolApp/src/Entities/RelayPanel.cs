@@ -326,7 +326,7 @@ namespace PCconfigToolApp.Entities
 
                     //BACnet: Config MPU 100, sub-prop 112.1
                     Byte[] bacnetDeviceId = CommunicationMgr.QueryConfigDatabaseProperty(subnet, nodeId, new Byte[] { 100 },
-                            new SystemConfigDBSubProps[] { SystemConfigDBSubProps.BACnetServerIdentification, SystemConfigDBSubProps.BACnetDeviceId }, lumacan);
+                            new SystemConfigDBSubProps[] { SystemConfigDBSubProps.BACnetServerIdentification, SystemConfigDBSubProps.BACnetDeviceID }, lumacan);
                     if (bacnetDeviceId != null
                         && bacnetDeviceId.Length > 0)
                     {
@@ -762,7 +762,7 @@ namespace PCconfigToolApp.Entities
 
             //Config MPU 100, sub-prop 112.1 bacnet id
             Byte[] bacnetDeviceIdNodePropModifier = { 0x00, 0x00, 0x00, (byte)SystemConfigBroadcastType.RelayPanelConfig,
-                (byte)SystemConfigDBSubProps.BACnetServerIdentification, (byte)SystemConfigDBSubProps.BACnetDeviceId };
+                (byte)SystemConfigDBSubProps.BACnetServerIdentification, (byte)SystemConfigDBSubProps.BACnetDeviceID };
             bacnetDeviceIdNodePropModifier[0] = this.Subnet;
             bacnetDeviceIdNodePropModifier[1] = this.NodeId;
             Byte[] bacnetDeviceIdBytes = BitConverter.GetBytes(((Int32)this.BACnetDeviceId));

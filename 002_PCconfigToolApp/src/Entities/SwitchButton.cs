@@ -487,7 +487,7 @@ namespace PCconfigToolApp.Entities
                         delayTime = 0;
                 }
 
-                CommunicationMgr.WriteDeviceConfigValue(button.Subnet, button.NodeId, 0, button.Port, PrinoNo.LumaCANTranslate.SystemConfigDBSubProps.OFFDelay, new [] { (byte)delayTime });
+                CommunicationMgr.WriteDeviceConfigValue(button.Subnet, button.NodeId, 0, button.Port, PrinoNo.LumaCANTranslate.SystemConfigDBSubProps.OffDelayTime, new [] { (byte)delayTime });
             }
 
             // the remaining only apply to LV Switch Buttons

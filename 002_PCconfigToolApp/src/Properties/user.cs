@@ -4,13 +4,26 @@ namespace PCconfigToolApp
     /// The user's settings, kept between runs: the interface language and the folder of the
     /// project databases (the user's own documents folder until one is chosen).
     /// </summary>
-    internal sealed class user : global::System.Configuration.ApplicationSettingsBase
+    public sealed class user : global::System.Configuration.ApplicationSettingsBase
     {
         private static user defaultInstance = ((user)(global::System.Configuration.ApplicationSettingsBase.Synchronized(new user())));
 
         public static user Default
         {
             get { return defaultInstance; }
+        }
+
+        /// <summary>
+        /// Saves every setting with its value; Mono would write a setting still at its default
+        /// as empty.
+        /// </summary>
+        public override void Save()
+        {
+            foreach (global::System.Configuration.SettingsPropertyValue value in PropertyValues)
+            {
+                value.PropertyValue = value.PropertyValue;
+            }
+            base.Save();
         }
 
         [global::System.Configuration.UserScopedSettingAttribute()]

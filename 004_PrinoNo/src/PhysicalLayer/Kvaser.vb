@@ -157,7 +157,7 @@ Public Class Kvaser
     ''' Milliseconds from the stopwatch started in the constructor. A value is returned only once
     ''' objSingle has been assigned.
     ''' </summary>
-    Public ReadOnly Property GetCurrent_Time() As Long
+    Public ReadOnly Property GetCurrent_Time() As Long Implements PrinoNo.IPhysical.GetCurrent_Time
         Get
             If objSingle IsNot Nothing Then
                 Dim currenttime As Long

@@ -1,4 +1,4 @@
-Imports PrinoNo.ManagedPrinoNo3Wrapper.PrinoNo
+Imports ManagedLumaCANWrapper
 
 Namespace PhysicalLayer
 ''' <summary>
@@ -93,7 +93,7 @@ Public Class Serial
     Private lastMessage As New List(Of Byte)
 
 
-    Public Event NewMessageArrival As IPhysical.NewMessageArrivalEventHandler
+    Public Event NewMessageArrival As NewMessageArrivalEventHandler Implements IPhysical.NewMessageArrival
     Public Event CanStackError(ByVal Message As String, ByVal Severity As Int32) Implements IPhysical.CanStackError
     Public Event Peek(ByVal Identifier As Int32, Message As Byte()) Implements IPhysical.Peek
 
@@ -575,7 +575,7 @@ Public Class Serial
     End Property
     Private lkBusIdleCall As New Object
 
-    Public ReadOnly Property GetCurrent_Time() As Int64
+    Public ReadOnly Property GetCurrent_Time() As Int64 Implements IPhysical.GetCurrent_Time
         Get
             'synchronised to locked serial object else not
             If Not objSingle Is Nothing Then

@@ -22,9 +22,9 @@ namespace ManagedLumaCANWrapper
         event PeekEventHandler Peek;
         /// <summary>
         /// BodLength gives the number of bytes of Msgbody to send, which may be fewer than the
-        /// array length.
+        /// array length; the default is a full 8-byte frame.
         /// </summary>
-        void ExecuteMsg(int Identifier, byte[] Msgbody, int BodLength);
+        void ExecuteMsg(int Identifier, byte[] Msgbody, int BodLength = 8);
         event NewMessageArrivalEventHandler NewMessageArrival;
     }
 }

@@ -2,7 +2,7 @@ using System;
 using System.Diagnostics;
 using System.Linq;
 using System.Windows.Forms;
-using LumaCan.LumaCANTranslate;
+using static PrinoNo.LumaCANTranslate;
 using PCconfigToolApp.Exceptions;
 using PCconfigToolApp.UI.Base;
 using TimeZone = PCconfigToolApp.Entities.TimeZone;
@@ -139,7 +139,7 @@ namespace PCconfigToolApp.UI.Configuring
                     Logger.LogMessage("Couldnt get the project name using this panel");
                 }
 
-                data = CommunicationMgr.SystemDatabaseManagementPropertyQuery(Convert.ToByte(CommunicationMgr.multicastAddress.NodeId), Convert.ToByte(ConfigurationMgr.currentPTM[0].NodeId), SystemDBManagementSubProps.GUID, PCconfigToolBaseForm.lumacan);
+                data = CommunicationMgr.SystemDatabaseManagementPropertyQuery(Convert.ToByte(CommunicationMgr.multicastAddress.NodeId), Convert.ToByte(ConfigurationMgr.currentPTM[0].NodeId), SystemDBManagementSubProps.DBGuid, PCconfigToolBaseForm.lumacan);
                 // new Guid(byte[]) throws ArgumentException unless the reply is exactly 16 bytes.
                 // That exception is not caught by the LumaCANMessageLostException handler.
                 this.ProjectId = new Guid(data);

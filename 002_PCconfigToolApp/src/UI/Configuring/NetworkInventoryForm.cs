@@ -329,8 +329,8 @@ namespace PCconfigToolApp.UI.Configuring
                     devAdd.Subnet = relayPanel.Subnet;
                     devAdd.NodeId = relayPanel.NodeId;
 
-                    byte[] propertyValue = CommunicationMgr.SystemDatabaseManagementPropertyQuery(Convert.ToByte(devAdd.Subnet), Convert.ToByte(devAdd.NodeId), LumaCANTranslate.SystemDBManagementSubProps.GUID, lumacan);
-                    LumaCANTranslate.SystemDBManagementSubProps[] subProp = new LumaCANTranslate.SystemDBManagementSubProps[] { LumaCANTranslate.SystemDBManagementSubProps.GUID };
+                    byte[] propertyValue = CommunicationMgr.SystemDatabaseManagementPropertyQuery(Convert.ToByte(devAdd.Subnet), Convert.ToByte(devAdd.NodeId), LumaCANTranslate.SystemDBManagementSubProps.DBGuid, lumacan);
+                    LumaCANTranslate.SystemDBManagementSubProps[] subProp = new LumaCANTranslate.SystemDBManagementSubProps[] { LumaCANTranslate.SystemDBManagementSubProps.DBGuid };
                     List<byte> guidConfig = new List<byte>();
 
                     foreach (LumaCANTranslate.SystemDBManagementSubProps item in subProp)
@@ -344,11 +344,11 @@ namespace PCconfigToolApp.UI.Configuring
                         Logger.LogMessage("No rely on GUID check, trying to assign on Relay ..." + devAdd.Subnet + "," + devAdd.NodeId);
 
                         wasChangeDone = true;
-                        CommunicationMgr.WriteSysDBMgmtProperty(new LumaCANTranslate.SystemDBManagementSubProps[] { LumaCANTranslate.SystemDBManagementSubProps.GUID }, guidToBeSet.ToByteArray());
+                        CommunicationMgr.WriteSysDBMgmtProperty(new LumaCANTranslate.SystemDBManagementSubProps[] { LumaCANTranslate.SystemDBManagementSubProps.DBGuid }, guidToBeSet.ToByteArray());
 
                         Logger.LogMessage("GUID assignment has been resolved on Relay ..." + devAdd.Subnet + "," + devAdd.NodeId);
-                        propertyValue = CommunicationMgr.SystemDatabaseManagementPropertyQuery(Convert.ToByte(devAdd.Subnet), Convert.ToByte(devAdd.NodeId), LumaCANTranslate.SystemDBManagementSubProps.GUID, lumacan);
-                        subProp = new LumaCANTranslate.SystemDBManagementSubProps[] { LumaCANTranslate.SystemDBManagementSubProps.GUID };
+                        propertyValue = CommunicationMgr.SystemDatabaseManagementPropertyQuery(Convert.ToByte(devAdd.Subnet), Convert.ToByte(devAdd.NodeId), LumaCANTranslate.SystemDBManagementSubProps.DBGuid, lumacan);
+                        subProp = new LumaCANTranslate.SystemDBManagementSubProps[] { LumaCANTranslate.SystemDBManagementSubProps.DBGuid };
 
                         foreach (LumaCANTranslate.SystemDBManagementSubProps item in subProp)
                         {
@@ -391,18 +391,18 @@ namespace PCconfigToolApp.UI.Configuring
                             // name are written instead.
                             if (guidToBeSet.Equals(Guid.Empty))
                             {
-                                CommunicationMgr.WriteSysDBMgmtProperty(new LumaCANTranslate.SystemDBManagementSubProps[] { LumaCANTranslate.SystemDBManagementSubProps.GUID }, PCconfigToolApp.Entities.Project.Current.Id.ToByteArray());
-                                CommunicationMgr.WriteSysDBMgmtProperty(new LumaCANTranslate.SystemDBManagementSubProps[] { LumaCANTranslate.SystemDBManagementSubProps.PROJECTNAME }, CommunicationMgr.GetNullTerminatedBigEndianUnicodeBytes(PCconfigToolApp.Entities.Project.Current.Name));
+                                CommunicationMgr.WriteSysDBMgmtProperty(new LumaCANTranslate.SystemDBManagementSubProps[] { LumaCANTranslate.SystemDBManagementSubProps.DBGuid }, PCconfigToolApp.Entities.Project.Current.Id.ToByteArray());
+                                CommunicationMgr.WriteSysDBMgmtProperty(new LumaCANTranslate.SystemDBManagementSubProps[] { LumaCANTranslate.SystemDBManagementSubProps.ProjectName }, CommunicationMgr.GetNullTerminatedBigEndianUnicodeBytes(PCconfigToolApp.Entities.Project.Current.Name));
                             }
                             else
                             {
-                                CommunicationMgr.WriteSysDBMgmtProperty(new LumaCANTranslate.SystemDBManagementSubProps[] { LumaCANTranslate.SystemDBManagementSubProps.GUID }, guidToBeSet.ToByteArray());
-                                CommunicationMgr.WriteSysDBMgmtProperty(new LumaCANTranslate.SystemDBManagementSubProps[] { LumaCANTranslate.SystemDBManagementSubProps.PROJECTNAME }, CommunicationMgr.GetNullTerminatedBigEndianUnicodeBytes(PCconfigToolApp.Entities.Project.Current.Name));
+                                CommunicationMgr.WriteSysDBMgmtProperty(new LumaCANTranslate.SystemDBManagementSubProps[] { LumaCANTranslate.SystemDBManagementSubProps.DBGuid }, guidToBeSet.ToByteArray());
+                                CommunicationMgr.WriteSysDBMgmtProperty(new LumaCANTranslate.SystemDBManagementSubProps[] { LumaCANTranslate.SystemDBManagementSubProps.ProjectName }, CommunicationMgr.GetNullTerminatedBigEndianUnicodeBytes(PCconfigToolApp.Entities.Project.Current.Name));
                             }
 
                             Logger.LogMessage("GUID assignment has been resolved on Relay ..." + devAdd.Subnet + "," + devAdd.NodeId);
-                            propertyValue = CommunicationMgr.SystemDatabaseManagementPropertyQuery(Convert.ToByte(devAdd.Subnet), Convert.ToByte(devAdd.NodeId), LumaCANTranslate.SystemDBManagementSubProps.GUID, lumacan);
-                            subProp = new LumaCANTranslate.SystemDBManagementSubProps[] { LumaCANTranslate.SystemDBManagementSubProps.GUID };
+                            propertyValue = CommunicationMgr.SystemDatabaseManagementPropertyQuery(Convert.ToByte(devAdd.Subnet), Convert.ToByte(devAdd.NodeId), LumaCANTranslate.SystemDBManagementSubProps.DBGuid, lumacan);
+                            subProp = new LumaCANTranslate.SystemDBManagementSubProps[] { LumaCANTranslate.SystemDBManagementSubProps.DBGuid };
 
                             foreach (LumaCANTranslate.SystemDBManagementSubProps item in subProp)
                             {
