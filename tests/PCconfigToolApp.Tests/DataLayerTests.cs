@@ -1,4 +1,3 @@
-#if PCCONFIGTOOLAPP // Draft: compiled once the test project references 002 (define the symbol or drop this line and #endif).
 using System;
 using System.Collections.Generic;
 using System.IO;
@@ -87,4 +86,3 @@ namespace PCconfigToolApp.Tests
         }
     }
 }
-#endif

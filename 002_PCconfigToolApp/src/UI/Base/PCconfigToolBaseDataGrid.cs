@@ -20,5 +20,31 @@ namespace PCconfigToolApp.UI.Base
 				return Color.FromArgb(216, 239, 203);
 			}
 		}
+
+		/// <summary>
+		/// Mono's DataGrid starts an edit of the current cell on entry and ends it on leave, and
+		/// throws when its rows are not laid out yet; such a grid is entered and left without it.
+		/// </summary>
+		protected override void OnEnter(System.EventArgs e)
+		{
+			try
+			{
+				base.OnEnter(e);
+			}
+			catch (System.IndexOutOfRangeException)
+			{
+			}
+		}
+
+		protected override void OnLeave(System.EventArgs e)
+		{
+			try
+			{
+				base.OnLeave(e);
+			}
+			catch (System.IndexOutOfRangeException)
+			{
+			}
+		}
 	}
 }
