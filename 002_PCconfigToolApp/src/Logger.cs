@@ -29,7 +29,9 @@ namespace PCconfigToolApp
 			currentVersion = Assembly.GetExecutingAssembly().GetName().Version;
 			// Captured once, so every entry from this process carries the same id and version.
 			currentProcessId = Process.GetCurrentProcess().Id;
-			string logFileDirectory = @"C:\VisualProgrammer Logs";
+			// Mono maps no drive letter: there the logs go to the user's local application data.
+			string logFileDirectory = Path.DirectorySeparatorChar == '\\' ? @"C:\VisualProgrammer Logs" :
+				Path.Combine(Environment.GetFolderPath(Environment.SpecialFolder.LocalApplicationData), "VisualProgrammer Logs");
 			if (!Directory.Exists(logFileDirectory))
 				Directory.CreateDirectory(logFileDirectory);
 			LogFileBasePath = logFileDirectory;
@@ -137,7 +139,7 @@ namespace PCconfigToolApp
 				{
 					// Keeps only the file name, then drops "-Log.txt", so "5-2012-Log.txt" yields
 					// "5-2012".
-					string monthYearString = filePath.Substring(filePath.LastIndexOf("\\") + 1);
+					string monthYearString = Path.GetFileName(filePath);
 					monthYearString = monthYearString.Substring(0, monthYearString.LastIndexOf("-"));
 
 					// Parsing "5-2012" relies on the current culture reading month then year.

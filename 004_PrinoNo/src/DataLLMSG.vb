@@ -1,8 +1,7 @@
 ''' <summary>
 ''' One data link message: a 29-bit identifier laid out as LumaCANTranslate's bit-field enums give
-''' it (message type bits 23-26, sub-command bits 19-22, linking bits 0-4 holding the sequence
-''' number in bits 0-3 and the start bit in bit 4) and its payload, which starts with the source
-''' subnet and node followed by the destination subnet and node.
+''' it (message type bits 23-26, sub-command bits 19-22, routing bits 13-15, node bits 5-12, linking
+''' bits 0-4 holding the sequence number in bits 0-3 and the start bit in bit 4) and its payload.
 ''' </summary>
 Friend Class DataLLMSG
     ''' <summary>
@@ -71,19 +70,25 @@ Friend Class DataLLMSG
         Return Me
     End Function
 
+    ''' <summary>
+    ''' The node field: the sender of a broadcast, the target of a unicast. Subnets are not carried
+    ''' (the local subnet 0).
+    ''' </summary>
     Public ReadOnly Property Source As LumaCanAddress
         Get
-            Return New LumaCanAddress(Payload(1), Payload(0))
+            Return New LumaCanAddress((ID >> 5) And &HFF, 0)
         End Get
     End Property
 
+    ''' <summary>
+    ''' The node field of a unicast (routing 0-2), else node 255; setting it makes a unicast.
+    ''' </summary>
     Public Property Destination As LumaCanAddress
         Get
-            Return New LumaCanAddress(Payload(3), Payload(2))
+            Return New LumaCanAddress(If(((ID >> 13) And 7) <= 2, (ID >> 5) And &HFF, 255), 0)
         End Get
         Set(ByVal value As LumaCanAddress)
-            Payload(2) = CByte(value.Subnet)
-            Payload(3) = CByte(value.NodeId)
+            ID = (ID And Not &HFFE0) Or ((value.NodeId And &HFF) << 5)
         End Set
     End Property
 End Class

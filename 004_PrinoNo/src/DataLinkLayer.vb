@@ -482,8 +482,7 @@ Exitsub:
                 WaitingOutstandingMSG.Remove(ob)
                 Dim id As String = ""
                 For Each Frm As DataLLMSG In ob.outgoingMessageFrames
-                    Dim pay() As Byte = Frm.Payload
-                    id = pay(0) & ":" & pay(1)
+                    id = Frm.Source.Subnet & ":" & Frm.Source.NodeId
                     Exit For
                 Next
                 ob.IsSuccessful = False
@@ -577,8 +576,7 @@ Exitsub:
                         Dim id As String = ""
                         Dim commandName As String = ""
                         For Each Frm As DataLLMSG In ob.outgoingMessageFrames
-                            Dim pay() As Byte = Frm.Payload
-                            id = pay(0) & ":" & pay(1)
+                            id = Frm.Source.Subnet & ":" & Frm.Source.NodeId
                             commandName = Frm.G_Command.ToString
                             Exit For
                         Next

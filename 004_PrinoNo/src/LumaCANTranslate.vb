@@ -898,15 +898,16 @@ Public Class LumaCANTranslate
         Is24HourCLockUsed = 5
         SelectedCity
         TimezoneDescription
-        BuildingName
         EnableSIAMessaging
         HandleTimeZone
-        ProjectName
-        ProjectID
-        SYS_DB_MGMT_UUID
         SrcMAC
         StaticPressureObjectAdapterID
         TimeMaster
+        ' The project's id and name under the other names the callers give them.
+        ProjectID = DBGuid
+        SYS_DB_MGMT_UUID = DBGuid
+        ProjectName = SystemName
+        BuildingName = SystemName
     End Enum
 
     ''' <summary>

@@ -147,6 +147,7 @@ Public Class NetworkInteraction ' SINGLETON
 
       'Stack Events
       AddHandler netLayer.LumicanWarning, AddressOf SendLumicanWarning
+      AddHandler netLayer.Peek, AddressOf SendPeek
 
       ' Stack Unsolicited Message Events
       AddHandler ManagedLumaCANWrapper.LumaCANStackEngine.GetObj().LumaCAN_API_CB_ReceiveNodeIdQueryEvent, _

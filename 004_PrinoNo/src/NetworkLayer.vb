@@ -56,6 +56,7 @@ Friend Class NetworkLayer
             LC3if = ManagedLumaCANWrapper.LumaCANStackEngine.GetObj()
             AddHandler LC3if.StackError, AddressOf MSGTypeErrorTrigger
             LC3if.SetInterface(PhysicalLayer.Kvaser.GetObject())
+            AddHandler PhysicalLayer.Kvaser.GetObject().Peek, AddressOf SendPeek
             dequeueTimer = New Threading.Timer(AddressOf DequeueMessages, Nothing, Timeout.Infinite, Timeout.Infinite)
             AddHandler objSubnets.SubnetCollectionStackError, AddressOf MSGTypeErrorTrigger
 

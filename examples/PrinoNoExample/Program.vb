@@ -20,5 +20,8 @@ Module Program
         net.ChannelFade(LumaCANTranslate.FadePriority.Lowest, 0, New List(Of LumaCANTranslate.ChannelLevel) From {New LumaCANTranslate.ChannelLevel With {.Channel = 1, .Level = 255}})
         net.ChannelStatusQuery(New List(Of Short) From {1})
         Threading.Thread.Sleep(1000)
+        ' At the end of Main, Mono aborts the stack's background threads, which report each abort as a
+        ' stack error; Exit stops them without that.
+        Environment.Exit(0)
     End Sub
 End Module

@@ -55,7 +55,9 @@ typedef struct {
     Callback PropertyWriteAck;
     void *PropertyQuery;
     Callback PropertyPublish;
-    void *SubnetQuery, *SubnetPublish, *NodeIdQuery, *NodeLocate;
+    void *SubnetQuery, *SubnetPublish;
+    Callback NodeIdQuery;
+    void *NodeLocate;
     Callback NodeIdResponse;
     void *InputDeviceQuery, *InputDevicePublish, *TimeQuery;
     Callback TimeResponse;
@@ -335,7 +337,10 @@ int32_t ObvavanCAN_Layer4_RXProcess(void)
     pthread_mutex_unlock(&lock);
 
     uint8_t *d = m.data;
-    if (cmd == CMD_NODEID && m.length >= 7) {
+    if (cmd == CMD_NODEID_QUERY) {
+        Request r = { 0 };
+        cb.NodeIdQuery(&c, &r);
+    } else if (cmd == CMD_NODEID && m.length >= 7) {
         NodeIdResponse r = { d[0], d[1], d[2], d[3], d[4], d[5], d[6] };
         cb.NodeIdResponse(&c, &r);
     } else if (cmd == CMD_STATUS_REPLY) {

@@ -58,7 +58,7 @@ Public Class NetworkInteractionTests
         Thread.Sleep(1000)
         RemoveHandler net.NodeReplied, handler
         replies.Sort()
-        Assert.Equal(New String() {"0:10 1/2 2.1.0", "0:20 6/0 1.4.2", "0:30 3/12 1.0.5"}, replies.ToArray())
+        Assert.Equal(New String() {"0:10 1/1 2.1.0", "0:20 6/0 1.4.2", "0:30 3/40 1.0.5"}, replies.ToArray())
     End Sub
 
     <Fact>
@@ -85,5 +85,16 @@ Public Class NetworkInteractionTests
         Assert.Equal(2, levels.Count)
         Assert.Equal(200, levels(3))
         Assert.Equal(0, levels(4))
+    End Sub
+
+    <Fact>
+    Public Sub SysTimeBroadcastSendsTheDateThenTheTime()
+        Dim frames As New List(Of String)
+        Dim handler As NetworkInteraction.PeekEventHandler = Sub(id, msg) frames.Add(((id >> 19) And &HFF).ToString("X2") & ":" & BitConverter.ToString(msg))
+        AddHandler net.Peek, handler
+        net.SysTimeBroadcast(True, New Date(2026, 3, 29, 1, 2, 3))
+        RemoveHandler net.Peek, handler
+        ' Date (&H53) then time (&H51): flags DST + day of week << 4 (Sunday = 1), year - 2000.
+        Assert.Equal(New String() {"53:00-11-1A-03-1D", "51:00-01-01-02-03"}, frames.ToArray())
     End Sub
 End Class

@@ -253,6 +253,26 @@ namespace PCconfigToolApp.UI.Base
             }
         }
 
+        protected override void OnLoad(EventArgs e)
+        {
+            base.OnLoad(e);
+            ShowButtonTexts(this);
+        }
+
+        /// <summary>
+        /// Mono draws no text on a button under 22 px high unless its text and image are laid out
+        /// side by side.
+        /// </summary>
+        static void ShowButtonTexts(Control parent)
+        {
+            foreach (Control c in parent.Controls)
+            {
+                if (c is Button && ((Button)c).Image == null)
+                    ((Button)c).TextImageRelation = TextImageRelation.ImageBeforeText;
+                ShowButtonTexts(c);
+            }
+        }
+
         private void HandheldBaseForm_Closed(object sender, EventArgs e)
         {
             if (KeypadMgr.IsHomeKeyProcessing == false)
