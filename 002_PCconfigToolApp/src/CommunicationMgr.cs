@@ -50,6 +50,7 @@ namespace PCconfigToolApp
         private const int CmdPropertyWriteReply = 0x76;
         private const int CmdPropertyQuery = 0x77;
         private const int CmdPropertyReply = 0x78;
+        private const int CmdNodeLocate = 0x7B;
         private const int PriorityRealTime = 1;
         private const int PriorityNecessary = 2;
         private const int RoutingExplicitBroadcast = 6;
@@ -617,6 +618,20 @@ namespace PCconfigToolApp
                 lock (transactionLock)
                 {
                     Send(PriorityRealTime, (int)command, nodeId, Join(BigEndian(channel), level));
+                }
+            }
+        }
+
+        /// <summary>
+        /// Turns the locate mode of the device (a port of the node) on or off; no reply is expected.
+        /// </summary>
+        public static void NodeLocate(LumaCanAddress destinationAddress, int deviceNumber, bool enable, LumaCanNetwork lumacan)
+        {
+            if (Network(lumacan) != null)
+            {
+                lock (transactionLock)
+                {
+                    Send(PriorityNecessary, CmdNodeLocate, destinationAddress.NodeId, Join(0, enable, BigEndian(deviceNumber)));
                 }
             }
         }

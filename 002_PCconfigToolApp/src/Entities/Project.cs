@@ -137,7 +137,7 @@ namespace PCconfigToolApp.Entities
             List<Project> projects = new List<Project>();
             string prefix = folder.EndsWith("\\") || folder.EndsWith("/") ? folder : folder + "\\";
             // The folder is listed without its closing separator, which Mono's MONO_IOMAP can't list.
-            foreach (string file in Directory.GetFiles(folder.TrimEnd('\\', '/'), "*.sdf"))
+            foreach (string file in Directory.GetFiles(folder.TrimEnd('\\'), "*.sdf"))
             {
                 string fileName = Path.GetFileNameWithoutExtension(file);
                 Guid id;
@@ -441,6 +441,9 @@ namespace PCconfigToolApp.Entities
                 {
                     CommunicationMgr.CreateAgenda(agenda.Id.Value);
                 }
+                // Export sends the dates of EffectiveStartDate and EffectiveEndDate, which the list leaves empty.
+                schedule.EffectiveStartDate = new HDUDateStruct() { Month = schedule.EffectiveStartMonth, Day = schedule.EffectiveStartDay, Year = schedule.EffectiveStartYear };
+                schedule.EffectiveEndDate = new HDUDateStruct() { Month = schedule.EffectiveStopMonth, Day = schedule.EffectiveStopDay, Year = schedule.EffectiveStopYear };
                 schedule.Export();
                 foreach (Calendar calendar in schedule.Calendars)
                 {

@@ -283,7 +283,7 @@ namespace PCconfigToolApp.Entities
                     /// BACnet
                     /// 
                     //BACnet: Config MPU 100, sub-prop 110.7: BACnetMode
-                    Byte[] bacnetMode = CommunicationMgr.QueryConfigDatabaseProperty(subnet, nodeId, new Byte[] { 100 },
+                    Byte[] bacnetMode = CommunicationMgr.QueryConfigDatabaseProperty(subnet, nodeId, new Byte[] { 0, 100 },
                             new SystemConfigDBSubProps[] { SystemConfigDBSubProps.BACnetDevice, SystemConfigDBSubProps.BACnetMode }, lumacan);
                     if (bacnetMode != null
                         && bacnetMode.Length > 0)
@@ -298,7 +298,7 @@ namespace PCconfigToolApp.Entities
                     }
 
                     //BACnet: Config MPU 100, sub-prop 111.1
-                    Byte[] bacnetBMSPort = CommunicationMgr.QueryConfigDatabaseProperty(subnet, nodeId, new Byte[] { 100 },
+                    Byte[] bacnetBMSPort = CommunicationMgr.QueryConfigDatabaseProperty(subnet, nodeId, new Byte[] { 0, 100 },
                             new SystemConfigDBSubProps[] { SystemConfigDBSubProps.BACnetServerDevicePortNumbers, SystemConfigDBSubProps.BACnetBMSPort }, lumacan);
                     if (bacnetBMSPort != null
                         && bacnetBMSPort.Length > 0)
@@ -312,7 +312,7 @@ namespace PCconfigToolApp.Entities
                         Logger.LogMessage("BACnetBMSPort for Panel Id " + nodeId.ToString() + " not retrieved from MPU. ");
                     }
                     //BACnet: Config MPU 100, sub-prop 111.2
-                    Byte[] bacnetPrivateTransferPort = CommunicationMgr.QueryConfigDatabaseProperty(subnet, nodeId, new Byte[] { 100 },
+                    Byte[] bacnetPrivateTransferPort = CommunicationMgr.QueryConfigDatabaseProperty(subnet, nodeId, new Byte[] { 0, 100 },
                             new SystemConfigDBSubProps[] { SystemConfigDBSubProps.BACnetServerDevicePortNumbers, SystemConfigDBSubProps.BACnetPrivateTransferPort }, lumacan);
                     if (bacnetPrivateTransferPort != null
                         && bacnetPrivateTransferPort.Length > 0)
@@ -325,7 +325,7 @@ namespace PCconfigToolApp.Entities
                     }
 
                     //BACnet: Config MPU 100, sub-prop 112.1
-                    Byte[] bacnetDeviceId = CommunicationMgr.QueryConfigDatabaseProperty(subnet, nodeId, new Byte[] { 100 },
+                    Byte[] bacnetDeviceId = CommunicationMgr.QueryConfigDatabaseProperty(subnet, nodeId, new Byte[] { 0, 100 },
                             new SystemConfigDBSubProps[] { SystemConfigDBSubProps.BACnetServerIdentification, SystemConfigDBSubProps.BACnetDeviceID }, lumacan);
                     if (bacnetDeviceId != null
                         && bacnetDeviceId.Length > 0)
@@ -337,7 +337,7 @@ namespace PCconfigToolApp.Entities
                         Logger.LogMessage("BACnetDeviceId for Panel Id " + nodeId.ToString() + " not retrieved from MPU. ");
                     }
                     //BACnet: Config MPU 100, sub-prop 112.2
-                    Byte[] bacnetDeviceName = CommunicationMgr.QueryConfigDatabaseProperty(subnet, nodeId, new Byte[] { 100 },
+                    Byte[] bacnetDeviceName = CommunicationMgr.QueryConfigDatabaseProperty(subnet, nodeId, new Byte[] { 0, 100 },
                             new SystemConfigDBSubProps[] { SystemConfigDBSubProps.BACnetServerIdentification, SystemConfigDBSubProps.BACnetDeviceName }, lumacan);
                     if (bacnetDeviceName != null
                         && bacnetDeviceName.Length > 0)
@@ -349,7 +349,7 @@ namespace PCconfigToolApp.Entities
                         Logger.LogMessage("BACnetDeviceName for Panel Id " + nodeId.ToString() + " not retrieved from MPU. ");
                     }
                     //BACnet: Config MPU 100, sub-prop 112.3
-                    Byte[] bacnetDeviceDescription = CommunicationMgr.QueryConfigDatabaseProperty(subnet, nodeId, new Byte[] { 100 },
+                    Byte[] bacnetDeviceDescription = CommunicationMgr.QueryConfigDatabaseProperty(subnet, nodeId, new Byte[] { 0, 100 },
                             new SystemConfigDBSubProps[] { SystemConfigDBSubProps.BACnetServerIdentification, SystemConfigDBSubProps.BACnetDeviceDescription }, lumacan);
                     if (bacnetDeviceDescription != null
                         && bacnetDeviceDescription.Length > 0)
@@ -361,7 +361,7 @@ namespace PCconfigToolApp.Entities
                         Logger.LogMessage("BACnetDeviceDescription for Panel Id " + nodeId.ToString() + " not retrieved from MPU. ");
                     }
                     //BACnet: Config MPU 100, sub-prop 112.4
-                    Byte[] bacnetDeviceLocation = CommunicationMgr.QueryConfigDatabaseProperty(subnet, nodeId, new Byte[] { 100 },
+                    Byte[] bacnetDeviceLocation = CommunicationMgr.QueryConfigDatabaseProperty(subnet, nodeId, new Byte[] { 0, 100 },
                             new SystemConfigDBSubProps[] { SystemConfigDBSubProps.BACnetServerIdentification, SystemConfigDBSubProps.BACnetDeviceLocation }, lumacan);
                     if (bacnetDeviceLocation != null
                         && bacnetDeviceLocation.Length > 0)

@@ -556,7 +556,16 @@ namespace PCconfigToolApp.UI
                     // Acks are off only around the time-master write; the Closing handler also
                     // turns them back on in case that write throws and the dialog is then closed.
                     PrinoNo.NetworkInteraction.turnOffNetworkAcks = true;
-                    Entities.Project.Current.PermanentTimeMaster.SetAsPermanentTimeMaster();
+                    try
+                    {
+                        Entities.Project.Current.PermanentTimeMaster.SetAsPermanentTimeMaster();
+                    }
+                    catch (Exceptions.LumaCANMessageLostException)
+                    {
+                        MessageBox.Show(ConfigurationMgr.GetLumaCanErrorMessage(), string.Empty, System.Windows.Forms.MessageBoxButtons.OK, System.Windows.Forms.MessageBoxIcon.Error, System.Windows.Forms.MessageBoxDefaultButton.Button1);
+                        cancelExport();
+                        return;
+                    }
                     PrinoNo.NetworkInteraction.turnOffNetworkAcks = false;
                     if (ExportProjectForm.SystemCheckProgressChanged != null)
                         ExportProjectForm.SystemCheckProgressChanged(25);
@@ -727,7 +736,7 @@ namespace PCconfigToolApp.UI
                 CommunicationMgr.WriteDeviceConfigValue(blinkOverrideIndex, new byte[] { Project.Current.BlinkOvrdDefault });
 
                 // Write the emergency default value
-                byte[] emergencyIndex = new byte[3];
+                byte[] emergencyIndex = new byte[4];
                 emergencyIndex[2] = 2;
                 CommunicationMgr.WriteDeviceConfigValue(emergencyIndex, new byte[] { Project.Current.EmergencyDefault });
 

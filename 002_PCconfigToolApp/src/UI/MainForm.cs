@@ -157,6 +157,8 @@ public partial class MainForm : Base.PCconfigToolBaseForm
             {
             KeypadMgr.OpenForms["ProjectListForm"].Show();
             KeypadMgr.OpenForms["ProjectListForm"].Focus();
+            // Mono's Focus doesn't activate an MDI child as Windows does.
+            KeypadMgr.OpenForms["ProjectListForm"].Activate();
             return;
             }
         ProjectListForm frm = new ProjectListForm();

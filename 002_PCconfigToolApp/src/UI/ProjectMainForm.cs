@@ -63,10 +63,17 @@ namespace PCconfigToolApp.UI
                 Guid UUIDVal = System.Guid.Empty;
                 if (Project.Current != null && Project.Current.PermanentTimeMaster != null)
                 {
-                    val = CommunicationMgr.SystemDatabaseManagementPropertyQuery(Convert.ToByte(CommunicationMgr.multicastAddress.NodeId), Convert.ToByte(Project.Current.PermanentTimeMaster.NodeId), PrinoNo.LumaCANTranslate.SystemDBManagementSubProps.SYS_DB_MGMT_UUID, lumacan);
-                    // The Guid constructor needs exactly 16 bytes, so the query reply must be that
-                    // long.
-                    UUIDVal = new System.Guid(val);
+                    try
+                    {
+                        val = CommunicationMgr.SystemDatabaseManagementPropertyQuery(Convert.ToByte(CommunicationMgr.multicastAddress.NodeId), Convert.ToByte(Project.Current.PermanentTimeMaster.NodeId), PrinoNo.LumaCANTranslate.SystemDBManagementSubProps.SYS_DB_MGMT_UUID, lumacan);
+                        // The Guid constructor needs exactly 16 bytes, so the query reply must be that
+                        // long.
+                        UUIDVal = new System.Guid(val);
+                    }
+                    catch (LumaCANMessageLostException)
+                    {
+                        MessageBox.Show(ConfigurationMgr.GetLumaCanErrorMessage(), string.Empty, MessageBoxButtons.OK, MessageBoxIcon.Error, MessageBoxDefaultButton.Button1);
+                    }
                 }
                 // An all-zero UUID from the time master, or no time master to ask, enables Export
                 // and disables Timing.

@@ -9,6 +9,19 @@ namespace PCconfigToolApp.UI.Base
 	/// </summary>
 	public class PCconfigToolBaseDataGrid : DataGrid
 	{
+		public PCconfigToolBaseDataGrid()
+		{
+			// Mono's DataGrid leaves the edit box of a table style it no longer shows on view.
+			TableStyles.CollectionChanged += delegate
+			{
+				foreach (Control control in Controls)
+				{
+					if (control is DataGridTextBox)
+						control.Visible = false;
+				}
+			};
+		}
+
 		/// <summary>
 		/// The green background of the grids on the Add device forms, matching the form's
 		/// ShadeAddDeviceBackcolor.
@@ -44,6 +57,39 @@ namespace PCconfigToolApp.UI.Base
 			}
 			catch (System.IndexOutOfRangeException)
 			{
+			}
+		}
+
+		/// <summary>
+		/// Mono's DataGrid moves to the new position of a BindingSource before it lays out the new
+		/// rows, and throws; the grid is bound afresh first when its rows are behind the list.
+		/// </summary>
+		protected override void OnDataSourceChanged(System.EventArgs e)
+		{
+			base.OnDataSourceChanged(e);
+			BindingSource source = DataSource as BindingSource;
+			if (source != null)
+			{
+				source.PositionChanged -= DataSource_PositionChanged;
+				source.PositionChanged += DataSource_PositionChanged;
+			}
+		}
+
+		void DataSource_PositionChanged(object sender, System.EventArgs e)
+		{
+			BindingSource source = (BindingSource)sender;
+			try
+			{
+				if (source.Count > 0)
+					GetCellBounds(source.Position, 0);
+			}
+			catch (System.ArgumentOutOfRangeException)
+			{
+			}
+			catch (System.IndexOutOfRangeException)
+			{
+				SetDataBinding(null, DataMember);
+				SetDataBinding(source, DataMember);
 			}
 		}
 	}

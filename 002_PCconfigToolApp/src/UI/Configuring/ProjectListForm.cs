@@ -916,6 +916,11 @@ namespace PCconfigToolApp.UI.Configuring
             }
             user.Default.ProjectFilePath = tbDBFilePath.Text;
             user.Default.Save();
+            // The import reads the time zones of the system database in that folder, as creation does.
+            DBMgr.DatabaseConnectionPath = tbDBFilePath.Text;
+            if (!File.Exists(this.tbDBFilePath.Text + "System.sdf"))
+                DBMgr.CreateSystemDatabase();
+            DBMgr.InitializeSystemDB();
             // A fresh empty project becomes current so the import form does not start from a
             // previously loaded one.
             PCconfigToolApp.Entities.Project.currentProject = new PCconfigToolApp.Entities.Project();

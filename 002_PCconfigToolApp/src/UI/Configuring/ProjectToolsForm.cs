@@ -205,13 +205,20 @@ namespace PCconfigToolApp.UI.Configuring
             {
                 if (Project.Current.PermanentTimeMaster != null)
                 {
-                    srcMac = CommunicationMgr.SystemDatabaseManagementPropertyQuery( 
-                        Convert.ToByte(CommunicationMgr.multicastAddress.NodeId), 
-                        Convert.ToByte(Project.Current.PermanentTimeMaster.NodeId), 
-                        PrinoNo.LumaCANTranslate.SystemDBManagementSubProps.SrcMAC,
-                        lumacan);
+                    try
+                    {
+                        srcMac = CommunicationMgr.SystemDatabaseManagementPropertyQuery( 
+                            Convert.ToByte(CommunicationMgr.multicastAddress.NodeId), 
+                            Convert.ToByte(Project.Current.PermanentTimeMaster.NodeId), 
+                            PrinoNo.LumaCANTranslate.SystemDBManagementSubProps.SrcMAC,
+                            lumacan);
 
-                    PTMmac = new Guid(srcMac);
+                        PTMmac = new Guid(srcMac);
+                    }
+                    catch (Exceptions.LumaCANMessageLostException)
+                    {
+                        MessageBox.Show(ConfigurationMgr.GetLumaCanErrorMessage(), string.Empty, MessageBoxButtons.OK, MessageBoxIcon.Error, MessageBoxDefaultButton.Button1);
+                    }
                 }
             }
 

@@ -1,0 +1,191 @@
+using System;
+using System.Collections.Generic;
+using System.ComponentModel;
+using System.Diagnostics;
+using System.IO;
+using System.Linq;
+using System.Reflection;
+using System.Threading;
+using System.Windows.Forms;
+using PacketSniffer;
+using PCconfigToolApp.DataAccess;
+using PCconfigToolApp.Entities;
+using PCconfigToolApp.UI;
+using PCconfigToolApp.UI.Base;
+using PCconfigToolApp.UI.Configuring;
+using Xunit;
+
+// The tests share the program's statics (database, network, project), so they run one at a time.
+[assembly: CollectionBehavior(DisableTestParallelization = true)]
+
+namespace PCconfigToolApp.Tests
+{
+    /// <summary>
+    /// The device stand-in playing stubs/LumaCANDevice/devices.txt (relay panel 0:10, AI board 0:20,
+    /// digital switch 0:30) on a bus of its own, and the program's network on it.
+    /// </summary>
+    public class DeviceBus : IDisposable
+    {
+        public readonly List<string> Frames = new List<string>();
+        private readonly Process device;
+
+        public DeviceBus()
+        {
+            Environment.SetEnvironmentVariable("CANLIB_PORT", "47871");
+            string dir = AppDomain.CurrentDomain.BaseDirectory;
+            ProcessStartInfo info = new ProcessStartInfo("mono", "\"" + Path.Combine(dir, "LumaCANDevice.exe") + "\" \"" + Path.Combine(dir, "devices.txt") + "\"");
+            info.UseShellExecute = false;
+            info.RedirectStandardOutput = true;
+            info.EnvironmentVariables["CANLIB_PORT"] = "47871";
+            device = Process.Start(info);
+            device.OutputDataReceived += (sender, e) => { lock (Frames) Frames.Add(e.Data); };
+            device.BeginOutputReadLine();
+            Stopwatch watch = Stopwatch.StartNew();
+            while (!Frames.Contains("on the bus") && watch.Elapsed.TotalSeconds < 20)
+                Thread.Sleep(20);
+
+            PCconfigToolBaseForm.CommChecked = true;
+            PCconfigToolBaseForm.CommReady = true;
+            PCconfigToolBaseForm.lumacan = new LumaCanNetwork(new Container(), "LumaCan");
+            LumaCanPacket.isLC3 = true;
+            PCconfigToolBaseForm.lumacan.usingnetwork = false;
+            PCconfigToolBaseForm.lumacan.usingkvasser = true;
+            PCconfigToolBaseForm.lumacan.InitializeNetwork();
+        }
+
+        /// <summary>
+        /// Runs the action, then the form loop until done, closing every message box on the way;
+        /// fails after the given seconds.
+        /// </summary>
+        public static void Run(Action action, Func<bool> done, int seconds)
+        {
+            System.Windows.Forms.Timer answer = new System.Windows.Forms.Timer() { Interval = 200 };
+            answer.Tick += delegate
+            {
+                foreach (Form box in Application.OpenForms.Cast<Form>().Where(f => f.GetType().Name == "MessageBoxForm").ToList())
+                    box.Close();
+            };
+            answer.Start();
+            Stopwatch watch = Stopwatch.StartNew();
+            action();
+            while (!done() && watch.Elapsed.TotalSeconds < seconds)
+            {
+                Application.DoEvents();
+                Thread.Sleep(20);
+            }
+            answer.Stop();
+            Assert.True(done(), "not done in " + seconds + " s");
+        }
+
+        public void Dispose()
+        {
+            device.Kill();
+        }
+    }
+
+    public class DeviceJobsTests : IClassFixture<DeviceBus>
+    {
+        private readonly DeviceBus bus;
+        private readonly string folder;
+
+        public DeviceJobsTests(DeviceBus bus)
+        {
+            this.bus = bus;
+            folder = NewFolder();
+            DBMgr.closeConnection();
+            DBMgr.DatabaseConnectionPath = folder;
+            DBMgr.CreateSystemDatabase();
+            DBMgr.InitializeSystemDB();
+            DBMgr.ConnectionString = "Data Source=" + folder;
+            Project.LoadProject(Project.Create("Lobby", 3));
+            CommunicationMgr.DetectedGuid = Project.Current.Id;
+            ConfigurationMgr.currentPTM = null;
+            ConfigurationMgr.setActiveMpuList(null);
+        }
+
+        private static string NewFolder()
+        {
+            string folder = Path.Combine(Path.GetTempPath(), Guid.NewGuid().ToString()) + "/";
+            Directory.CreateDirectory(folder);
+            user.Default.ProjectFilePath = folder;
+            return folder;
+        }
+
+        private static Action Click(Form form, string handler)
+        {
+            return () => form.GetType().GetMethod(handler, BindingFlags.Instance | BindingFlags.NonPublic).Invoke(form, new object[] { null, EventArgs.Empty });
+        }
+
+        private static void NetworkInventory()
+        {
+            using (NetworkInventoryForm form = new NetworkInventoryForm())
+            {
+                DeviceBus.Run(form.Show, () => !ConfigurationMgr.isNetworkInventoryProcessing, 60);
+            }
+        }
+
+        [Fact]
+        public void NetworkInventoryStoresTheDevicesOnTheBus()
+        {
+            NetworkInventory();
+
+            RelayPanel panel = RelayPanel.GetAllRelayPanels().Single();
+            Assert.Equal("0:10 8", panel.Subnet + ":" + panel.NodeId + " " + panel.Size);
+            Assert.Equal(8, panel.Relays.Count);
+            AIBoard board = AIBoard.GetAllAIBoards().Single();
+            Assert.Equal("0:20", board.Subnet + ":" + board.NodeId);
+            DigitalSwitch digitalSwitch = DigitalSwitch.GetAllDigitalSwitches().Single();
+            Assert.Equal("0:30 4", digitalSwitch.Subnet + ":" + digitalSwitch.NodeId + " " + digitalSwitch.Size);
+        }
+
+        [Fact]
+        public void ExportThenImportIntoAnotherProjectGivesTheSameAreasGroupsAndSchedules()
+        {
+            NetworkInventory();
+            Area.Create("Hall", false);
+            Group group = Group.Create();
+            group.Description = "Stairs";
+            group.Save();
+            Schedule schedule = Schedule.Create();
+            schedule.Description = "Weekdays";
+            schedule.EffectiveStartMonth = 3;
+            schedule.EffectiveStopDay = 31;
+            schedule.Save();
+            Func<string> contents = () => string.Join("; ",
+                Area.GetAllAreas().Select(a => a.Id + " " + a.Description)
+                .Concat(Group.GetAllGroups().Select(g => g.Id + " " + g.Description))
+                .Concat(Schedule.GetAllSchedules().Select(s => s.Id + " " + s.Description + " " + s.EffectiveStartMonth + "/" + s.EffectiveStopDay)));
+            string exported = contents();
+
+            using (ExportProjectForm export = new ExportProjectForm() { projectToExport = Project.Current })
+            {
+                export.Show();
+                DeviceBus.Run(Click(export, "BtnDone_Click"), () => !ConfigurationMgr.isExportProcessing, 120);
+            }
+            NewFolder();
+            using (ImportProjectForm import = new ImportProjectForm())
+            {
+                import.Show();
+                Assert.Equal(Project.Current.Id, import.ProjectId);
+                DeviceBus.Run(Click(import, "BtnImport_Click"), () => !ConfigurationMgr.isImportProcessing, 120);
+            }
+
+            Assert.EndsWith(Project.Current.Id + "-Lobby.sdf", DBMgr.ConnectionString);
+            Assert.Equal("1 Hall; 0 Stairs; 1 Weekdays 3/31", exported);
+            Assert.Equal(exported, contents());
+        }
+
+        [Fact]
+        public void RelayTestTurnsTheRelayOnOnTheBus()
+        {
+            Relay relay = Relay.Create(RelayPanel.Create(0, 10, 8, 2, 1, 0, PCconfigToolBaseForm.lumacan).Id, 0, 10, 3, 1, 0, 2, 1);
+            string on = string.Format("cmd 01 node 10 routing 0: {0:X2}-{1:X2}-FF", relay.Channel >> 8, relay.Channel & 0xFF);
+
+            using (RelayTestForm form = new RelayTestForm() { Relay = relay })
+            {
+                form.Show();
+                DeviceBus.Run(Click(form, "BtnTurnOn_Click"), () => { lock (bus.Frames) return bus.Frames.Any(frame => frame != null && frame.EndsWith(on)); }, 5);
+            }
+        }
+    }
+}
