@@ -77,9 +77,12 @@ namespace PCconfigToolApp.Tests
             Assert.True(done(), "not done in " + seconds + " s");
         }
 
+        // The other tests work without a network.
         public void Dispose()
         {
             device.Kill();
+            PCconfigToolBaseForm.lumacan = null;
+            PCconfigToolBaseForm.CommReady = false;
         }
     }
 
@@ -175,6 +178,13 @@ namespace PCconfigToolApp.Tests
             Assert.Equal(exported, contents());
         }
 
+        // A line the stand-in printed.
+        private bool Heard(string line)
+        {
+            lock (bus.Frames)
+                return bus.Frames.Any(frame => frame != null && frame.EndsWith(line));
+        }
+
         [Fact]
         public void RelayTestTurnsTheRelayOnOnTheBus()
         {
@@ -184,7 +194,17 @@ namespace PCconfigToolApp.Tests
             using (RelayTestForm form = new RelayTestForm() { Relay = relay })
             {
                 form.Show();
-                DeviceBus.Run(Click(form, "BtnTurnOn_Click"), () => { lock (bus.Frames) return bus.Frames.Any(frame => frame != null && frame.EndsWith(on)); }, 5);
+                DeviceBus.Run(Click(form, "BtnTurnOn_Click"), () => Heard(on), 5);
+            }
+        }
+
+        [Fact]
+        public void LocateDeviceTurnsLocateOnUntilOK()
+        {
+            using (LocateDeviceForm form = new LocateDeviceForm() { DeviceNodeId = 30 })
+            {
+                DeviceBus.Run(form.Show, () => Heard("30: locate on"), 5);
+                DeviceBus.Run(Click(form, "BtnOK_Click"), () => Heard("30: locate off"), 5);
             }
         }
     }
