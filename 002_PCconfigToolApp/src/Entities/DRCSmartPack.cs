@@ -96,6 +96,8 @@ namespace PCconfigToolApp.Entities {
             this.dRCRelays.Add(new DRCRelay {
               Id = (short)relayReader["DRCRelayId"],
               DRCSmartPackId = (short)relayReader["DRCSmartPackId"],
+              Subnet = (byte)relayReader["DRCSubnet"],
+              NodeId = (byte)relayReader["DRCNodeId"],
               Channel = (int)relayReader["DRCRelayChannel"],
               Description = relayReader["DRCRelayDescription"] == DBNull.Value ? string.Empty : ((string)relayReader["DRCRelayDescription"]).Trim(),
               BlinkWarnEnabled = relayReader["BlinkWarnEnabled"] == DBNull.Value ? true : (bool)relayReader["BlinkWarnEnabled"],

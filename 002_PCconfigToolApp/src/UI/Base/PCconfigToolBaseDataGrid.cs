@@ -75,6 +75,17 @@ namespace PCconfigToolApp.UI.Base
 			}
 		}
 
+		/// <summary>
+		/// Mono's DataGrid throws when its list moves before it has a handle (a grid on a tab page
+		/// not shown yet); such a grid gets its handle when it is bound.
+		/// </summary>
+		protected override void OnBindingContextChanged(System.EventArgs e)
+		{
+			if (!IsHandleCreated)
+				CreateHandle();
+			base.OnBindingContextChanged(e);
+		}
+
 		void DataSource_PositionChanged(object sender, System.EventArgs e)
 		{
 			BindingSource source = (BindingSource)sender;

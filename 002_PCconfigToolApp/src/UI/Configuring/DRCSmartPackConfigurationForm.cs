@@ -97,6 +97,8 @@ namespace PCconfigToolApp.UI.Configuring
             // Every list is emptied before it is refilled because this method runs on load and
             // again on each Use System Defaults toggle; without the clear the items would pile up
             // on each call.
+            // Mono's DomainUpDown keeps its old index through RemoveRange, moves it on each Add and reads the item at it.
+            domainBWTime.SelectedIndex = domainBWDelay.SelectedIndex = domainBWOvrd.SelectedIndex = domainStrategy1.SelectedIndex = domainStrategy2.SelectedIndex = domainStrategy3.SelectedIndex = -1;
             domainStrategy1.Items.RemoveRange(0, this.domainStrategy1.Items.Count);
             domainStrategy2.Items.RemoveRange(0, this.domainStrategy2.Items.Count);
             domainStrategy3.Items.RemoveRange(0, this.domainStrategy3.Items.Count);

@@ -57,7 +57,8 @@ namespace PCconfigToolApp.UI.Configuring
 					list2.Add(_digitalSwitch);
 				}
 			}
-			this.bindingSourceInputs.DataSource = list;
+			// Mono reads a List's item type from its first item (AIBoard), an array's from its element type.
+			this.bindingSourceInputs.DataSource = list.ToArray();
 			DataGridTableStyle dataGridTableStyle = new DataGridTableStyle();
 			dataGridTableStyle.MappingName = "ILumaCanDevice";
 			DataGridTextBoxColumn dataGridTextBoxColumn = new DataGridTextBoxColumn();
