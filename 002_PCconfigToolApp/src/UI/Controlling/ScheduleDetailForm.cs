@@ -168,7 +168,8 @@ namespace PCconfigToolApp.UI.Controlling
 			// The trailing placeholder item is the add/remove row, so the grid always has at least
 			// one row even when the schedule has no calendars.
 			bindingList.Add(new AddDelEntityListItem());
-			bindingSourceCalendars.DataSource = bindingList;
+			// Mono reads a List's item type from its first item, an array's from its element type.
+			bindingSourceCalendars.DataSource = bindingList.ToArray();
 
 			// Setup the TableStyle for the output binding
 			var tableStyles = new DataGridTableStyle();
@@ -291,7 +292,8 @@ namespace PCconfigToolApp.UI.Controlling
 			// Appends the add/remove placeholder row after the real areas, so an empty Areas list
 			// still gives one row.
 			bindingList.Add(new AddDelEntityListItem());
-			bindingSourceAreas.DataSource = bindingList;
+			// Mono reads a List's item type from its first item, an array's from its element type.
+			bindingSourceAreas.DataSource = bindingList.ToArray();
 
 			// Setup the TableStyle for the output binding
 			var tableStyles = new DataGridTableStyle();

@@ -167,7 +167,8 @@ namespace PCconfigToolApp.UI.Configuring.Areas
                 sourceList.Add(item);
             // Add AddDel Entity
             sourceList.Add(new AddDelEntityListItem());
-            this.bindingSourceRelaysGroups.DataSource = sourceList;
+            // Mono reads a List's item type from its first item, an array's from its element type.
+            this.bindingSourceRelaysGroups.DataSource = sourceList.ToArray();
 
             // Create a DataGridTableStyle. 
             DataGridTableStyle ts1 = new DataGridTableStyle();

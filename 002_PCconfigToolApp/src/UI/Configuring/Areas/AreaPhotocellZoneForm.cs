@@ -176,7 +176,8 @@ namespace PCconfigToolApp.UI.Configuring.Areas
             AddDelEntityListItem addItem = new AddDelEntityListItem();
             listOfRelaysAndGroups.Add(addItem);
 
-            bindingSourceRelaysAndGroups.DataSource = listOfRelaysAndGroups;
+            // Mono reads a List's item type from its first item, an array's from its element type.
+            bindingSourceRelaysAndGroups.DataSource = listOfRelaysAndGroups.ToArray();
 
             // Setup the Relays and Groups Grid Columns to show the Description
             DataGridTableStyle tableStyle = new DataGridTableStyle();

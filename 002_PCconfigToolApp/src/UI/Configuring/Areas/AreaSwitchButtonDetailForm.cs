@@ -276,7 +276,8 @@ namespace PCconfigToolApp.UI.Configuring.Areas
             }
             // The last row is the add/delete entry. Clicking it opens the assignment form.
             relaysGroups.Add(new AddDelEntityListItem());
-            bindingSourceRelaysGroups.DataSource = relaysGroups;
+            // Mono reads a List's item type from its first item, an array's from its element type.
+            bindingSourceRelaysGroups.DataSource = relaysGroups.ToArray();
 
             DataGridTableStyle tableStyle = new DataGridTableStyle();
             // The mapping name must match the list item type name, or the grid ignores this style
