@@ -54,7 +54,7 @@ namespace PCconfigToolApp.UI.Configuring
             {
                 ProcessWithIndeterminateProgress(delegate
                 {
-                    // Visual Programmer supports subnet 0 only. The firmware version is not known
+                    // The program supports subnet 0 only. The firmware version is not known
                     // until the device is found by a network inventory.
                     if (isAIBoard)
                     {

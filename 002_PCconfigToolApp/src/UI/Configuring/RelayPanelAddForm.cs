@@ -58,7 +58,7 @@ namespace PCconfigToolApp.UI.Configuring
             {
                 ProcessWithIndeterminateProgress(delegate
                 {
-                    // Visual Programmer supports subnet 0 only. The firmware version is not known
+                    // The program supports subnet 0 only. The firmware version is not known
                     // until the panel is found by a network inventory.
                     RelayPanel panel = RelayPanel.Create(0, nodeId, size, 0, 0, 0, lumacan);
                     panel.SetStartingChannelNumber(startChannel);
