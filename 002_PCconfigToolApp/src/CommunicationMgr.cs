@@ -143,10 +143,9 @@ namespace PCconfigToolApp
                         Thread.Sleep(10);
                         foreach (LumaCanPacket packet in PacketsSince(ref mark))
                         {
-                            int id = packet.pkt_Identifier;
-                            int from = (id >> 5) & 0xFF;
+                            int from = packet.SourceID;
                             byte[] data = packet.message_data;
-                            if (data != null && ((id >> 19) & 0xFF) == replyCommand && (node == 0 || from == node)
+                            if (data != null && packet.cmd == replyCommand && (node == 0 || from == node)
                                 && data.Length >= address.Length && data.Take(address.Length).SequenceEqual(address))
                             {
                                 replies[from] = data.Skip(address.Length).ToArray();
