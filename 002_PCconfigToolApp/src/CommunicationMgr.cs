@@ -19,7 +19,8 @@ namespace PCconfigToolApp
     /// layout is LumaCanPacket's. A property message is [n, address (n bytes), value]; the address
     /// is the database number (2 bytes) followed by its sub-properties. Configuration is written to
     /// every panel (node 0 stands for all of them) and each of ConfigurationMgr.activeMPUs must
-    /// acknowledge; without a network to read replies from, writes are skipped (offline project).
+    /// acknowledge; without a network to read replies from, or with communications disabled, writes
+    /// are skipped (offline project).
     /// </summary>
     public static class CommunicationMgr
     {
@@ -70,8 +71,13 @@ namespace PCconfigToolApp
 
         #region Frames
 
+        // With communications disabled the program works offline, as it does without an adapter.
         private static LumaCanNetwork Network(LumaCanNetwork lumacan)
         {
+            if (!PCconfigToolBaseForm.CommReady)
+            {
+                return null;
+            }
             return lumacan ?? lumacan_local ?? PCconfigToolBaseForm.lumacan;
         }
 

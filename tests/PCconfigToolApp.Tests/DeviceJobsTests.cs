@@ -199,6 +199,29 @@ namespace PCconfigToolApp.Tests
         }
 
         [Fact]
+        public void WithCommunicationsDisabledARelayPanelIsCreatedAndNothingIsSent()
+        {
+            int heard;
+            lock (bus.Frames)
+                heard = bus.Frames.Count;
+            PCconfigToolBaseForm.CommReady = false;
+            try
+            {
+                RelayPanel.Create(0, 12, 8, 2, 1, 0, PCconfigToolBaseForm.lumacan);
+            }
+            finally
+            {
+                PCconfigToolBaseForm.CommReady = true;
+            }
+            Thread.Sleep(500);
+
+            RelayPanel panel = RelayPanel.GetAllRelayPanels().Single();
+            Assert.Equal("0:12", panel.Subnet + ":" + panel.NodeId);
+            lock (bus.Frames)
+                Assert.Equal(heard, bus.Frames.Count);
+        }
+
+        [Fact]
         public void LocateDeviceTurnsLocateOnUntilOK()
         {
             using (LocateDeviceForm form = new LocateDeviceForm() { DeviceNodeId = 30 })
