@@ -31,6 +31,8 @@ namespace PCconfigToolApp.UI.Configuring
         private void PopulateSizes()
         {
             int[] sizes = rbAIBoard.Checked ? ConfigurationMgrLocal.aIBoardSizes : ConfigurationMgrLocal.dsButtonCounts;
+            // Mono's DomainUpDown keeps its old index through Clear, moves it on each Add and reads the item at it.
+            domainUpDownSize.SelectedIndex = -1;
             domainUpDownSize.Items.Clear();
             foreach (int size in sizes)
             {

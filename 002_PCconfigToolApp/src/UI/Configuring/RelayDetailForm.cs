@@ -1027,8 +1027,10 @@ namespace PCconfigToolApp.UI.Configuring
                 }
             }
             // Lists are rebuilt on every load, so any value from the previous relay is cleared. If
-            // no item matches the stored key, SelectedIndex keeps its old value or -1, and
+            // no item matches the stored key, SelectedIndex stays -1, and
             // BtnSave_Click then indexes Items with that value.
+            // Mono's DomainUpDown keeps its old index through RemoveRange, moves it on each Add and reads the item at it.
+            domainUpDownEmergency.SelectedIndex = domainUpDownBlinkTime.SelectedIndex = domainUpDownBlinkDelay.SelectedIndex = domainUpDownBlinkOvrd.SelectedIndex = -1;
             this.domainUpDownEmergency.Items.RemoveRange(0, this.domainUpDownEmergency.Items.Count);
             int num = 0;
             foreach (HandheldUpDownItem item in ConfigurationMgrLocal.GetEmergencyActions())
@@ -1075,6 +1077,7 @@ namespace PCconfigToolApp.UI.Configuring
             }
             if (Project.currentProject.isDemandResponseAvailable)
             {
+                domainUpDownStrategy1.SelectedIndex = domainUpDownStrategy2.SelectedIndex = domainUpDownStrategy3.SelectedIndex = -1;
                 this.domainUpDownStrategy1.Items.RemoveRange(0, this.domainUpDownStrategy1.Items.Count);
                 this.domainUpDownStrategy2.Items.RemoveRange(0, this.domainUpDownStrategy2.Items.Count);
                 this.domainUpDownStrategy3.Items.RemoveRange(0, this.domainUpDownStrategy3.Items.Count);

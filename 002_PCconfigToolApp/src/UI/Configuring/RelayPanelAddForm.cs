@@ -37,6 +37,8 @@ namespace PCconfigToolApp.UI.Configuring
         private void domainUpDownSize_SelectedItemChanged(object sender, EventArgs e)
         {
             HandheldUpDownItem sizeItem = (HandheldUpDownItem)domainUpDownSize.SelectedItem;
+            // Mono's DomainUpDown keeps its old index through Clear, moves it on each Add and reads the item at it.
+            domainUpDownStartChannel.SelectedIndex = -1;
             domainUpDownStartChannel.Items.Clear();
             foreach (int channel in RelayPanel.GetAvailableStartChannelNumbers(sizeItem.ShortKey, relayPanelCount, null))
             {

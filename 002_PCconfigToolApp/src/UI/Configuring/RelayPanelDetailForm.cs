@@ -82,6 +82,8 @@ namespace PCconfigToolApp.UI.Configuring
             ns.tbDeviceDescription.Text = RelayPanel.BACnetDeviceDescription;
             ns.tbDeviceLocation.Text = RelayPanel.BACnetDeviceLocation;
 
+            // Mono's DomainUpDown keeps its old index through Clear, moves it on each Add and reads the item at it.
+            ns.domainUpDownBMSMode.SelectedIndex = -1;
             ns.domainUpDownBMSMode.Items.Clear();
             foreach (HandheldUpDownItem item in ConfigurationMgrLocal.GetEthernetModes())
             {

@@ -636,6 +636,9 @@ namespace PCconfigToolApp.UI.Configuring
                         chkDrDimmingEnabled.Checked = aLoadShedStrategyType.enabled;
                     }
                 }
+                // Mono raises no CheckStateChanged when Checked is set in code.
+                chkDrNonDimmingEnabled_CheckStateChanged(null, EventArgs.Empty);
+                chkDrDimmingEnabled_CheckStateChanged(null, EventArgs.Empty);
 
                 List<LoadShed.ProjectLoadShedStrategy> allProjLoadShedStrategies = LoadShed.GetAllProjectLoadShedStrategies();
                 foreach (LoadShed.ProjectLoadShedStrategy aProjLoadShedStrategy in allProjLoadShedStrategies)

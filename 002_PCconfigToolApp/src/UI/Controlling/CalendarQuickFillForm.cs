@@ -220,6 +220,8 @@ namespace PCconfigToolApp.UI.Controlling
                     // Clearing Items drops the current selection. SelectedIndex is set again right
                     // after, so the cast of the selected item in BtnUpdate_Click always has a
                     // valid index.
+                    // Mono's DomainUpDown keeps its old index through Clear, moves it on each Add and reads the item at it.
+                    domainUpDownMonthOrYear.SelectedIndex = -1;
                     domainUpDownMonthOrYear.Items.Clear();
                     domainUpDownMonthOrYear.Items.Add(new HandheldUpDownItem((short)CalendarMonths.Year, StringResources.ControlResources.Year));
                     domainUpDownMonthOrYear.SelectedIndex = 0;
@@ -232,6 +234,7 @@ namespace PCconfigToolApp.UI.Controlling
                     // Going back to an ordinal of 5 or less reloads the full list. Any earlier
                     // month choice is lost and the selection returns to Month.
                     isRestrictedToYear = false;
+                    domainUpDownMonthOrYear.SelectedIndex = -1;
                     domainUpDownMonthOrYear.Items.Clear();
                     // Items was just cleared, so this does not append a second copy of the list.
                     PopulateMonthOrYearUnrestricted();

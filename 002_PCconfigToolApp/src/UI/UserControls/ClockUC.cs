@@ -196,6 +196,8 @@ namespace PCconfigToolApp.UI.UserControls
             //Clears the items in the combo box and resets the selected index
             if (isLoaded)
             {
+                // Mono's DomainUpDown keeps its old index through Clear, moves it on each Add and reads the item at it.
+                domainUpDownTimeZone.SelectedIndex = -1;
                 domainUpDownTimeZone.Items.Clear();
                 domainUpDownTimeZone.SelectedIndex = -1;
             }
@@ -530,6 +532,11 @@ namespace PCconfigToolApp.UI.UserControls
         /// </summary>
         private void domainUpDownTimeZone_SelectedItemChanged(object sender, System.EventArgs e)
         {
+            // Mono raises SelectedItemChanged when PopulateTimezones resets the index to -1.
+            if (domainUpDownTimeZone.SelectedIndex < 0)
+            {
+                return;
+            }
             HandheldUpDownItem listItemLocal = (HandheldUpDownItem)domainUpDownTimeZone.Items[domainUpDownTimeZone.SelectedIndex];
             PCconfigToolApp.Entities.TimeZone timezone = (PCconfigToolApp.Entities.TimeZone)listItemLocal.ObjectKey;
             updateTimeZoneSettings(timezone);
