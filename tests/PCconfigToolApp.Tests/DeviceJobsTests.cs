@@ -114,7 +114,7 @@ namespace PCconfigToolApp.Tests
             return folder;
         }
 
-        private static Action Click(Form form, string handler)
+        internal static Action Click(Form form, string handler)
         {
             return () => form.GetType().GetMethod(handler, BindingFlags.Instance | BindingFlags.NonPublic).Invoke(form, new object[] { null, EventArgs.Empty });
         }

@@ -1,9 +1,11 @@
 using System;
 using System.IO;
+using System.Linq;
 using System.Reflection;
 using System.Windows.Forms;
 using PCconfigToolApp.DataAccess;
 using PCconfigToolApp.Entities;
+using PCconfigToolApp.UI;
 using PCconfigToolApp.UI.Base;
 using PCconfigToolApp.UI.Configuring;
 using Xunit;
@@ -52,6 +54,57 @@ namespace PCconfigToolApp.Tests
                 Assert.Equal(0, start.SelectedIndex);
                 Assert.Equal(start.Items[0].ToString(), start.Text);
             }
+        }
+    
+        // The relays under a tree's panel nodes.
+        private static string Relays(TreeView tree)
+        {
+            return string.Join(",", tree.Nodes[0].Nodes.Cast<TreeNode>().SelectMany(panel => panel.Nodes.Cast<TreeNode>()).Select(node => node.Text));
+        }
+
+        [Fact]
+        public void RelaysMovedToAnAreaLeaveAvailableAndOneComesBack()
+        {
+            RelayPanel panel = RelayPanel.Create(0, 10, 8, 2, 1, 0, null);
+            for (byte port = 1; port <= 4; port++)
+            {
+                Relay.Create(panel.Id, 0, 10, port, 1, 0, 2, 1);
+            }
+            // Relays go to an area that has a schedule.
+            Area.Create("Hall", false).AssignSchedule(Schedule.Create());
+            using (AvailableAssignedForm form = new AvailableAssignedForm() { Area = Area.GetAllAreas().Single() })
+            {
+                form.Show();
+                PCconfigToolBaseTreeView available = Field<PCconfigToolBaseTreeView>(form, "treeViewAvailable");
+                PCconfigToolBaseTreeView assigned = Field<PCconfigToolBaseTreeView>(form, "treeViewAssigned");
+                TreeNodeCollection relays = available.Nodes[0].Nodes[0].Nodes;
+                // Relays 01 to 03, as a click and two Ctrl+clicks select them.
+                available.SelectedNode = relays[0];
+                available.allNodesSelected.Add(relays[1]);
+                available.allNodesSelected.Add(relays[2]);
+                DeviceJobsTests.Click(form, "rightArrow_Click")();
+
+                Assert.Equal("Relay 04", Relays(available));
+                Assert.Equal("Relay 01,Relay 02,Relay 03", Relays(assigned));
+
+                assigned.SelectedNode = assigned.Nodes[0].Nodes[0].Nodes[1];
+                // The form asks before a relay leaves an area: Yes.
+                Timer yes = new Timer() { Interval = 100 };
+                yes.Tick += delegate
+                {
+                    foreach (Form box in Application.OpenForms.Cast<Form>().Where(f => f.GetType().Name == "MessageBoxForm").ToList())
+                    {
+                        yes.Stop();
+                        box.Controls.OfType<Button>().First(button => button.Text.Replace("&", "") == "Yes").PerformClick();
+                    }
+                };
+                yes.Start();
+                DeviceJobsTests.Click(form, "leftArrow_Click")();
+
+                Assert.Equal("Relay 01,Relay 03", Relays(assigned));
+                Assert.Equal("Relay 02,Relay 04", Relays(available));
+            }
+            Assert.Equal(2, Area.GetAllAreas().Single().Relays.Count);
         }
     }
 }

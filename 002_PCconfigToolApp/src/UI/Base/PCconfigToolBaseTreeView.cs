@@ -29,7 +29,7 @@ namespace PCconfigToolApp.UI.Base
 		/// </summary>
 		public void addSelectedNode()
 		{
-			removeAllSelectedNodes();
+			clearSelection();
 			if (SelectedNode != null)
 			{
 				selectNode(SelectedNode);
@@ -37,7 +37,22 @@ namespace PCconfigToolApp.UI.Base
 			}
 		}
 
+		/// <summary>
+		/// Removes the selected nodes from the tree (moved to the other side of a form).
+		/// </summary>
 		public void removeAllSelectedNodes()
+		{
+			foreach (TreeNode node in allNodesSelected.ToArray())
+			{
+				node.Remove();
+			}
+			clearSelection();
+		}
+
+		/// <summary>
+		/// Clears the highlight of the selected nodes; they stay in the tree.
+		/// </summary>
+		private void clearSelection()
 		{
 			foreach (TreeNode node in allNodesSelected)
 			{
@@ -53,7 +68,7 @@ namespace PCconfigToolApp.UI.Base
 			TreeNode node = e.Node;
 			if (node == null)
 			{
-				removeAllSelectedNodes();
+				clearSelection();
 				return;
 			}
 			// Set in code (a drag start, for one) on a node already selected: the selection stays.
@@ -90,7 +105,7 @@ namespace PCconfigToolApp.UI.Base
 			}
 			else
 			{
-				removeAllSelectedNodes();
+				clearSelection();
 				selectNode(node);
 			}
 			m_lastNode = node;
@@ -101,7 +116,7 @@ namespace PCconfigToolApp.UI.Base
 			base.OnLostFocus(e);
 			if (!doNotUnSelect)
 			{
-				removeAllSelectedNodes();
+				clearSelection();
 			}
 		}
 
@@ -109,7 +124,9 @@ namespace PCconfigToolApp.UI.Base
 		{
 			allNodesSelected.Add(node);
 			node.BackColor = SystemColors.Highlight;
-			node.ForeColor = SystemColors.HighlightText;
+			// Mono draws the SelectedNode of a tree without focus on the tree's BackColor, so its
+			// text keeps the tree's colour.
+			node.ForeColor = node == SelectedNode ? Color.Empty : SystemColors.HighlightText;
 		}
 	}
 }
