@@ -106,5 +106,28 @@ namespace PCconfigToolApp.Tests
             }
             Assert.Equal(2, Area.GetAllAreas().Single().Relays.Count);
         }
+    
+        // Devices tab: the row clicked (port 3) gets the device that Update opens.
+        [Fact]
+        public void DeviceSetThroughTheDevicesTabLandsOnThePortChosen()
+        {
+            AIBoard.Create(0, 20, 8, 1, 0, 0);
+            using (InputDetailForm form = new InputDetailForm() { AIBoard = AIBoard.GetAllAIBoards().Single() })
+            {
+                form.Show();
+                DeviceJobsTests.Click(form, "InputDetailForm_Activated")();
+                TabPage devices = Field<TabPage>(form, "tabPageDevices");
+                ((TabControl)devices.Parent).SelectedTab = devices;
+                Application.DoEvents();
+                Field<DataGrid>(form, "dgDevices").CurrentRowIndex = 2;
+                DeviceJobsTests.Click(form, "btnUpdate_Click")();
+
+                using (Form device = Application.OpenForms.OfType<InputDeviceForm>().Single())
+                {
+                    DeviceJobsTests.Click(device, "BtnSave_Click")();
+                }
+            }
+            Assert.Equal(3, AIBoard.GetAllAIBoards().Single().OccSensors.Single().Port);
+        }
     }
 }

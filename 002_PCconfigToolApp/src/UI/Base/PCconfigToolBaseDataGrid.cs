@@ -12,12 +12,23 @@ namespace PCconfigToolApp.UI.Base
 		public PCconfigToolBaseDataGrid()
 		{
 			// Mono's DataGrid leaves the edit box of a table style it no longer shows on view.
-			TableStyles.CollectionChanged += delegate
+			TableStyles.CollectionChanged += delegate(object sender, System.ComponentModel.CollectionChangeEventArgs e)
 			{
 				foreach (Control control in Controls)
 				{
 					if (control is DataGridTextBox)
 						control.Visible = false;
+				}
+				// A style for an unnamed DataTable has no MappingName; Mono names such a list
+				// "DataRowView", so the style is added again under that name.
+				DataGridTableStyle style = e.Element as DataGridTableStyle;
+				System.ComponentModel.ITypedList list = DataSource as System.ComponentModel.ITypedList;
+				if (e.Action == System.ComponentModel.CollectionChangeAction.Add && style != null && style.MappingName == ""
+					&& list != null && list.GetListName(null) != "")
+				{
+					TableStyles.Remove(style);
+					style.MappingName = list.GetListName(null);
+					TableStyles.Add(style);
 				}
 			};
 		}
@@ -94,10 +105,7 @@ namespace PCconfigToolApp.UI.Base
 				if (source.Count > 0)
 					GetCellBounds(source.Position, 0);
 			}
-			catch (System.ArgumentOutOfRangeException)
-			{
-			}
-			catch (System.IndexOutOfRangeException)
+			catch (System.SystemException ex) when (ex is System.ArgumentOutOfRangeException || ex is System.IndexOutOfRangeException)
 			{
 				SetDataBinding(null, DataMember);
 				SetDataBinding(source, DataMember);

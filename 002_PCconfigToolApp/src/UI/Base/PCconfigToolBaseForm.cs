@@ -55,6 +55,11 @@ namespace PCconfigToolApp.UI.Base
 
         private bool throwLostMessageException = false;
 
+        /// <summary>
+        /// Set when the form is activated; see openNewForm.
+        /// </summary>
+        private bool activated = false;
+
         #endregion Private variables
 
         #region Protected members
@@ -66,6 +71,21 @@ namespace PCconfigToolApp.UI.Base
             newForm.Dock = DockStyle.Fill;
 
             newForm.Show();
+
+            // Mono raises no Activated on the form below when the focus went back to it before
+            // the child closed, and the lists refresh on Activated.
+            previousForm.activated = false;
+            newForm.Disposed += delegate
+            {
+                if (!previousForm.activated && !previousForm.IsDisposed && previousForm.Visible)
+                    previousForm.OnActivated(EventArgs.Empty);
+            };
+        }
+
+        protected override void OnActivated(EventArgs e)
+        {
+            activated = true;
+            base.OnActivated(e);
         }
 
         /// <summary>
