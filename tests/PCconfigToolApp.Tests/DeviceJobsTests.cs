@@ -185,16 +185,18 @@ namespace PCconfigToolApp.Tests
                 return bus.Frames.Any(frame => frame != null && frame.EndsWith(line));
         }
 
+        // Relay 1 of the panel the inventory found ("Channel: 1" on its form) is the stand-in's first channel.
         [Fact]
-        public void RelayTestTurnsTheRelayOnOnTheBus()
+        public void RelayTestOfRelay1SwitchesTheFirstChannelOnAndOff()
         {
-            Relay relay = Relay.Create(RelayPanel.Create(0, 10, 8, 2, 1, 0, PCconfigToolBaseForm.lumacan).Id, 0, 10, 3, 1, 0, 2, 1);
-            string on = string.Format("cmd 01 node 10 routing 0: {0:X2}-{1:X2}-FF", relay.Channel >> 8, relay.Channel & 0xFF);
+            NetworkInventory();
+            Relay relay = RelayPanel.GetAllRelayPanels().Single().Relays.Single(r => r.PortNumber == 1);
 
             using (RelayTestForm form = new RelayTestForm() { Relay = relay })
             {
                 form.Show();
-                DeviceBus.Run(Click(form, "BtnTurnOn_Click"), () => Heard(on), 5);
+                DeviceBus.Run(Click(form, "BtnTurnOn_Click"), () => Heard("10: channel 0 level 255"), 5);
+                DeviceBus.Run(Click(form, "BtnTurnOff_Click"), () => Heard("10: channel 0 level 0"), 5);
             }
         }
 

@@ -6,7 +6,7 @@ Imports System.IO
 
 ''' <summary>
 ''' NetworkInteraction on the virtual bus with the device stand-in playing stubs/LumaCANDevice/devices.txt
-''' (relay panel 0:10 with channels 1-8, AI board 0:20, digital switch 0:30).
+''' (relay panel 0:10 with channels 0-7, AI board 0:20, digital switch 0:30).
 ''' </summary>
 Public Class DeviceBus
     Implements IDisposable

@@ -63,7 +63,9 @@ namespace PCconfigToolApp.UI.Configuring
                     // The program supports subnet 0 only. The firmware version is not known
                     // until the panel is found by a network inventory.
                     RelayPanel panel = RelayPanel.Create(0, nodeId, size, 0, 0, 0, lumacan);
-                    panel.SetStartingChannelNumber(startChannel);
+                    // The starts offered are numbered from 1, as the panel list shows them; the
+                    // panel keeps its first channel numbered from 0.
+                    panel.SetStartingChannelNumber(startChannel - 1);
                     (new ChannelInfo()).SaveChannelNumber(panel.NodeId, panel.StartingChannelNumber,
                         panel.StartingChannelNumber + panel.Size - 1);
                 });
