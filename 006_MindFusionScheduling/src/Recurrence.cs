@@ -1954,7 +1954,8 @@ namespace MindFusion.Scheduling
 			_days = context.ReadInt("days", element);
 			_dayOfMonth = context.ReadInt("dayOfMonth", element);
 			_weeks = context.ReadInt("weeks", element);
-			_daysOfWeek = (DaysOfWeek)Converter.ToEnum(typeof(DaysOfWeek), 
+			// Several days are saved as "Monday, Thursday", which Enum.Parse reads.
+			_daysOfWeek = (DaysOfWeek)System.Enum.Parse(typeof(DaysOfWeek), 
 				context.ReadString("daysOfWeek", element));
 			_months = context.ReadInt("months", element);
 			_monthOfYear = context.ReadInt("monthOfYear", element);

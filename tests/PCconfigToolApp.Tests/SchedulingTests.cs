@@ -24,7 +24,7 @@ namespace PCconfigToolApp.Tests
         {
             var schedule = new Schedule();
             schedule.Items.Add(new Appointment { HeaderText = "once", StartTime = new DateTime(2009, 3, 11, 8, 0, 0), EndTime = new DateTime(2009, 3, 11, 9, 30, 0) });
-            schedule.Items.Add(Weekly(new DateTime(2009, 3, 3, 9, 0, 0), DaysOfWeek.Tuesday));
+            schedule.Items.Add(Weekly(new DateTime(2009, 3, 2, 9, 0, 0), DaysOfWeek.Monday | DaysOfWeek.Thursday));
 
             var loaded = new Schedule();
             loaded.LoadFromString(schedule.SaveToString());
@@ -39,7 +39,9 @@ namespace PCconfigToolApp.Tests
             }
             Assert.Null(loaded.Items[0].Recurrence);
             Assert.Equal(RecurrenceState.Master, loaded.Items[1].RecurrenceState);
-            Assert.Equal(DaysOfWeek.Tuesday, loaded.Items[1].Recurrence.DaysOfWeek);
+            Assert.Equal(DaysOfWeek.Monday | DaysOfWeek.Thursday, loaded.Items[1].Recurrence.DaysOfWeek);
+            DateTime from = new DateTime(2009, 3, 1), to = new DateTime(2009, 3, 31);
+            Assert.Equal(Dates(schedule.Items[1].Recurrence.GenerateItems(from, to)), Dates(loaded.Items[1].Recurrence.GenerateItems(from, to)));
         }
 
         [Fact]
