@@ -29,6 +29,8 @@ namespace PCconfigToolApp.Tests
             DBMgr.ConnectionString = "Data Source=" + folder;
             PCconfigToolBaseForm.CommChecked = true;
             PCconfigToolBaseForm.CommReady = false;
+            // Forms open on their own, not in the main window that an earlier test closed.
+            typeof(PCconfigToolBaseForm).Assembly.GetType("PCconfigToolApp.KeypadMgr").GetField("mainForm", BindingFlags.Static | BindingFlags.NonPublic).SetValue(null, null);
             Project.LoadProject(Project.Create("Lobby", 3));
         }
 
