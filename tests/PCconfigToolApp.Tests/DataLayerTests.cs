@@ -1,6 +1,5 @@
 using System;
 using System.Collections.Generic;
-using System.IO;
 using System.Linq;
 using PCconfigToolApp.DataAccess;
 using PCconfigToolApp.Entities;
@@ -17,14 +16,7 @@ namespace PCconfigToolApp.Tests
 
         public DataLayerTests()
         {
-            string folder = Path.Combine(Path.GetTempPath(), Guid.NewGuid().ToString()) + "/";
-            Directory.CreateDirectory(folder);
-            user.Default.ProjectFilePath = folder;
-            DBMgr.closeConnection();
-            DBMgr.DatabaseConnectionPath = folder;
-            DBMgr.CreateSystemDatabase();
-            DBMgr.InitializeSystemDB();
-            DBMgr.ConnectionString = "Data Source=" + folder;
+            DeviceJobsTests.NewSystemDatabase();
             projectId = Project.Create("Lobby", 3);
             Project.LoadProject(projectId);
         }

@@ -94,12 +94,7 @@ namespace PCconfigToolApp.Tests
         public DeviceJobsTests(DeviceBus bus)
         {
             this.bus = bus;
-            folder = NewFolder();
-            DBMgr.closeConnection();
-            DBMgr.DatabaseConnectionPath = folder;
-            DBMgr.CreateSystemDatabase();
-            DBMgr.InitializeSystemDB();
-            DBMgr.ConnectionString = "Data Source=" + folder;
+            folder = NewSystemDatabase();
             Project.LoadProject(Project.Create("Lobby", 3));
             CommunicationMgr.DetectedGuid = Project.Current.Id;
             ConfigurationMgr.currentPTM = null;
@@ -111,6 +106,20 @@ namespace PCconfigToolApp.Tests
             string folder = Path.Combine(Path.GetTempPath(), Guid.NewGuid().ToString()) + "/";
             Directory.CreateDirectory(folder);
             user.Default.ProjectFilePath = folder;
+            return folder;
+        }
+
+        /// <summary>
+        /// A new project folder holding the system database, the program's database from now on.
+        /// </summary>
+        internal static string NewSystemDatabase()
+        {
+            string folder = NewFolder();
+            DBMgr.closeConnection();
+            DBMgr.DatabaseConnectionPath = folder;
+            DBMgr.CreateSystemDatabase();
+            DBMgr.InitializeSystemDB();
+            DBMgr.ConnectionString = "Data Source=" + folder;
             return folder;
         }
 

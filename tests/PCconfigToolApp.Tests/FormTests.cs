@@ -1,9 +1,7 @@
 using System;
-using System.IO;
 using System.Linq;
 using System.Reflection;
 using System.Windows.Forms;
-using PCconfigToolApp.DataAccess;
 using PCconfigToolApp.Entities;
 using PCconfigToolApp.UI;
 using PCconfigToolApp.UI.Base;
@@ -19,14 +17,7 @@ namespace PCconfigToolApp.Tests
     {
         public FormTests()
         {
-            string folder = Path.Combine(Path.GetTempPath(), Guid.NewGuid().ToString()) + "/";
-            Directory.CreateDirectory(folder);
-            user.Default.ProjectFilePath = folder;
-            DBMgr.closeConnection();
-            DBMgr.DatabaseConnectionPath = folder;
-            DBMgr.CreateSystemDatabase();
-            DBMgr.InitializeSystemDB();
-            DBMgr.ConnectionString = "Data Source=" + folder;
+            DeviceJobsTests.NewSystemDatabase();
             PCconfigToolBaseForm.CommChecked = true;
             PCconfigToolBaseForm.CommReady = false;
             // Forms open on their own, not in the main window that an earlier test closed.

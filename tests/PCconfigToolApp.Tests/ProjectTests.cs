@@ -1,5 +1,4 @@
 using System;
-using System.IO;
 using System.Linq;
 using System.Threading;
 using System.Windows.Forms;
@@ -21,14 +20,7 @@ namespace PCconfigToolApp.Tests
 
         public ProjectTests()
         {
-            folder = Path.Combine(Path.GetTempPath(), Guid.NewGuid().ToString()) + "/";
-            Directory.CreateDirectory(folder);
-            user.Default.ProjectFilePath = folder;
-            DBMgr.closeConnection();
-            DBMgr.DatabaseConnectionPath = folder;
-            DBMgr.CreateSystemDatabase();
-            DBMgr.InitializeSystemDB();
-            DBMgr.ConnectionString = "Data Source=" + folder;
+            folder = DeviceJobsTests.NewSystemDatabase();
         }
 
         [Fact]
