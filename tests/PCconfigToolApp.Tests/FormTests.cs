@@ -6,6 +6,7 @@ using PCconfigToolApp.Entities;
 using PCconfigToolApp.UI;
 using PCconfigToolApp.UI.Base;
 using PCconfigToolApp.UI.Configuring;
+using PCconfigToolApp.UI.Controlling;
 using Xunit;
 
 namespace PCconfigToolApp.Tests
@@ -121,6 +122,22 @@ namespace PCconfigToolApp.Tests
                 }
             }
             Assert.Equal(3, AIBoard.GetAllAIBoards().Single().OccSensors.Single().Port);
+        }
+
+        // A project kept with the 24-hour clock shows its 16:44 sunset so when it is opened again.
+        [Fact]
+        public void TheTwentyFourHourClockShowsAnAfternoonSunsetAfterReopening()
+        {
+            Project.UpdateProject(0, 40, 7, 10, 16, 44, DateTime.Today, false, new byte[2], Project.Current.TimeZone, true, false);
+            Project.LoadProject(Project.Current.Id);
+            using (SetClockForm form = new SetClockForm())
+            {
+                form.Show();
+                Control clock = Field<Control>(form, "clockUC1");
+                TabPage astronomical = Field<TabPage>(clock, "tabPageAstronomical");
+                ((TabControl)astronomical.Parent).SelectedTab = astronomical;
+                Assert.Equal("16:44", Field<DateTimePicker>(clock, "dateTimePickerSunset").Text);
+            }
         }
     }
 }

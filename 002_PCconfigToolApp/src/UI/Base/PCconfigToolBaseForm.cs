@@ -89,6 +89,16 @@ namespace PCconfigToolApp.UI.Base
         }
 
         /// <summary>
+        /// Mono raises LocationChanged after Load even when Load closed the form, and its MDI
+        /// window manager then fails on the closed form's missing parent.
+        /// </summary>
+        protected override void OnLocationChanged(EventArgs e)
+        {
+            if (!IsDisposed)
+                base.OnLocationChanged(e);
+        }
+
+        /// <summary>
         /// This method is used to get the standard shade of blue used as the base-form BackColor
         /// and on many other panels, labels, and tables.
         /// </summary>

@@ -60,9 +60,8 @@ namespace PCconfigToolApp.UI.Controlling
                 {
                     MessageBox.Show(ConfigurationMgrLocal.GetLumaCanErrorMessage(),
                         String.Empty, MessageBoxButtons.OK, MessageBoxIcon.Error, MessageBoxDefaultButton.Button1);
-                    // Close is called on a failed create, but execution still reaches the IsNew
-                    // line below with Calendar unset.
                     Close();
+                    return;
                 }
                 this.Calendar.IsNew = true;
             }
@@ -455,7 +454,7 @@ namespace PCconfigToolApp.UI.Controlling
         private void CalendarDetailForm_Closed(object sender, EventArgs e)
         {
             // If the calendar is a newly created record, it needs to be deleted on close
-            if(this.Calendar.IsNew)
+            if(this.Calendar != null && this.Calendar.IsNew)
                 this.Calendar.Delete();
         }
 

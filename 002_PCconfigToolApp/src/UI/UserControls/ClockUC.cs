@@ -55,8 +55,8 @@ namespace PCconfigToolApp.UI.UserControls
             // Cb24HourClock_CheckStateChanged replaces them whenever the check box changes.
             if (Project.Current != null && Project.Current.Is24HourClockUsed)
             {
-                dateTimePickerSunrise.CustomFormat = "h:mm";
-                dateTimePickerSunset.CustomFormat = "h:mm";
+                dateTimePickerSunrise.CustomFormat = "H:mm";
+                dateTimePickerSunset.CustomFormat = "H:mm";
             }
             else
             {
