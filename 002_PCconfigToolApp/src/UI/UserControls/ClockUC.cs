@@ -199,7 +199,6 @@ namespace PCconfigToolApp.UI.UserControls
                 // Mono's DomainUpDown keeps its old index through Clear, moves it on each Add and reads the item at it.
                 domainUpDownTimeZone.SelectedIndex = -1;
                 domainUpDownTimeZone.Items.Clear();
-                domainUpDownTimeZone.SelectedIndex = -1;
             }
             foreach (PCconfigToolApp.Entities.TimeZone item in PCconfigToolApp.Entities.TimeZone.GetAllTimeZones())
             {
