@@ -55,7 +55,7 @@ namespace PCconfigToolApp.Tests
 
         /// <summary>
         /// Runs the action, then the form loop until done, closing every message box on the way;
-        /// fails after the given seconds.
+        /// fails the given seconds after the action.
         /// </summary>
         public static void Run(Action action, Func<bool> done, int seconds)
         {
@@ -66,8 +66,9 @@ namespace PCconfigToolApp.Tests
                     box.Close();
             };
             answer.Start();
-            Stopwatch watch = Stopwatch.StartNew();
+            // The form loads first: a load asks the bus for the PTM, which can take seconds.
             action();
+            Stopwatch watch = Stopwatch.StartNew();
             while (!done() && watch.Elapsed.TotalSeconds < seconds)
             {
                 Application.DoEvents();
