@@ -113,15 +113,51 @@ namespace PCconfigToolApp.Tests
                 TabPage devices = Field<TabPage>(form, "tabPageDevices");
                 ((TabControl)devices.Parent).SelectedTab = devices;
                 Application.DoEvents();
-                Field<DataGrid>(form, "dgDevices").CurrentRowIndex = 2;
+                DataGrid grid = Field<DataGrid>(form, "dgDevices");
+                grid.CurrentRowIndex = 2;
                 DeviceJobsTests.Click(form, "btnUpdate_Click")();
 
                 using (Form device = Application.OpenForms.OfType<InputDeviceForm>().Single())
                 {
+                    // The device form takes the focus from the grid, as in the main window.
+                    typeof(Control).GetMethod("OnLeave", BindingFlags.Instance | BindingFlags.NonPublic).Invoke(grid, new object[] { EventArgs.Empty });
+                    DeviceJobsTests.Click(device, "BtnSave_Click")();
+                }
+                // The grid is refilled as the device form closes; the next row clicked (port 4)
+                // is the one Update opens.
+                grid.CurrentRowIndex = 3;
+                DeviceJobsTests.Click(form, "btnUpdate_Click")();
+                using (Form device = Application.OpenForms.OfType<InputDeviceForm>().Single())
+                {
+                    Field<NumericUpDown>(device, "numericUpDownId").Value = 2;
                     DeviceJobsTests.Click(device, "BtnSave_Click")();
                 }
             }
-            Assert.Equal(3, AIBoard.GetAllAIBoards().Single().OccSensors.Single().Port);
+            Assert.Equal(new[] { 3, 4 }, AIBoard.GetAllAIBoards().Single().OccSensors.Select(sensor => (int)sensor.Port).OrderBy(port => port));
+        }
+
+        // A relay saved as pulsed, on for 3 s, shows its pulse settings editable when reopened.
+        [Fact]
+        public void APulsedRelayShowsItsPulseSettingsEditableWhenReopened()
+        {
+            RelayPanel panel = RelayPanel.Create(0, 10, 8, 2, 1, 0, null);
+            Relay.Create(panel.Id, 0, 10, 1, 1, 0, 2, 1);
+            using (RelayDetailForm form = new RelayDetailForm() { Relay = RelayPanel.GetAllRelayPanels().Single().Relays.Single() })
+            {
+                form.Show();
+                Field<CheckBox>(form, "ckPulsedRelay").Checked = true;
+                Field<CheckBox>(form, "ckONSEC").Checked = true;
+                Field<TextBox>(form, "txtONSEC").Text = "3";
+                DeviceJobsTests.Click(form, "BtnSave_Click")();
+            }
+            using (RelayDetailForm form = new RelayDetailForm() { Relay = RelayPanel.GetAllRelayPanels().Single().Relays.Single() })
+            {
+                form.Show();
+                Assert.True(Field<CheckBox>(form, "ckPulsedRelay").Checked);
+                Assert.True(Field<CheckBox>(form, "ckONSEC").Checked && Field<CheckBox>(form, "ckONSEC").Enabled);
+                Assert.True(Field<CheckBox>(form, "ckNormalRelay").Enabled && Field<TextBox>(form, "txtONSEC").Enabled);
+                Assert.Equal("3", Field<TextBox>(form, "txtONSEC").Text);
+            }
         }
 
         // A project kept with the 24-hour clock shows its 16:44 sunset so when it is opened again.

@@ -97,9 +97,21 @@ namespace PCconfigToolApp.UI.Base
 			base.OnBindingContextChanged(e);
 		}
 
+		// The list that the grid's columns were last bound to.
+		private object boundList;
+
+		/// <summary>
+		/// Mono's DataGrid also moves before its columns read a new list; the DataView swallows the
+		/// throw, and the grid then takes no more clicks. Its columns are bound to a new list first.
+		/// </summary>
 		void DataSource_PositionChanged(object sender, System.EventArgs e)
 		{
 			BindingSource source = (BindingSource)sender;
+			if (source.List != boundList)
+			{
+				boundList = source.List;
+				source.ResetBindings(true);
+			}
 			try
 			{
 				if (source.Count > 0)

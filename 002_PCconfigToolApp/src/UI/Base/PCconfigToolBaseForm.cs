@@ -73,11 +73,12 @@ namespace PCconfigToolApp.UI.Base
             newForm.Show();
 
             // Mono raises no Activated on the form below when the focus went back to it before
-            // the child closed, and the lists refresh on Activated.
+            // the child closed, and the lists refresh on Activated; not once its window is gone,
+            // as when the main window closes.
             previousForm.activated = false;
             newForm.Disposed += delegate
             {
-                if (!previousForm.activated && !previousForm.IsDisposed && previousForm.Visible)
+                if (!previousForm.activated && previousForm.IsHandleCreated && previousForm.Visible)
                     previousForm.OnActivated(EventArgs.Empty);
             };
         }

@@ -698,7 +698,8 @@ namespace PCconfigToolApp.UI.Configuring
             this.ckPulsedRelay.Size = new Size(0x8a, 0x12);
             this.ckPulsedRelay.TabIndex = 5;
             this.ckPulsedRelay.Text = "Pulsed Relay";
-            this.ckPulsedRelay.CheckStateChanged += new EventHandler(this.ckPulsedRelay_CheckStateChanged);
+            // On CheckedChanged, as Mono raises no CheckStateChanged when Checked is set in code.
+            this.ckPulsedRelay.CheckedChanged += new EventHandler(this.ckPulsedRelay_CheckStateChanged);
             this.tabControl.Anchor = AnchorStyles.Top | AnchorStyles.Bottom | AnchorStyles.Left | AnchorStyles.Right;
             this.tabControl.Controls.Add(this.tabRelayDetails);
             this.tabControl.Controls.Add(this.tabDemandResponse);
@@ -804,7 +805,7 @@ namespace PCconfigToolApp.UI.Configuring
             this.chkDREnabled.Size = new Size(0xd4, 20);
             this.chkDREnabled.TabIndex = 15;
             this.chkDREnabled.Text = "Enabled";
-            this.chkDREnabled.CheckStateChanged += new EventHandler(this.chkDREnabled_CheckStateChanged);
+            this.chkDREnabled.CheckedChanged += new EventHandler(this.chkDREnabled_CheckStateChanged);
             this.domainUpDownStrategy1.Enabled = false;
             this.domainUpDownStrategy1.Location = new Point(0xad, 0x70);
             this.domainUpDownStrategy1.Name = "domainUpDownStrategy1";
