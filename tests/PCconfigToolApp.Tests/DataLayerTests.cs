@@ -70,6 +70,32 @@ namespace PCconfigToolApp.Tests
             Assert.False(ChannelInfo.IsChannelNumberAssigned(5));
         }
 
+        // A calendar, area or group made after one was deleted takes its freed id, and nothing of the old one.
+        [Fact]
+        public void DeletedCalendarAreaAndGroupLeaveNothingToTheNextOneMade()
+        {
+            Calendar holidays = Calendar.Create("Holidays");
+            holidays.ToggleCalendarDate(new DateTime(2026, 12, 10));
+            holidays.Delete();
+            Calendar closures = Calendar.Create("Closures");
+            Assert.Equal(holidays.Id, closures.Id);
+            Assert.Empty(closures.CalendarDates);
+
+            Area storage = Area.Create("Storage", false);
+            storage.AssignSchedule(Schedule.Create());
+            storage.Delete();
+            Area kitchen = Area.Create("Kitchen", false);
+            Assert.Equal(storage.Id, kitchen.Id);
+            Assert.Empty(kitchen.Schedules);
+
+            Group stairs = Group.Create();
+            GroupChannelRange.Create(stairs.Id, 1, 4, 0);
+            stairs.Delete();
+            Group hall = Group.Create();
+            Assert.Equal(stairs.Id, hall.Id);
+            Assert.Empty(hall.Ranges);
+        }
+
         // A parameter written without @, against the time zones of the system database.
         [Fact]
         public void TimeZoneIsFoundByItsStandardName()

@@ -1025,6 +1025,8 @@ namespace PCconfigToolApp.Entities
                     this.Id
                 };
             DBMgr.ExecNonQuery(sql, sqlParamNames, sqlParamValues);
+            // The area leaves its schedules; the controllers forgot it with DeleteArea.
+            DBMgr.ExecNonQuery(@"DELETE ScheduleAreas WHERE AreaId = @areaId", sqlParamNames, sqlParamValues);
 
             if (!ConfigurationMgr.isImportProcessing)
             {

@@ -141,8 +141,7 @@ namespace PCconfigToolApp.Entities {
         }
 
         /// <summary>
-        /// The calendar is removed from the controller first. This statement deletes only the
-        /// Calendar row; its CalendarDates rows are not touched here.
+        /// The calendar is removed from the controller first, then its dates and its row.
         /// </summary>
         public int Delete() {
             CommunicationMgr.DeleteCalendar((byte)Id);
@@ -151,6 +150,7 @@ namespace PCconfigToolApp.Entities {
 
             List<string> paramNames = new List<string> { "@calId" };
             List<object> paramValues = new List<object> { Id };
+            DBMgr.ExecNonQuery(@"DELETE CalendarDates WHERE CalendarId=@calId", paramNames, paramValues);
 
             int rowsAffected = DBMgr.ExecNonQuery(query, paramNames, paramValues);
 

@@ -140,6 +140,7 @@ namespace PCconfigToolApp.Entities {
             Description = rs["DRCSmartPackDescription"] == DBNull.Value ? string.Empty : ((string)rs["DRCSmartPackDescription"]).Trim(),
             Size = (Byte)rs["DRCSmartPackSize"],
             PortChannelNumber = (int)rs["ChannelNumber"] + 1,
+            StartingChannelNumber = (int)rs["ChannelNumber"],
             ChannelNumberRange = ((int)rs["ChannelNumber"] + 1).ToString() + " - " + ((int)rs["ChannelNumber"] + (Byte)rs["DRCSmartPackSize"]).ToString(),
             Subnet = (byte)rs["LumacanSubnet"],
             NodeId = (byte)rs["LumacanNodeId"],

@@ -342,8 +342,8 @@ namespace PCconfigToolApp.Entities
         /// </summary>
         public void Delete()
         {
-            // Each range is removed from the controller before the group itself. Only the Groups
-            // row is deleted locally here, and the GroupChannelRange rows are left in place.
+            // Each range is removed from the controller before the group itself, then the
+            // group's ranges and its row locally.
             foreach (GroupChannelRange range in Ranges.Values)
             {
                 CommunicationMgr.DeleteGroupChannelRange((short)range.GroupId, range.RangeIndex);
@@ -364,6 +364,7 @@ namespace PCconfigToolApp.Entities
                     };
 
             DBMgr.ExecNonQuery(deleteQuery, parameters, values);
+            DBMgr.ExecNonQuery("DELETE GroupChannelRange WHERE GroupId = @groupId", parameters, values);
             // The count is read after the local delete, so the controller receives the reduced
             // total.
             CommunicationMgr.UpdateGroupCount(GetGroupCount());
