@@ -6,6 +6,7 @@ using PCconfigToolApp.Entities;
 using PCconfigToolApp.UI;
 using PCconfigToolApp.UI.Base;
 using PCconfigToolApp.UI.Configuring;
+using PCconfigToolApp.UI.Configuring.Areas;
 using PCconfigToolApp.UI.Controlling;
 using Xunit;
 
@@ -158,6 +159,28 @@ namespace PCconfigToolApp.Tests
                 Assert.True(Field<CheckBox>(form, "ckNormalRelay").Enabled && Field<TextBox>(form, "txtONSEC").Enabled);
                 Assert.Equal("3", Field<TextBox>(form, "txtONSEC").Text);
             }
+        }
+
+        // OCC tab: Add lists the sensors in no area, and the one chosen joins the area's list.
+        [Fact]
+        public void OccupancySensorAddedFromTheOccTabJoinsTheArea()
+        {
+            AIBoard.Create(0, 20, 8, 1, 0, 0);
+            OccSensor.Create(AIBoard.GetAllAIBoards().Single(), 1, "Hall sensor", 3, 1, DeviceType.OccupancySensor, 50);
+            ConfigurationMgr.CurrentArea = Area.Create("Kitchen", false);
+            using (AreaOccSensorListForm form = new AreaOccSensorListForm())
+            {
+                form.Show();
+                DeviceJobsTests.Click(form, "BtnAdd_Click")();
+                using (Form add = Application.OpenForms.OfType<AreaOccSensorAddForm>().Single())
+                {
+                    Assert.Equal("Hall sensor", Field<BindingSource>(add, "bindingSourceOccSensors").OfType<OccSensor>().Single().Description);
+                    DeviceJobsTests.Click(add, "dgOccSensors_DoubleClick")();
+                }
+                Assert.Equal("Hall sensor", Field<BindingSource>(form, "bindingSourceOccSensors").OfType<OccSensor>().Single().Description);
+            }
+            Assert.Empty(OccSensor.GetAvailableOccSensors());
+            Assert.Equal(1, Area.GetAllAreas().Single().OccSensors.Single().Port);
         }
 
         // A project kept with the 24-hour clock shows its 16:44 sunset so when it is opened again.

@@ -33,6 +33,7 @@ namespace PCconfigToolApp.UI.Configuring.Areas
             this.lblArea = new System.Windows.Forms.Label();
             this.bindingSourceOccSensors = new System.Windows.Forms.BindingSource(this.components);
             this.dgOccSensors = new PCconfigToolApp.UI.Base.PCconfigToolBaseDataGrid();
+            this.btnAdd = new System.Windows.Forms.Button();
             this.btnEdit = new System.Windows.Forms.Button();
             this.btnDelete = new System.Windows.Forms.Button();
             this.areaNavigationUC1 = new PCconfigToolApp.UI.UserControls.AreaNavigationUC();
@@ -80,23 +81,33 @@ namespace PCconfigToolApp.UI.Configuring.Areas
             this.dgOccSensors.DoubleClick += new System.EventHandler(this.DgOccSensors_Click);
             this.dgOccSensors.Resize += new System.EventHandler(this.dgOccSensors_Resize);
             // 
+            // btnAdd
+            // 
+            this.btnAdd.Anchor = System.Windows.Forms.AnchorStyles.Bottom;
+            this.btnAdd.Location = new System.Drawing.Point(177, 376);
+            this.btnAdd.Name = "btnAdd";
+            this.btnAdd.Size = new System.Drawing.Size(65, 20);
+            this.btnAdd.TabIndex = 1;
+            this.btnAdd.Text = "Add";
+            this.btnAdd.Click += new System.EventHandler(this.BtnAdd_Click);
+            // 
             // btnEdit
             // 
             this.btnEdit.Anchor = System.Windows.Forms.AnchorStyles.Bottom;
-            this.btnEdit.Location = new System.Drawing.Point(210, 376);
+            this.btnEdit.Location = new System.Drawing.Point(242, 376);
             this.btnEdit.Name = "btnEdit";
             this.btnEdit.Size = new System.Drawing.Size(65, 20);
-            this.btnEdit.TabIndex = 1;
+            this.btnEdit.TabIndex = 2;
             this.btnEdit.Text = "Edit";
             this.btnEdit.Click += new System.EventHandler(this.DgOccSensors_Click);
             // 
             // btnDelete
             // 
             this.btnDelete.Anchor = System.Windows.Forms.AnchorStyles.Bottom;
-            this.btnDelete.Location = new System.Drawing.Point(275, 376);
+            this.btnDelete.Location = new System.Drawing.Point(307, 376);
             this.btnDelete.Name = "btnDelete";
             this.btnDelete.Size = new System.Drawing.Size(65, 20);
-            this.btnDelete.TabIndex = 2;
+            this.btnDelete.TabIndex = 3;
             this.btnDelete.Text = "Delete";
             this.btnDelete.Click += new System.EventHandler(this.BtnDelete_Click);
             // 
@@ -119,6 +130,7 @@ namespace PCconfigToolApp.UI.Configuring.Areas
             this.Controls.Add(this.lblArea);
             this.Controls.Add(this.lblOccSensors);
             this.Controls.Add(this.dgOccSensors);
+            this.Controls.Add(this.btnAdd);
             this.Controls.Add(this.btnEdit);
             this.Controls.Add(this.btnDelete);
             this.MaximizeBox = false;
@@ -129,6 +141,7 @@ namespace PCconfigToolApp.UI.Configuring.Areas
             this.Text = "";
             this.Activated += new System.EventHandler(this.AreaOccSensorListForm_Activated);
             this.Controls.SetChildIndex(this.btnDelete, 0);
+            this.Controls.SetChildIndex(this.btnAdd, 0);
             this.Controls.SetChildIndex(this.btnEdit, 0);
             this.Controls.SetChildIndex(this.dgOccSensors, 0);
             this.Controls.SetChildIndex(this.lblOccSensors, 0);
@@ -148,6 +161,7 @@ namespace PCconfigToolApp.UI.Configuring.Areas
         private System.Windows.Forms.Label lblArea;
         private PCconfigToolApp.UI.Base.PCconfigToolBaseDataGrid dgOccSensors;
         private System.Windows.Forms.BindingSource bindingSourceOccSensors;
+        private System.Windows.Forms.Button btnAdd;
         private System.Windows.Forms.Button btnEdit;
         private System.Windows.Forms.Button btnDelete;
         private PCconfigToolApp.UI.UserControls.AreaNavigationUC areaNavigationUC1;

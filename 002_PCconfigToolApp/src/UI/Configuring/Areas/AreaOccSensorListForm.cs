@@ -4,11 +4,12 @@ using System.Windows.Forms;
 using PCconfigToolApp.Entities;
 using PCconfigToolApp.Exceptions;
 using PCconfigToolApp.UI.Base;
+using PCconfigToolApp.UI.StringResources;
 
 namespace PCconfigToolApp.UI.Configuring.Areas
 {
     /// <summary>
-    /// Lists the occupancy sensors assigned to ConfigurationMgr.CurrentArea.
+    /// Lists the occupancy sensors assigned to ConfigurationMgr.CurrentArea, and adds more.
     /// </summary>
     public partial class AreaOccSensorListForm : PCconfigToolBaseForm
     {
@@ -62,6 +63,19 @@ namespace PCconfigToolApp.UI.Configuring.Areas
                 form.OccSensor = (OccSensor)bindingSourceOccSensors.Current;
                 openNewForm(this, form);
             }
+        }
+
+        private void BtnAdd_Click(object sender, EventArgs e)
+        {
+            // The same 16-device limit as the other area lists.
+            if (ConfigurationMgr.CurrentArea.DeviceCount >= 16)
+            {
+                MessageBoxHelper.PrepToCenterMessageBoxOnForm(this);
+                MessageBox.Show(string.Format(ConfigResources.MaxAreaDevicesExceeded, (byte)16), string.Empty,
+                    MessageBoxButtons.OK, MessageBoxIcon.Exclamation, MessageBoxDefaultButton.Button1);
+                return;
+            }
+            openNewForm(this, new AreaOccSensorAddForm());
         }
 
         private void BtnDelete_Click(object sender, EventArgs e)
