@@ -32,17 +32,7 @@ namespace PCconfigToolApp.Tests
         public DeviceBus()
         {
             Environment.SetEnvironmentVariable("CANLIB_PORT", "47871");
-            string dir = AppDomain.CurrentDomain.BaseDirectory;
-            ProcessStartInfo info = new ProcessStartInfo("mono", "\"" + Path.Combine(dir, "LumaCANDevice.exe") + "\" \"" + Path.Combine(dir, "devices.txt") + "\"");
-            info.UseShellExecute = false;
-            info.RedirectStandardOutput = true;
-            info.EnvironmentVariables["CANLIB_PORT"] = "47871";
-            device = Process.Start(info);
-            device.OutputDataReceived += (sender, e) => { lock (Frames) Frames.Add(e.Data); };
-            device.BeginOutputReadLine();
-            Stopwatch watch = Stopwatch.StartNew();
-            while (!Frames.Contains("on the bus") && watch.Elapsed.TotalSeconds < 20)
-                Thread.Sleep(20);
+            device = Play(Path.Combine(AppDomain.CurrentDomain.BaseDirectory, "devices.txt"));
 
             PCconfigToolBaseForm.CommChecked = true;
             PCconfigToolBaseForm.CommReady = true;
@@ -51,6 +41,26 @@ namespace PCconfigToolApp.Tests
             PCconfigToolBaseForm.lumacan.usingnetwork = false;
             PCconfigToolBaseForm.lumacan.usingkvasser = true;
             PCconfigToolBaseForm.lumacan.InitializeNetwork();
+        }
+
+        /// <summary>
+        /// A device stand-in playing the devices of the file on this bus; what it prints goes to Frames.
+        /// </summary>
+        public Process Play(string devices)
+        {
+            Func<int> started = () => { lock (Frames) return Frames.Count(frame => frame == "on the bus"); };
+            int before = started();
+            ProcessStartInfo info = new ProcessStartInfo("mono", "\"" + Path.Combine(AppDomain.CurrentDomain.BaseDirectory, "LumaCANDevice.exe") + "\" \"" + devices + "\"");
+            info.UseShellExecute = false;
+            info.RedirectStandardOutput = true;
+            info.EnvironmentVariables["CANLIB_PORT"] = "47871";
+            Process process = Process.Start(info);
+            process.OutputDataReceived += (sender, e) => { lock (Frames) Frames.Add(e.Data); };
+            process.BeginOutputReadLine();
+            Stopwatch watch = Stopwatch.StartNew();
+            while (started() == before && watch.Elapsed.TotalSeconds < 20)
+                Thread.Sleep(20);
+            return process;
         }
 
         /// <summary>
@@ -231,6 +241,71 @@ namespace PCconfigToolApp.Tests
             Assert.Equal("0:12", panel.Subnet + ":" + panel.NodeId);
             lock (bus.Frames)
                 Assert.Equal(heard, bus.Frames.Count);
+        }
+
+        // Blink time, emergency action and a demand-response strategy set in System Defaults reach
+        // the panel and are shown again when the form is opened again.
+        [Fact]
+        public void SystemDefaultsAreWrittenToThePanelAndShownAgain()
+        {
+            NetworkInventory();
+            string[] names = { "domainUpDownBlinkTime", "domainUpDownEmergencyAction", "domainUpDownNonDimS1" };
+            // The panel's lines for the system-wide blink time, emergency action and non-dimming strategies.
+            string[] lines = { "06-FF-FC-00-00-01-02 = ", "05-FF-FC-00-00-02 = ", "06-FF-FC-00-00-05-03 = 03-" };
+            string chosen;
+            using (SystemDefaultsForm form = new SystemDefaultsForm())
+            {
+                form.Show();
+                DomainUpDown[] boxes = names.Select(name => FormTests.Field<DomainUpDown>(form, name)).ToArray();
+                for (int i = 0; i < boxes.Length; i++)
+                {
+                    boxes[i].SelectedIndex = (boxes[i].SelectedIndex + 1) % boxes[i].Items.Count;
+                    lines[i] += ((HandheldUpDownItem)boxes[i].SelectedItem).ShortKey.ToString("X2");
+                }
+                chosen = string.Join(",", boxes.Select(box => box.Text));
+                DeviceBus.Run(Click(form, "BtnSave_Click"), () => lines.All(line => { lock (bus.Frames) return bus.Frames.Any(frame => frame != null && frame.Contains(line)); }), 20);
+            }
+            using (SystemDefaultsForm form = new SystemDefaultsForm())
+            {
+                form.Show();
+                Assert.Equal(chosen, string.Join(",", names.Select(name => FormTests.Field<DomainUpDown>(form, name).Text)));
+            }
+        }
+
+        // Save Configuration clears the dirty flag of each database on the panel, which acknowledges each.
+        [Fact]
+        public void SaveConfigurationIsAcknowledgedByThePanel()
+        {
+            NetworkInventory();
+            using (ProjectToolsForm form = new ProjectToolsForm())
+            {
+                form.Show();
+                // Each write waits for its acknowledgement; the last database's is heard only when all were.
+                DeviceBus.Run(Click(form, "BtnSaveConfig_Click"), () => Heard("tx cmd 76 from 10: 03-FF-F8-C9-00"), 20);
+            }
+        }
+
+        // Temporary PTM: of the panels discovered, the one chosen becomes time master and the other stops being one.
+        [Fact]
+        public void TemporaryPtmMakesTheChosenPanelTimeMasterAndTheOtherNot()
+        {
+            File.WriteAllText(folder + "panel.txt", "1 1 0 11 2.1.0 8-15 second panel\n");
+            Process second = bus.Play(folder + "panel.txt");
+            try
+            {
+                using (ChangeTimeMasterForm form = new ChangeTimeMasterForm())
+                {
+                    form.Show();
+                    Click(form, "btnDiscover_Click")();
+                    FormTests.Field<DomainUpDown>(form, "cbRealyCabinates").Text = "11";
+                    // IsTimeMaster of node 11 (0B) set, of node 10 (0A) cleared.
+                    DeviceBus.Run(Click(form, "btnSetPTM_Click_1"), () => Heard("FC-00-0B-00-64-93 = 01") && Heard("FC-00-0A-00-64-93 = 00"), 10);
+                }
+            }
+            finally
+            {
+                second.Kill();
+            }
         }
 
         [Fact]

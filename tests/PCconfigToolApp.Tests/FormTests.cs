@@ -1,4 +1,5 @@
 using System;
+using System.Collections.Generic;
 using System.Linq;
 using System.Reflection;
 using System.Windows.Forms;
@@ -8,6 +9,8 @@ using PCconfigToolApp.UI.Base;
 using PCconfigToolApp.UI.Configuring;
 using PCconfigToolApp.UI.Configuring.Areas;
 using PCconfigToolApp.UI.Controlling;
+using PCconfigToolApp.UI.StringResources;
+using PCconfigToolApp.UI.UserControls;
 using Xunit;
 
 namespace PCconfigToolApp.Tests
@@ -27,7 +30,7 @@ namespace PCconfigToolApp.Tests
             Project.LoadProject(Project.Create("Lobby", 3));
         }
 
-        private static T Field<T>(object form, string name)
+        internal static T Field<T>(object form, string name)
         {
             return (T)form.GetType().GetField(name, BindingFlags.Instance | BindingFlags.NonPublic | BindingFlags.Public).GetValue(form);
         }
@@ -51,6 +54,110 @@ namespace PCconfigToolApp.Tests
             }
         }
     
+        // Runs the action, closing each message box it shows; returns their texts.
+        private static List<string> Messages(Action action)
+        {
+            List<string> texts = new List<string>();
+            Timer close = new Timer() { Interval = 100 };
+            close.Tick += delegate
+            {
+                foreach (Form box in Application.OpenForms.Cast<Form>().Where(f => f.GetType().Name == "MessageBoxForm").ToList())
+                {
+                    texts.Add((string)box.GetType().GetField("msgbox_text", BindingFlags.Instance | BindingFlags.NonPublic).GetValue(box));
+                    box.Close();
+                }
+            };
+            close.Start();
+            action();
+            close.Stop();
+            return texts;
+        }
+
+        // The range form of a group, opened by Add, given channels and OK'd; returns what it said.
+        private static List<string> AddRange(GroupDetailForm form, int start, int stop)
+        {
+            DeviceJobsTests.Click(form, "BtnAdd_Click")();
+            using (Form range = Application.OpenForms.OfType<GroupChannelRangeForm>().Single())
+            {
+                Field<NumericUpDown>(range, "numericUpDownRangeStart").Value = start;
+                Field<NumericUpDown>(range, "numericUpDownRangeStop").Value = stop;
+                return Messages(DeviceJobsTests.Click(range, "BtnOK_Click"));
+            }
+        }
+
+        // A range over the panel's four relays is kept; one over channels no relay has is refused.
+        [Fact]
+        public void GroupKeepsARangeOfRelaysThatExistAndRefusesOneOfMissingChannels()
+        {
+            RelayPanel panel = RelayPanel.Create(0, 10, 8, 2, 1, 0, null);
+            for (byte port = 1; port <= 4; port++)
+            {
+                Relay.Create(panel.Id, 0, 10, port, 0, 0, 2, 1);
+            }
+            using (GroupDetailForm form = new GroupDetailForm() { Group = Group.Create() })
+            {
+                form.Show();
+                Field<TextBox>(form, "tbDescription").Text = "Stairs";
+                Assert.Empty(AddRange(form, 1, 4));
+                Assert.Equal(new[] { ConfigResources.ChannelRangeChannelsNotAssigned }, AddRange(form, 5, 6));
+                DeviceJobsTests.Click(form, "BtnOK_Click")();
+            }
+            Group stairs = Group.GetAllGroups().Single();
+            Assert.Equal("Stairs", stairs.Description);
+            Assert.Equal("1-4", string.Join(",", stairs.Ranges.Values.Select(range => range.RangeStartDisplay + "-" + range.RangeStopDisplay)));
+        }
+
+        // A day clicked and two quick-filled are bold again when the calendar is opened again.
+        [Fact]
+        public void CalendarShowsItsClickedAndQuickFilledDaysWhenOpenedAgain()
+        {
+            DateTime month = new DateTime(DateTime.Today.Year, DateTime.Today.Month, 1);
+            using (CalendarDetailForm form = new CalendarDetailForm())
+            {
+                form.Show();
+                Field<MindFusion.Scheduling.Compact.Calendar>(form, "calendarMindFusion").Selection.Set(month.AddDays(9));
+                DeviceJobsTests.Click(form, "calendarMindFusion_Click")();
+                DeviceJobsTests.Click(form, "BtnAddQuickFill_Click")();
+                using (Form fill = Application.OpenForms.OfType<CalendarQuickFillForm>().Single())
+                {
+                    DateRangeUC range = Field<DateRangeUC>(fill, "dateRangeUCRange");
+                    range.StartDate = new HDUDateStruct() { Month = (byte)month.Month, Day = 20, Year = (short)month.Year };
+                    range.EndDate = new HDUDateStruct() { Month = (byte)month.Month, Day = 21, Year = (short)month.Year };
+                    DeviceJobsTests.Click(fill, "BtnUpdate_Click")();
+                }
+                Field<TextBox>(form, "tbName").Text = "Holidays";
+                DeviceJobsTests.Click(form, "BtnSave_Click")();
+            }
+            using (CalendarDetailForm form = new CalendarDetailForm() { Calendar = Calendar.GetAllCalendars().Single() })
+            {
+                form.Show();
+                var days = Field<MindFusion.Scheduling.Compact.Calendar>(form, "calendarMindFusion").DayStyles.Cast<MindFusion.Scheduling.Compact.DateStyle>()
+                    .Where(style => style.Style.HeaderFont.Bold).Select(style => style.From.Day + "-" + style.To.Day);
+                Assert.Equal(new[] { "10-10", "20-21" }, days.OrderBy(day => day.Length).ThenBy(day => day));
+            }
+        }
+
+        // The language chosen is the one selected when the form is opened again.
+        [Fact]
+        public void LanguageChosenIsShownAgain()
+        {
+            user.Default.Language = string.Empty;
+            user.Default.Save();
+            using (LanguageDefaultsForm form = new LanguageDefaultsForm())
+            {
+                form.Show();
+                ComboBox languages = Field<ComboBox>(form, "comboBoxLanguage");
+                languages.SelectedIndex = languages.Items.Count - 1;
+                DeviceJobsTests.Click(form, "BtnOK_Click")();
+            }
+            user.Default.Reload();
+            using (LanguageDefaultsForm form = new LanguageDefaultsForm())
+            {
+                form.Show();
+                Assert.Equal("en-US", ((System.Globalization.CultureInfo)Field<ComboBox>(form, "comboBoxLanguage").SelectedItem).Name);
+            }
+        }
+
         // The relays under a tree's panel nodes.
         private static string Relays(TreeView tree)
         {
