@@ -69,23 +69,39 @@ namespace PCconfigToolApp.Tests
         /// </summary>
         public static void Run(Action action, Func<bool> done, int seconds)
         {
-            System.Windows.Forms.Timer answer = new System.Windows.Forms.Timer() { Interval = 200 };
-            answer.Tick += delegate
+            Messages(delegate
+            {
+                // The form loads first: a load asks the bus for the PTM, which can take seconds.
+                action();
+                Stopwatch watch = Stopwatch.StartNew();
+                while (!done() && watch.Elapsed.TotalSeconds < seconds)
+                {
+                    Application.DoEvents();
+                    Thread.Sleep(20);
+                }
+            });
+            Assert.True(done(), "not done in " + seconds + " s");
+        }
+
+        /// <summary>
+        /// Runs the action, closing each message box it shows; returns their texts.
+        /// </summary>
+        public static List<string> Messages(Action action)
+        {
+            List<string> texts = new List<string>();
+            System.Windows.Forms.Timer close = new System.Windows.Forms.Timer() { Interval = 100 };
+            close.Tick += delegate
             {
                 foreach (Form box in Application.OpenForms.Cast<Form>().Where(f => f.GetType().Name == "MessageBoxForm").ToList())
+                {
+                    texts.Add((string)box.GetType().GetField("msgbox_text", BindingFlags.Instance | BindingFlags.NonPublic).GetValue(box));
                     box.Close();
+                }
             };
-            answer.Start();
-            // The form loads first: a load asks the bus for the PTM, which can take seconds.
+            close.Start();
             action();
-            Stopwatch watch = Stopwatch.StartNew();
-            while (!done() && watch.Elapsed.TotalSeconds < seconds)
-            {
-                Application.DoEvents();
-                Thread.Sleep(20);
-            }
-            answer.Stop();
-            Assert.True(done(), "not done in " + seconds + " s");
+            close.Stop();
+            return texts;
         }
 
         // The other tests work without a network.

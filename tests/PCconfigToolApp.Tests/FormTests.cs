@@ -54,25 +54,6 @@ namespace PCconfigToolApp.Tests
             }
         }
     
-        // Runs the action, closing each message box it shows; returns their texts.
-        private static List<string> Messages(Action action)
-        {
-            List<string> texts = new List<string>();
-            Timer close = new Timer() { Interval = 100 };
-            close.Tick += delegate
-            {
-                foreach (Form box in Application.OpenForms.Cast<Form>().Where(f => f.GetType().Name == "MessageBoxForm").ToList())
-                {
-                    texts.Add((string)box.GetType().GetField("msgbox_text", BindingFlags.Instance | BindingFlags.NonPublic).GetValue(box));
-                    box.Close();
-                }
-            };
-            close.Start();
-            action();
-            close.Stop();
-            return texts;
-        }
-
         // The range form of a group, opened by Add, given channels and OK'd; returns what it said.
         private static List<string> AddRange(GroupDetailForm form, int start, int stop)
         {
@@ -81,7 +62,7 @@ namespace PCconfigToolApp.Tests
             {
                 Field<NumericUpDown>(range, "numericUpDownRangeStart").Value = start;
                 Field<NumericUpDown>(range, "numericUpDownRangeStop").Value = stop;
-                return Messages(DeviceJobsTests.Click(range, "BtnOK_Click"));
+                return DeviceBus.Messages(DeviceJobsTests.Click(range, "BtnOK_Click"));
             }
         }
 

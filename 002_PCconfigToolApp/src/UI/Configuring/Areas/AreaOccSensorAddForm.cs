@@ -23,27 +23,7 @@ namespace PCconfigToolApp.UI.Configuring.Areas
         private void AreaOccSensorAddForm_Load(object sender, EventArgs e)
         {
             bindingSourceOccSensors.DataSource = OccSensor.GetAvailableOccSensors();
-
-            DataGridTableStyle tableStyle = new DataGridTableStyle();
-            // Must match the bound item type's name, or the grid ignores this style.
-            tableStyle.MappingName = "OccSensor";
-
-            DataGridTextBoxColumn idStyle = new DataGridTextBoxColumn();
-            idStyle.MappingName = "UserDefinedId";
-            idStyle.HeaderText = "ID";
-            idStyle.Width = 25;
-            idStyle.NullText = string.Empty;
-            tableStyle.GridColumnStyles.Add(idStyle);
-
-            DataGridTextBoxColumn descStyle = new DataGridTextBoxColumn();
-            descStyle.MappingName = "Description";
-            descStyle.HeaderText = "Description";
-            descStyle.NullText = string.Empty;
-            tableStyle.GridColumnStyles.Add(descStyle);
-
-            dgOccSensors.TableStyles.Clear();
-            dgOccSensors.TableStyles.Add(tableStyle);
-            ConfigurationMgrLocal.resizeDataGridCols(dgOccSensors, new bool[] { true, false });
+            AreaOccSensorListForm.ShowOccSensorColumns(dgOccSensors);
         }
 
         private void BtnCancel_Click(object sender, EventArgs e)

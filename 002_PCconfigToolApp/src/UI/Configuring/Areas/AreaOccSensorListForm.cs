@@ -32,7 +32,14 @@ namespace PCconfigToolApp.UI.Configuring.Areas
             }
             bindingSourceOccSensors.DataSource = list;
             bindingSourceOccSensors.ResetBindings(false);
+            ShowOccSensorColumns(dgOccSensors);
+        }
 
+        /// <summary>
+        /// The ID and description columns of a grid of occupancy sensors, here and on the add form.
+        /// </summary>
+        internal static void ShowOccSensorColumns(PCconfigToolBaseDataGrid grid)
+        {
             DataGridTableStyle tableStyle = new DataGridTableStyle();
             // Must match the bound item type's name, or the grid ignores this style.
             tableStyle.MappingName = "OccSensor";
@@ -50,9 +57,9 @@ namespace PCconfigToolApp.UI.Configuring.Areas
             descStyle.NullText = string.Empty;
             tableStyle.GridColumnStyles.Add(descStyle);
 
-            dgOccSensors.TableStyles.Clear();
-            dgOccSensors.TableStyles.Add(tableStyle);
-            ConfigurationMgrLocal.resizeDataGridCols(dgOccSensors, new bool[] { true, false });
+            grid.TableStyles.Clear();
+            grid.TableStyles.Add(tableStyle);
+            ConfigurationMgrLocal.resizeDataGridCols(grid, new bool[] { true, false });
         }
 
         private void DgOccSensors_Click(object sender, EventArgs e)
