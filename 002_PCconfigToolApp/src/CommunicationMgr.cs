@@ -325,6 +325,7 @@ namespace PCconfigToolApp
                 WriteConfig(SystemDBManagement, Join(LumaCANTranslate.SystemDBManagementSubProps.OperationalDaylightSavingsTime,
                     LumaCANTranslate.SystemDBManagementSubProps.DSTEnabled + i), new[] { dst[i] });
             }
+            WriteSysDBMgmtProperty(new[] { LumaCANTranslate.SystemDBManagementSubProps.HandleTimeZone }, new[] { timeZone.TimeZoneId });
             WriteSysDBMgmtProperty(new[] { LumaCANTranslate.SystemDBManagementSubProps.Is24HourCLockUsed }, new[] { is24HourClockUsed });
             WriteSysDBMgmtProperty(new[] { LumaCANTranslate.SystemDBManagementSubProps.TimezoneDescription },
                 GetNullTerminatedBigEndianUnicodeBytes(timeZone.StandardName));

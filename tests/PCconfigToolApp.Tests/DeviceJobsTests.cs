@@ -181,6 +181,27 @@ namespace PCconfigToolApp.Tests
         public void ExportThenImportIntoAnotherProjectGivesTheSameAreasGroupsAndSchedules()
         {
             NetworkInventory();
+            // System Defaults' demand response, S1 to S3 of each type set apart, and the clock on Central time.
+            string[] strategies = new[] { "NonDim", "Dim", "PhotoTarget" }.SelectMany(type => new[] { 1, 2, 3 }.Select(n => "domainUpDown" + type + "S" + n)).ToArray();
+            Func<string> shown = () =>
+            {
+                using (SystemDefaultsForm form = new SystemDefaultsForm())
+                {
+                    form.Show();
+                    return string.Join(",", strategies.Select(name => FormTests.Field<DomainUpDown>(form, name).Text)) + "; " + Project.Current.TimeZoneStdName;
+                }
+            };
+            using (SystemDefaultsForm form = new SystemDefaultsForm())
+            {
+                form.Show();
+                // Non Dimming has Off and On: On, Off, On; the others their 2nd, 3rd and 4th item.
+                foreach (DomainUpDown box in strategies.Select(name => FormTests.Field<DomainUpDown>(form, name)))
+                    box.SelectedIndex = (box.Name.Last() - '0') % box.Items.Count;
+                DeviceBus.Run(Click(form, "BtnSave_Click"), () => true, 20);
+            }
+            Project.UpdateProject(Project.Current.SelectedCity, Project.Current.Latitude, 6, 30, 18, 45, DateTime.Today,
+                Entities.TimeZone.GetTimeZone("Central Standard Time"), false);
+            string defaults = shown();
             Area.Create("Hall", false);
             Group group = Group.Create();
             group.Description = "Stairs";
@@ -212,6 +233,9 @@ namespace PCconfigToolApp.Tests
             Assert.EndsWith(Project.Current.Id + "-Lobby.sdf", DBMgr.ConnectionString);
             Assert.Equal("1 Hall; 0 Stairs; 1 Weekdays 3/31", exported);
             Assert.Equal(exported, contents());
+            Project.LoadProject(Project.Current.Id);
+            Assert.EndsWith("; Central Standard Time", defaults);
+            Assert.Equal(defaults, shown());
         }
 
         // A line the stand-in printed.

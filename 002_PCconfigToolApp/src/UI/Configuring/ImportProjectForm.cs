@@ -340,12 +340,13 @@ namespace PCconfigToolApp.UI.Configuring
             PCconfigToolApp.Entities.LoadShed.updateLoadShedStrategyType(Convert.ToBoolean(loadShedStrategyType), 0x00);
 
             data = CommunicationMgr.QueryConfigDatabaseProperty(0x00, 0x00, new byte[] { 5, 3 }, new SystemConfigDBSubProps[0], PCconfigToolBaseForm.lumacan);
-            // Index 0 of the reply is skipped, and element i is stored under strategy number i +
-            // 1. For example, data = {x, 7, 9} stores 7 as strategy 2 and 9 as strategy 3, with
-            // 0x00 as the second argument. An empty or one-byte reply inserts nothing.
+            // Index 0 of the reply is the count, and element i is stored under strategy number i,
+            // as System Defaults writes them. For example, data = {2, 7, 9} stores 7 as strategy 1
+            // and 9 as strategy 2, with 0x00 as the second argument. An empty or one-byte reply
+            // inserts nothing.
             for (int i = 1; i < data.Length; i++)
             {
-                PCconfigToolApp.Entities.LoadShed.insertProjectLoadShedStrategy(Convert.ToByte(i + 1), 0x00, data[i]);
+                PCconfigToolApp.Entities.LoadShed.insertProjectLoadShedStrategy(Convert.ToByte(i), 0x00, data[i]);
             }
 
             data = CommunicationMgr.QueryConfigDatabaseProperty(0x00, 0x00, new byte[] { 5, 2 }, new SystemConfigDBSubProps[0], PCconfigToolBaseForm.lumacan);
@@ -360,14 +361,14 @@ namespace PCconfigToolApp.UI.Configuring
             // argument.
             for (int i = 1; i < data.Length; i++)
             {
-                PCconfigToolApp.Entities.LoadShed.insertProjectLoadShedStrategy(Convert.ToByte(i + 1), 0x01, data[i]);
+                PCconfigToolApp.Entities.LoadShed.insertProjectLoadShedStrategy(Convert.ToByte(i), 0x01, data[i]);
             }
 
             data = CommunicationMgr.QueryConfigDatabaseProperty(0x00, 0x00, new byte[] { 5, 5 }, new SystemConfigDBSubProps[0], PCconfigToolBaseForm.lumacan);
             // This uses the same index mapping again, with 0x02 as the second argument.
             for (int i = 1; i < data.Length; i++)
             {
-                PCconfigToolApp.Entities.LoadShed.insertProjectLoadShedStrategy(Convert.ToByte(i + 1), 0x02, data[i]);
+                PCconfigToolApp.Entities.LoadShed.insertProjectLoadShedStrategy(Convert.ToByte(i), 0x02, data[i]);
             }
             #endregion
             
