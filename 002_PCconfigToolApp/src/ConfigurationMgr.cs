@@ -672,7 +672,9 @@ namespace PCconfigToolApp
                     }
                     catch (Exception Ex)
                     {
-
+                        Logger.LogMessage("Network query failed during node discovery: " + Ex.Message);
+                        if (attempt == 1)
+                            throw;
                         continue;
                     }
                     finally
@@ -2376,7 +2378,7 @@ namespace PCconfigToolApp
         public static void PacketEvent(GenericPacket packet)
         {
             var dataArr = packet.Raw.Split(',');
-            if (dataArr.Length > 5)
+            if (dataArr.Length > 8)
             {
                 NetInteraction_NodeReplied(0,
                            (int)packet.SourceID, System.Convert.ToInt32(dataArr[4]), System.Convert.ToInt32(dataArr[5]), System.Convert.ToInt32(dataArr[6]), System.Convert.ToInt32(dataArr[7]), System.Convert.ToInt32(dataArr[8]), 10);
