@@ -490,6 +490,7 @@ namespace PCconfigToolApp
          }
          // sort node ids descending
          nodeIdSorted.Sort((x,y) => y.CompareTo(x));
+         nodeIdSorted = nodeIdSorted.Distinct().ToList();
 
          List<HandheldUpDownItem> items = new List<HandheldUpDownItem>(); //making available nodeIds 
          //filling all available node ids 
@@ -556,6 +557,7 @@ namespace PCconfigToolApp
             }
             // sort node ids descending
             nodeIdSorted.Sort((x, y) => y.CompareTo(x));
+            nodeIdSorted = nodeIdSorted.Distinct().ToList();
 
             List<int> items = new List<int>(); //making available nodeIds 
             //filling all available node ids 
