@@ -231,6 +231,7 @@ namespace PCconfigToolApp.DataAccess
             catch (SqlCeException sql_ex)
             {
                 Logger.LogMessage(GetSqlCeErrorMessages(sql_ex));
+                throw;
             }
         }//CreateProjectDatabase
 
