@@ -55,9 +55,9 @@ namespace PCconfigToolApp
             {
                 return monthResult;
             }
-            // Days are compared only when both years are known; with either year missing, e.g. 5
-            // March vs 9 March, the result is 0.
-            if (Year.HasValue && otherDate.Year.HasValue)
+            // Days are compared whenever both days are known, even with a year missing, e.g. 5
+            // March vs 9 March orders by day.
+            if (Day.HasValue && otherDate.Day.HasValue)
             {
                 return dayResult;
             }
