@@ -409,8 +409,8 @@ namespace PCconfigToolApp.Entities
         { 
             get
             {
-                // Cached after the first read. DeviceCount and Delete read this list only for
-                // load-shed areas, and Delete does not unassign its entries.
+                // Cached after the first read. DeviceCount reads this list only for load-shed
+                // areas, and Delete unassigns its entries.
                 if(loadShedTriggers == null)
                 {
                     loadShedTriggers = new List<LoadShedTrigger>();
@@ -890,8 +890,7 @@ namespace PCconfigToolApp.Entities
                     isLoadShedArea
                 };
 
-            // The load-shed flag is stored in the row, but the returned object only carries Id and
-            // Description.
+            // The load-shed flag is stored in the row and carried by the returned object.
             DBMgr.ExecNonQuery(sql, sqlParamNames, sqlParamValues);
 
             if (!ConfigurationMgr.isImportProcessing)
@@ -902,7 +901,8 @@ namespace PCconfigToolApp.Entities
             Area area = new Area
             {
                 Id = (int)areaId,
-                Description = description
+                Description = description,
+                IsLoadShedArea = isLoadShedArea
             };
 
             return area;
@@ -1009,6 +1009,12 @@ namespace PCconfigToolApp.Entities
             for (int i = this.Photocells.Count - 1; i >= 0; i--)
             {
                 this.Photocells.Values[i].UnassignFromArea(this);
+            }
+
+            // unassign associated load-shed triggers
+            for (int i = this.LoadShedTriggers.Count - 1; i >= 0; i--)
+            {
+                this.LoadShedTriggers[i].UnAssignFromArea(this);
             }
 
             // Devices are unassigned first, while the area still exists on the controllers and in
@@ -1183,8 +1189,8 @@ namespace PCconfigToolApp.Entities
                 }
 
                 // The inner test checks the whole collection, not the loop variable, so the relay
-                // is removed on the first pass. The loop then breaks only when the collection has
-                // become empty.
+                // is removed on the first pass. The loop then breaks at once, since the collection
+                // has been modified.
                 foreach (Relay eachRelay in eachPhotocell.Relays.Values)
                 {
                     if (eachPhotocell.Relays.ContainsKey(relayToUnassign.Description + relayToUnassign.Id))
@@ -1195,10 +1201,7 @@ namespace PCconfigToolApp.Entities
                             eachPhotocell.UpdateTimestamp();
                         }
                         // we need to exit the loop since the collection has been modified
-                        if (eachPhotocell.Relays.Values.Count == 0)
-                        {
-                            break;
-                        }
+                        break;
                     }
                 }
             }
@@ -1354,10 +1357,7 @@ namespace PCconfigToolApp.Entities
                             eachPhotocell.UpdateTimestamp();
                         }    
                         // we need to exit the loop since the collection has been modified
-                        if (eachPhotocell.Relays.Values.Count == 0)
-                        {
-                            break;
-                        }
+                        break;
                     }
                 }
             }
