@@ -291,7 +291,7 @@ namespace PCconfigToolApp.Entities {
             // SpecificDate above.
             CalendarDate calDate = CalendarDate.Create((byte)this.Id, calDateEntryNumber, startDate, endDate, 0, null, null, null);
 
-            this.CalendarDates.Add(calDate);
+            if (calendarDates != null) this.calendarDates.Add(calDate);
         }
 
 
@@ -311,7 +311,7 @@ namespace PCconfigToolApp.Entities {
             // sent to the hardware above.
             CalendarDate calDate = CalendarDate.Create((byte)this.Id, calDateEntryNumber, startDate, endDate, 1, weekOrDay, dayOfWeek, monthOrYear);
 
-            this.CalendarDates.Add(calDate);
+            if (calendarDates != null) this.calendarDates.Add(calDate);
         }
         #region Properties
 
