@@ -921,8 +921,8 @@ namespace PCconfigToolApp.Entities
                 if (drc.Id == DRCSmartPackId)
                 {
                     ChannelInfo.DeleteEntry(drc.NodeId);
-                    // Channel-1 is passed here, while other callers pass Channel itself.
-                    UpdateGroupsWithDRCChange(Channel-1);
+                    // The relay's own channel is passed here, as other callers do.
+                    UpdateGroupsWithDRCChange(Channel);
 
                     drc.Delete();
                 }
