@@ -74,7 +74,7 @@ namespace PCconfigToolApp.Entities {
     }
 
     /// <summary>
-    /// Loads this pack's relays ordered by channel and adds them to the pack's relay list. A reader
+    /// Loads this pack's relays ordered by channel and replaces the pack's relay list with them. A reader
     /// that comes back null gives no rows.
     /// </summary>
     public List<DRCRelay> DRCRelays {
@@ -88,6 +88,7 @@ namespace PCconfigToolApp.Entities {
                                    WHERE    DRCRelay.DRCSmartPackId=@panelId
                                    ORDER BY DRCRelayChannel";
         List<SqlCeParameter> params1 = new List<SqlCeParameter> { new SqlCeParameter("@panelId", this.Id) };
+        this.dRCRelays.Clear();
         using (SqlCeDataReader relayReader = DBMgr.GetQueryReader(sql, params1)) {
           while (relayReader != null && relayReader.Read()) {
             Logger.LogMessage("Retrieving DRCRelay Info DRCSmartPack.DRCRelays.Count : " + dRCRelays.Count);
