@@ -654,13 +654,35 @@ namespace PCconfigToolApp.Entities
         public virtual void UnassignGroup(Group groupToUnassign)
         {
             // create the list of bytes to send to the device
-            List<byte> valuesToSend = new List<byte>() { (byte)0, (byte)0 };
+            List<byte> valuesToSend = new List<byte>();
+
+            // go through the remaining groups of the same dimming type
+            foreach (Group grp in Groups.Values)
+            {
+                if (grp.IsDimmingGroup == groupToUnassign.IsDimmingGroup && (short)grp.Id != (short)groupToUnassign.Id)
+                {
+                    // convert the short to 2 bytes
+                    byte[] source = BitConverter.GetBytes((short)grp.Id);
+
+                    // add the high byte
+                    valuesToSend.Add(source[1]);
+
+                    // add the low byte
+                    valuesToSend.Add(source[0]);
+                }
+            }
+
+            // an empty group list is sent as two zero bytes
+            if (valuesToSend.Count == 0)
+            {
+                valuesToSend.Add((byte)0);
+                valuesToSend.Add((byte)0);
+            }
 
             // get the device address to send to
             byte[] deviceAddressedToSend;
-            // This always sends two zero bytes and not the remaining groups, so every group of the
-            // same dimming type on the device is cleared. The local record removes only the one
-            // group.
+            // This sends the remaining groups of the same dimming type, or two zero bytes when
+            // none remain. The local record removes only the one group.
             if (groupToUnassign.IsDimmingGroup)
             {
                 // This is the same address as the group list that AssignGroup writes for dimming
