@@ -182,6 +182,7 @@ namespace PCconfigToolApp.Entities
                     // removing the Channel Range since its impossible to save it
                     this.Delete();
 					MessageBox.Show("The GroupChannelRange is being deleted since the number of channel ranges has exceeded the limit");
+                    return;
                 }
             }
             this.Save();
