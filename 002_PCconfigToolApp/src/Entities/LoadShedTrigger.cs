@@ -339,7 +339,7 @@ namespace PCconfigToolApp.Entities
 
             // Increse the time stamp after the embedded map has changed.
             CommunicationMgr.WriteDeviceConfigValue(Subnet, NodeId, 0, Port, 
-                SystemConfigDBSubProps.LoopRate, CommunicationMgr.GetTimeBytes());
+                SystemConfigDBSubProps.SoftwareRev, CommunicationMgr.GetTimeBytes());
 
 			ImportIntoArea(areaToAssignTo, entryNumber);
         }
@@ -449,7 +449,7 @@ namespace PCconfigToolApp.Entities
 
 			// Increse the time stamp after an embedded mapping/config has changed.
 			CommunicationMgr.WriteDeviceConfigValue(Subnet, NodeId, 0, Port, 
-				SystemConfigDBSubProps.LoopRate, CommunicationMgr.GetTimeBytes());
+				SystemConfigDBSubProps.SoftwareRev, CommunicationMgr.GetTimeBytes());
 		}
 	}
 }
