@@ -716,7 +716,7 @@ namespace PCconfigToolApp.Entities
             {
                 // output the closed loop setting
                 dbAddress = new byte[] { pc.Subnet, pc.NodeId, 0, pc.Port, (byte)SystemConfigDBSubProps.Timer, (byte)SystemConfigPhotocellConfigDBSubProps.ClosedLoop };
-                CommunicationMgr.WriteDeviceConfigValue(dbAddress, new byte[] { pc.Type == DeviceType.OpenLoopPhotocell ? (byte)1 : (byte)0 });
+                CommunicationMgr.WriteDeviceConfigValue(dbAddress, new byte[] { pc.Type == DeviceType.ClosedLoopPhotocell ? (byte)1 : (byte)0 });
 
                 // output the Daylight Harvesting Speed
                 dbAddress = new byte[] { pc.Subnet, pc.NodeId, 0, pc.Port, (byte)SystemConfigDBSubProps.Timer, (byte)SystemConfigPhotocellConfigDBSubProps.DaylightHarvestingSpeed};
