@@ -665,11 +665,16 @@ namespace PCconfigToolApp.Entities
             // being requested to unassign, and add the list to an array.
             List<Int16> relaysToAssign = new List<Int16>();
 
-            // Only standard relays are listed here. The payload replaces the zone's whole relay
+            // Standard and DRC relay channels are both listed here. The payload replaces the zone's whole relay
             // list on the device.
             foreach (Relay r in this.Relays.Values)
             {
                 relaysToAssign.Add((Int16)r.Channel);
+            }
+
+            foreach (DRCRelay drcRelay in this.DRCRelays.Values)
+            {
+                relaysToAssign.Add((Int16)drcRelay.Channel);
             }
 
             // This removes the first entry with a matching channel only.
@@ -863,10 +868,15 @@ namespace PCconfigToolApp.Entities
             // being requested to unassign, and add the list to a list.
             List<Int16> drcRelaysToAssign = new List<Int16>();
 
-            // Only DRC relay channels are listed here, not standard relays.
+            // DRC relay channels are listed first, followed by standard relays.
             foreach (DRCRelay dr in this.DRCRelays.Values)
             {
                 drcRelaysToAssign.Add((Int16)dr.Channel);
+            }
+
+            foreach (Relay relay in this.Relays.Values)
+            {
+                drcRelaysToAssign.Add((Int16)relay.Channel);
             }
 
             drcRelaysToAssign.Remove((Int16)drcRelayToUnassign.Channel);
