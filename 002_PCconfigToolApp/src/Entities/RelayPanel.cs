@@ -849,9 +849,8 @@ namespace PCconfigToolApp.Entities
                 {
                     if (panel.Id != this.Id)
                     {
-                        // This write uses subnet 0 and the panel's node id rather than the panel's
-                        // own subnet.
-                        CommunicationMgr.WriteDeviceConfigValue((byte)0, Convert.ToByte(panel.NodeId), 0,
+                        // This write uses the panel's own subnet and node id.
+                        CommunicationMgr.WriteDeviceConfigValue(panel.Subnet, Convert.ToByte(panel.NodeId), 0,
                             (byte)SystemConfigBroadcastType.RelayPanelConfig, SystemConfigDBSubProps.RPIsPermanentTimeMaster, new byte[] { 0 });
                     }
                 }
