@@ -609,7 +609,7 @@ namespace PCconfigToolApp.Entities
             Agenda.GetAgenda(agendaId).Delete();
 
             // Memory
-            calendars.Remove(calendarToUnassign);
+            this.Calendars.Remove(calendarToUnassign);
         }
 
         /// <summary>
@@ -618,7 +618,7 @@ namespace PCconfigToolApp.Entities
         public void AssignArea(Area areaToAssign)
         {
             // Memory
-            areas.Add(areaToAssign);
+            this.Areas.Add(areaToAssign);
 
             // Have the area update itself
             areaToAssign.AssignSchedule(this);
@@ -627,7 +627,7 @@ namespace PCconfigToolApp.Entities
         public void UnassignArea(Area areaToUnassign)
         {
             // Memory
-            areas.Remove(areaToUnassign);
+            this.Areas.Remove(areaToUnassign);
 
             // Have the area update itself
             areaToUnassign.UnassignSchedule(this);
