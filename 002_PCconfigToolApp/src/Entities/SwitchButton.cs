@@ -613,10 +613,12 @@ namespace PCconfigToolApp.Entities
                 // Returns null when no row matches the id in the table chosen by type.
                 if (drg.Read())
                 {
-                    // DS buttons have no AIPort column, so their Port stays 0.
+                    // DS buttons have no AIPort column, so their button number is used as Port.
                     byte port = 0;
                     if (!IsDSType(type))
                         port = (byte)drg["AIPort"];
+                    else
+                        port = (byte)drg["ButtonNumber"];
 
                     switchButton = new SwitchButton
                     {
@@ -656,7 +658,7 @@ namespace PCconfigToolApp.Entities
             var dbParms = new List<SqlCeParameter>() { new SqlCeParameter("@subnet", AISubnet), new SqlCeParameter("@nodeId", AINodeId), new SqlCeParameter("@port", AIPort) };
             using (var drg = DBMgr.GetQueryReader(queryString, dbParms))
             {
-                // Port is not set from the row, so the result has Port 0. Returns null when
+                // Port is set from the port the row was matched on. Returns null when
                 // nothing matches.
                 if (drg.Read())
                     switchButton = new SwitchButton
@@ -665,6 +667,7 @@ namespace PCconfigToolApp.Entities
                         SwitchId = (short)drg["SwitchId"],
                         Subnet = (byte)drg["LumaCANSubnet"],
                         NodeId = (byte)drg["LumaCANNodeId"],
+                        Port = AIPort,
                         Number = (byte)drg["ButtonNumber"],
                         Description = (string)drg["Description"],
                         Type = type,
@@ -751,7 +754,7 @@ namespace PCconfigToolApp.Entities
                                  "                           ORDER BY EmbeddedDBEntryNumber";
             // Existing entry numbers of the area are listed in order so GetNextKey can pick the
             // next free one. The result is cast to byte, so it must fit in 0–255.
-            List<SqlCeParameter> dbParms = new List<SqlCeParameter>() { new SqlCeParameter("@AreaId", ConfigurationMgr.CurrentArea.Id) };
+            List<SqlCeParameter> dbParms = new List<SqlCeParameter>() { new SqlCeParameter("@AreaId", areaToAssignTo.Id) };
             byte entryNumber = (byte)DBMgr.GetNextKey(1, queryString, dbParms);
             this.EntryNumber = entryNumber;
 
