@@ -4,6 +4,7 @@ using System.Reflection;
 using PInvokeLayer;
 using System.Collections.Generic;
 using System.Diagnostics;
+using System.Globalization;
 
 namespace PCconfigToolApp
 {
@@ -142,8 +143,10 @@ namespace PCconfigToolApp
 					string monthYearString = Path.GetFileName(filePath);
 					monthYearString = monthYearString.Substring(0, monthYearString.LastIndexOf("-"));
 
-					// Parsing "5-2012" relies on the current culture reading month then year.
-					DateTime monthYearToDelete = Convert.ToDateTime(monthYearString);
+					// Parses "5-2012" as month then year, whatever the current culture; names that do not parse are skipped.
+					DateTime monthYearToDelete;
+					if (!DateTime.TryParseExact(monthYearString, "M-yyyy", CultureInfo.InvariantCulture, DateTimeStyles.None, out monthYearToDelete))
+						continue;
 					PInvokeAPI.SYSTEMTIME localTime = GetCurrentTime();
 					DateTime currentTime = new DateTime(localTime.WYear, localTime.WMonth, localTime.WDay, localTime.WHour, localTime.WMinute, localTime.WSecond);
 
