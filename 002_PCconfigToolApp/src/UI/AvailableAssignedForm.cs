@@ -117,7 +117,7 @@ namespace PCconfigToolApp.UI
                 }
                 foreach (DRCRelay dr in area.DRCRelays.Values)
                 {
-                    string key = dr.RelayPanelDescription + dr.RelayPanelId + dr.Description + dr.Id;
+                    string key = dr.RelayPanelDescription + dr.DRCSmartPackId + dr.Description + dr.Id;
                     assignedItems.Add(key, dr);
                 }
                 BuildTree(assignedItems, treeViewAssigned, StringResources.ConfigResources.Panels);
@@ -721,9 +721,9 @@ namespace PCconfigToolApp.UI
             else if (firstSelectedNode.Tag is Schedule)
             {
                 nodeName = StringResources.ControlResources.Schedules;
-                // The test is >= 1, so an area may hold at most one schedule: it must have none
+                // The test is > 1, so an area may hold at most one schedule: it must have none
                 // now, and exactly one may be selected.
-                if (areaForSchedules.Schedules.Count + treeViewAvailable.allNodesSelected.Count >= 1)
+                if (areaForSchedules.Schedules.Count + treeViewAvailable.allNodesSelected.Count > 1)
                 {
                     MessageBoxHelper.PrepToCenterMessageBoxOnForm(this);
                     MessageBox.Show(StringResources.ConfigResources.MaxAreaSchedulesExceeded, string.Empty,
@@ -949,7 +949,7 @@ namespace PCconfigToolApp.UI
             }
             foreach (DRCRelay dr in AreaForDevice.DRCRelays.Values)
             {
-                string key = dr.DRCSmartPackDescription + dr.DRCSmartPackId + dr.Description + dr.Id;
+                string key = dr.RelayPanelDescription + dr.DRCSmartPackId + dr.Description + dr.Id;
                 if (!assignedItems.ContainsKey(key))
                 {
                     availableItems.Add(key, dr);
