@@ -158,6 +158,7 @@ namespace PCconfigToolApp.UI.Base
             // messages aren't pumped.
             this.Refresh();
                 
+            Exception workException = null;
             Thread doWork = new Thread(() =>
             {
                 try
@@ -170,6 +171,11 @@ namespace PCconfigToolApp.UI.Base
                     // We don't want to throw within a thread.
                     // Instead, record that the message was lost.
                     throwLostMessageException = true;
+                }
+                catch (Exception ex)
+                {
+                    // Any other failure is recorded too and raised on the caller's thread below.
+                    workException = ex;
                 }
                 finally
                 {
@@ -222,6 +228,10 @@ namespace PCconfigToolApp.UI.Base
             {
                 throwLostMessageException = false;
                 throw new LumaCANMessageLostException();
+            }
+            if (workException != null)
+            {
+                throw workException;
             }
         }
         
