@@ -70,6 +70,9 @@ namespace PCconfigToolApp.UI.Base
 				case '\'':
 					e.Handled = true;
 					break;
+				default:
+					base.OnKeyPress(e);
+					break;
 			}
 		}
 		#endregion
