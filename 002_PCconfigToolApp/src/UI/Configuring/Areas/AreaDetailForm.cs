@@ -202,7 +202,8 @@ namespace PCconfigToolApp.UI.Configuring.Areas
                 // requires that feature to be available in the project.
                 if (Project.Current.isPartialOnOffAvailable)
                 {
-                        if (ConfigurationMgr.CurrentArea.areNonDimmingRelaysAssigned())
+                        if (domainUpDownSchedule.SelectedIndex != -1 &&
+                            ConfigurationMgr.CurrentArea.areNonDimmingRelaysAssigned())
                         {
                             HandheldUpDownItem hdui =
                                 (HandheldUpDownItem) (domainUpDownSchedule.Items[domainUpDownSchedule.SelectedIndex]);
@@ -218,7 +219,8 @@ namespace PCconfigToolApp.UI.Configuring.Areas
                 }
                 
                 // This check runs whether or not partial on/off is available.
-                if (ConfigurationMgr.CurrentArea.areDimmingRelaysAssigned())
+                if (domainUpDownSchedule.SelectedIndex != -1 &&
+                    ConfigurationMgr.CurrentArea.areDimmingRelaysAssigned())
                 {
                         HandheldUpDownItem hdui =
                             (HandheldUpDownItem) (domainUpDownSchedule.Items[domainUpDownSchedule.SelectedIndex]);
