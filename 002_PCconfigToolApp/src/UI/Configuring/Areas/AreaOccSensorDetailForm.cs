@@ -265,6 +265,15 @@ namespace PCconfigToolApp.UI.Configuring.Areas
                 OccSensor.Description = this.tbDescription.Text.Trim();
                 OccSensor.Delay = Convert.ToByte(delayItem.ShortKey);
                 OccSensor.InitialLevel = Convert.ToByte(initialLevelItem.ShortKey);
+                if (Project.Current.isPartialOnOffAvailable)
+                {
+                    HandheldUpDownItem partOnLevelItem = (HandheldUpDownItem)
+                        this.domainUpDownPartialOnLvl.Items[this.domainUpDownPartialOnLvl.SelectedIndex];
+                    HandheldUpDownItem partOffLevelItem = (HandheldUpDownItem)
+                           this.domainUpDownPartialOffLvl.Items[this.domainUpDownPartialOffLvl.SelectedIndex];
+                    OccSensor.PartialOnLevel = Convert.ToByte(partOnLevelItem.ShortKey);
+                    OccSensor.PartialOffLevel = Convert.ToByte(partOffLevelItem.ShortKey);
+                }
                 AvailableAssignedForm form = new AvailableAssignedForm();
                 form.AreaForDevice = ConfigurationMgr.CurrentArea;
                 form.Device = OccSensor;
