@@ -168,8 +168,8 @@ namespace PCconfigToolApp.UI.Configuring
             domainBWTime.Items.RemoveRange(0, this.domainBWTime.Items.Count);
 
             // The index is chosen by matching ShortKey to the stored byte. If no item matches,
-            // SelectedIndex keeps whatever it had before, and btnOk_Click then reads
-            // Items[SelectedIndex] with that value.
+            // SelectedIndex keeps whatever it had before, and btnOk_Click does not save while
+            // it is -1.
             int i = 0;
             foreach (HandheldUpDownItem item in ConfigurationMgr.GetBlinkWarnTimes())
             {
@@ -293,6 +293,11 @@ namespace PCconfigToolApp.UI.Configuring
                     MessageBox.Show("The Min Fade value should be lower than the Max Fade value.");
                     return;
                 }
+                if (this.domainBWTime.SelectedIndex < 0 || this.domainBWDelay.SelectedIndex < 0 || this.domainBWOvrd.SelectedIndex < 0)
+                {
+                    MessageBox.Show("Please select a BW Time, BW Delay and BW Override value.");
+                    return;
+                }
                 HandheldUpDownItem blinkWarningTime = (HandheldUpDownItem)this.domainBWTime.Items[this.domainBWTime.SelectedIndex];
                 HandheldUpDownItem blinkWarningDelay = (HandheldUpDownItem)this.domainBWDelay.Items[this.domainBWDelay.SelectedIndex];
                 HandheldUpDownItem blinkWarningOverride = (HandheldUpDownItem)this.domainBWOvrd.Items[this.domainBWOvrd.SelectedIndex];
@@ -301,9 +306,6 @@ namespace PCconfigToolApp.UI.Configuring
                 DRCRelay.BlinkTime = (byte)blinkWarningTime.ShortKey;
                 DRCRelay.BlinkDelayTime = (byte)blinkWarningDelay.ShortKey;
                 DRCRelay.BlinkOverrideTime = (byte)blinkWarningOverride.ShortKey;
-                // Type is worked out from the operation mode the relay had before this edit,
-                // because the mode is only updated a few lines below.
-                DRCRelay.Type = DRCRelay.DeviceOperationConfiguration ? (byte)12 : (byte)0;
 
                 // The group and device updates run only when analog operation is switched, and
                 // before DeviceOperationConfiguration is changed. The relay still holds its old
@@ -316,6 +318,8 @@ namespace PCconfigToolApp.UI.Configuring
                     DRCRelay.UpdateDevicesWithDRCChange(cbAnalogOperation.Checked);
                     DRCRelay.DeviceOperationConfiguration = cbAnalogOperation.Checked;
                 }
+                // Type is worked out from the operation mode being saved.
+                DRCRelay.Type = DRCRelay.DeviceOperationConfiguration ? (byte)12 : (byte)0;
                 
                 DRCRelay.PortPartialOffLevel = Convert.ToByte(tbPartialOff.Text);
                 DRCRelay.PortPartialOnLevel = Convert.ToByte(tbPartialOn.Text);       
@@ -400,8 +404,8 @@ namespace PCconfigToolApp.UI.Configuring
         }
 
         /// <summary>
-        /// An empty box is allowed while the user is typing. Any other text must parse as Int16 or
-        /// Convert throws. Max fade is kept within 1..100.
+        /// An empty box is allowed while the user is typing. Text that does not parse as Int16 is
+        /// left as it is. Max fade is kept within 1..100.
         /// </summary>
         private void tbMaxFade_TextChanged(object sender, EventArgs e)
         {
@@ -409,9 +413,12 @@ namespace PCconfigToolApp.UI.Configuring
                 return;
             // Setting Text inside its own TextChanged fires the handler again. The clamped value
             // is already in range, so the second pass changes nothing.
-            if (Convert.ToInt16(tbMaxFade.Text) > 100)
+            short value;
+            if (!short.TryParse(tbMaxFade.Text, out value))
+                return;
+            if (value > 100)
                 tbMaxFade.Text = "100";
-            if (Convert.ToInt16(tbMaxFade.Text) < 1)
+            if (value < 1)
                 tbMaxFade.Text = "1";
         }
 
@@ -423,7 +430,10 @@ namespace PCconfigToolApp.UI.Configuring
         {
             if (tbMinFade.Text.Trim().Length == 0)
                 return;
-            if (Convert.ToInt16(tbMinFade.Text) > 99)
+            short value;
+            if (!short.TryParse(tbMinFade.Text, out value))
+                return;
+            if (value > 99)
                 tbMinFade.Text = "99";
         }
 
@@ -431,7 +441,10 @@ namespace PCconfigToolApp.UI.Configuring
         {
             if (tbPartialOn.Text.Trim().Length == 0)
                 return;
-            if (Convert.ToInt16(tbPartialOn.Text) > 99)
+            short value;
+            if (!short.TryParse(tbPartialOn.Text, out value))
+                return;
+            if (value > 99)
                 tbPartialOn.Text = "99";
         }
 
@@ -439,7 +452,10 @@ namespace PCconfigToolApp.UI.Configuring
         {
             if (tbPartialOff.Text.Trim().Length == 0)
                 return;
-            if (Convert.ToInt16(tbPartialOff.Text) > 99)
+            short value;
+            if (!short.TryParse(tbPartialOff.Text, out value))
+                return;
+            if (value > 99)
                 tbPartialOff.Text = "99";
         }
 
@@ -450,9 +466,12 @@ namespace PCconfigToolApp.UI.Configuring
         {
             if (tbStrategy1.Text.Trim().Length == 0)
                 return;
-            if (Convert.ToInt16(tbStrategy1.Text) > 100)
+            short value;
+            if (!short.TryParse(tbStrategy1.Text, out value))
+                return;
+            if (value > 100)
                 tbStrategy1.Text = "100";
-            if (Convert.ToInt16(tbStrategy1.Text) < 1)
+            if (value < 1)
                 tbStrategy1.Text = "1";
         }
 
@@ -460,9 +479,12 @@ namespace PCconfigToolApp.UI.Configuring
         {
             if (tbStrategy2.Text.Trim().Length == 0)
                 return;
-            if (Convert.ToInt16(tbStrategy2.Text) > 100)
+            short value;
+            if (!short.TryParse(tbStrategy2.Text, out value))
+                return;
+            if (value > 100)
                 tbStrategy2.Text = "100";
-            if (Convert.ToInt16(tbStrategy2.Text) < 1)
+            if (value < 1)
                 tbStrategy2.Text = "1";
         }
 
@@ -470,9 +492,12 @@ namespace PCconfigToolApp.UI.Configuring
         {
             if (tbStrategy3.Text.Trim().Length == 0)
                 return;
-            if (Convert.ToInt16(tbStrategy3.Text) > 100)
+            short value;
+            if (!short.TryParse(tbStrategy3.Text, out value))
+                return;
+            if (value > 100)
                 tbStrategy3.Text = "100";
-            if (Convert.ToInt16(tbStrategy3.Text) < 1)
+            if (value < 1)
                 tbStrategy3.Text = "1";
         }
 
