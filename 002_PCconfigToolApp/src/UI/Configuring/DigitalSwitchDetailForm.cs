@@ -3,6 +3,7 @@ using System.Windows.Forms;
 using PCconfigToolApp.UI.StringResources;
 using PCconfigToolApp.Entities;
 using System.Data;
+using System.Text.RegularExpressions;
 using PCconfigToolApp.Exceptions;
 using PCconfigToolApp.UI.Base;
 
@@ -135,9 +136,9 @@ namespace PCconfigToolApp.UI.Configuring
             // This was done to be helpful and did not seem to annoy users.
             if (DigitalSwitch.Description.Contains(DigitalSwitch.NodeId.ToString()))
             {
-                // Replace swaps every occurrence of the old id text, so an old id of 1 and a new
-                // id of 2 turns "Hall 12" into "Hall 22".
-                DigitalSwitch.Description = DigitalSwitch.Description.Replace(this.DigitalSwitch.NodeId.ToString(), hhUDItemNodeId.ShortKey.ToString());
+                // Only standalone occurrences of the old id text are swapped, so an old id of 1
+                // and a new id of 2 leaves "Hall 12" as it is.
+                DigitalSwitch.Description = Regex.Replace(DigitalSwitch.Description, @"\b" + this.DigitalSwitch.NodeId.ToString() + @"\b", hhUDItemNodeId.ShortKey.ToString());
             }
 
             // NodeId is set only after the description rewrite; reversing the order would search
