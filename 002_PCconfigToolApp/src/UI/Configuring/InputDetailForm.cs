@@ -221,6 +221,8 @@ namespace PCconfigToolApp.UI.Configuring
         private void DgDevices_Click(object sender, EventArgs e)
         {
             Device device = null;
+            if (bindingSourceInputDevices.Current == null)
+                return;
             DataRowView dataRowView = (DataRowView)bindingSourceInputDevices.Current;
             // Type is stored as the enum's text and parsed back here. A value that does not parse
             // throws.
