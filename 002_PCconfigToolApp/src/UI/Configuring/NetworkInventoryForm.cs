@@ -537,7 +537,15 @@ namespace PCconfigToolApp.UI.Configuring
                     }
                     catch (Exception e)
                     {
-                        ;
+                        Logger.LogMessage("Network inventory discovery exception..." + e.ToString());
+                        this.Invoke((EventHandler)delegate(object o, EventArgs args)
+                        {
+                            MessageBox.Show(e.Message, string.Empty, MessageBoxButtons.OK, MessageBoxIcon.Error, MessageBoxDefaultButton.Button1);
+                            ellipsisAnimationTimer.Enabled = false;
+                            ConfigurationMgr.isNetworkInventoryProcessing = false;
+                            Close();
+                        });
+                        return;
                     }
                     finally
                     {
@@ -603,6 +611,7 @@ namespace PCconfigToolApp.UI.Configuring
                         {
                             MessageBox.Show(dupNodesMessage, string.Empty, MessageBoxButtons.OK, MessageBoxIcon.Error, MessageBoxDefaultButton.Button1);
                             ellipsisAnimationTimer.Enabled = false;
+                            ConfigurationMgr.isNetworkInventoryProcessing = false;
                             Close();
                         });
                         return;
@@ -1044,9 +1053,9 @@ namespace PCconfigToolApp.UI.Configuring
                                                 ChannelInfo ch = new ChannelInfo();
                                                 // The saved end is lastChannelNumber + Size - 1, so
                                                 // a 16-port panel placed at 49 records 49..64. Later
-                                                // panels are placed past this end only after the
-                                                // table is read again.
-                                                ch.SaveChannelNumber(panel.NodeId, panel.StartingChannelNumber, lastChannelNumber + panel.Size - 1);
+                                                // panels are placed past this end.
+                                                lastChannelNumber = lastChannelNumber + panel.Size - 1;
+                                                ch.SaveChannelNumber(panel.NodeId, panel.StartingChannelNumber, lastChannelNumber);
                                             }
 
                                             // The flag is set for the whole port loop of one panel
@@ -1132,19 +1141,15 @@ namespace PCconfigToolApp.UI.Configuring
                                                         {
                                                             bool isUpdated = false;
                                                             // The stored relay channel is compared against
-                                                            // StartingChannelNumber, but the area update passes
-                                                            // lastChannelNumber + portNumber - 1. When the panel
-                                                            // kept its range, lastChannelNumber is the highest
-                                                            // channel assigned so far, not this panel's start.
-                                                            // Example: the panel starts at 1, lastChannelNumber
-                                                            // is 40, port 3 gives 42 here against an expected 3.
+                                                            // StartingChannelNumber, and the area update passes
+                                                            // the same start plus the port offset.
                                                             if (dbRelays[portNumber].Channel != panel.StartingChannelNumber + portNumber - 1)
                                                             {
                                                                 Area areaInRelayPanel = Area.GetAreaRelayAssignedTo(dbRelays[portNumber]);
                                                                 if (areaInRelayPanel != null)
                                                                 {
                                                                     CommunicationMgr.UpdateAreaChannel((Int16)areaInRelayPanel.Id, areaInRelayPanel.EntryNumber,
-                                                                        Convert.ToInt16(lastChannelNumber + portNumber - 1));
+                                                                        Convert.ToInt16(panel.StartingChannelNumber + portNumber - 1));
                                                                 }
                                                             }
                                                             // The relay record is updated only when the channel,
@@ -1389,11 +1394,16 @@ namespace PCconfigToolApp.UI.Configuring
         }
 
         /// <summary>
-        /// Both flags are cleared again on close, in case the form shuts while the worker is still
-        /// running.
+        /// Closing is held back while the worker is still running; otherwise both flags are
+        /// cleared again on close.
         /// </summary>
         private void NetworkInventoryForm_Closing(object sender, CancelEventArgs e)
         {
+            if (ConfigurationMgr.isNetworkInventoryProcessing)
+            {
+                e.Cancel = true;
+                return;
+            }
             ConfigurationMgr.isNetworkInventoryProcessing = false;
             PrinoNo.NetworkInteraction.turnOffNetworkAcks = false;
         }
