@@ -14,6 +14,7 @@ namespace PCconfigToolApp.UI.Controlling
     public class AgendaEditBehaviorForm : PCconfigToolApp.UI.Base.PCconfigToolBaseForm
     {
         private bool isLoaded = false;
+        private string pendingOldId = null;
         /// <summary>
         /// Says which override fields are shown for each behavior position. The row is Items.Count
         /// - SelectedIndex - 1 on domainUpDownBehavior, so the table depends on how many items
@@ -449,6 +450,10 @@ namespace PCconfigToolApp.UI.Controlling
                         {
                             oldId = AgendaTransition.TransitionTimeDescription + AgendaTransition.Id;
                         }
+                        if (this.pendingOldId != null)
+                        {
+                            oldId = this.pendingOldId;
+                        }
 
                         if (this.rbAbsoluteTime.Checked == true)
                         {
@@ -491,12 +496,14 @@ namespace PCconfigToolApp.UI.Controlling
                         }
                         catch (LumaCANMessageLostException)
                         {
+                            this.pendingOldId = oldId;
                             MessageBox.Show(ConfigurationMgrLocal.GetLumaCanErrorMessage(), string.Empty, MessageBoxButtons.OK, MessageBoxIcon.Error, MessageBoxDefaultButton.Button1);
                             return;
                         }
 
                         //Since it exists remove it first.
                         this.Agenda.Transitions.Remove(oldId);
+                        this.pendingOldId = null;
 
                         if (this.AgendaTransition.TransitionTypeVal == PCconfigToolApp.Entities.AgendaTransition.TransitionType.Absolute)
                         {
