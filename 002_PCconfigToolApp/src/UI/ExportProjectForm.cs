@@ -374,6 +374,7 @@ namespace PCconfigToolApp.UI
         public static event ExportProgressChangedHandler SystemCheckProgressChanged;
         public delegate void ExportProgressChangedHandler(int percentage);
         private bool isDone = false;
+        private bool exportFailed = false;
 
         public Project projectToExport;
 
@@ -449,9 +450,16 @@ namespace PCconfigToolApp.UI
 
                 // Checked before any network traffic because SetAsPermanentTimeMaster is called on
                 // this object in both the system check and Export.
+                if (Entities.Project.Current == null)
+                {
+                    MessageBox.Show(ConfigResources.ConnectToRunExport, string.Empty, System.Windows.Forms.MessageBoxButtons.OK, System.Windows.Forms.MessageBoxIcon.None, System.Windows.Forms.MessageBoxDefaultButton.Button1);
+                    cancelExport();
+                    return;
+                }
                 if (Entities.Project.Current.PermanentTimeMaster == null)
                 {
                     MessageBox.Show("Not able to export. This project does not have a Permanent Time Master.", string.Empty, System.Windows.Forms.MessageBoxButtons.OK, System.Windows.Forms.MessageBoxIcon.Error, System.Windows.Forms.MessageBoxDefaultButton.Button1);
+                    cancelExport();
                     return;
                 }
 
@@ -474,6 +482,9 @@ namespace PCconfigToolApp.UI
                     lblWarn.Visible = true;
                     lblValidateSystem.Visible = false;
                     progressBarSystem.Visible = false;
+                    btnDone.Enabled = true;
+                    btnCancel.Visible = true;
+                    ConfigurationMgr.isExportProcessing = false;
                     this.Refresh();
                     return;
                 }
@@ -621,13 +632,18 @@ namespace PCconfigToolApp.UI
 
         /// <summary>
         /// Runs every export step, then saves the configuration on the controllers and unlocks OK
-        /// as the way to close. The save and the done state follow even when Export returned early
-        /// after a lost message.
+        /// as the way to close. If Export returned early after a lost message, the export is
+        /// cancelled instead.
         /// </summary>
         public void continueExport()
             {
                 this.Refresh();
                 Export();
+                if (exportFailed)
+                {
+                    cancelExport();
+                    return;
+                }
 
             ConfigurationMgr.isExportProcessing = false;
 
@@ -867,6 +883,7 @@ namespace PCconfigToolApp.UI
             catch (Exceptions.LumaCANMessageLostException lcmle)
             {
                 MessageBox.Show(ConfigurationMgr.GetLumaCanErrorMessage(), string.Empty, System.Windows.Forms.MessageBoxButtons.OK, System.Windows.Forms.MessageBoxIcon.Error, System.Windows.Forms.MessageBoxDefaultButton.Button1);
+                exportFailed = true;
                 return;
             }
             
