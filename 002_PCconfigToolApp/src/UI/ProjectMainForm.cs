@@ -138,7 +138,7 @@ namespace PCconfigToolApp.UI
                     // second LoadProject expects the import to have written that project.
                     ImportProjectForm tempMenu = new ImportProjectForm();
                     tempMenu.ProjectId = CommunicationMgr.DetectedGuid;
-                    tempMenu.Show();
+                    tempMenu.ShowDialog();
                     tempMenu.Dispose();
 
                     Project.LoadProject(CommunicationMgr.DetectedGuid);
@@ -149,7 +149,7 @@ namespace PCconfigToolApp.UI
                     {
                         Project.ImportedPermanentTimeMaster.SetAsPermanentTimeMaster();
                     }
-                    else
+                    else if (Project.Current.PermanentTimeMaster != null)
                     {
                         Project.Current.PermanentTimeMaster.SetAsPermanentTimeMaster();
                     }
