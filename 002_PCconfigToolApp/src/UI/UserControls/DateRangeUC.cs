@@ -171,7 +171,8 @@ namespace PCconfigToolApp.UI.UserControls
                         // year. 2/29/2023 fails and 2/29/2024 passes.
                         if (dateToValidate.Year.HasValue)
                         {
-                            if (DateTime.IsLeapYear(dateToValidate.Year.Value))
+                            if (dateToValidate.Year.Value >= 1 && dateToValidate.Year.Value <= 9999 &&
+                                DateTime.IsLeapYear(dateToValidate.Year.Value))
                             {
                                 if (dateToValidate.Day >= 1 && dateToValidate.Day <= 29)
                                 {
