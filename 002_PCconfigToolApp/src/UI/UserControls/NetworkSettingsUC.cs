@@ -210,7 +210,7 @@ namespace PCconfigToolApp.UI.UserControls
                     // Handle an empty section, ie two "." in a row
                     else if (formatted_ip.Substring(formatted_ip.Length - 2, 1) == ".")
                     {
-                        formatted_ip = formatted_ip.Substring(0, formatted_ip.Length - 2) + "0";
+                        formatted_ip = formatted_ip.Substring(0, formatted_ip.Length - 1) + "0.";
                     }
                 }
                 else
@@ -223,9 +223,9 @@ namespace PCconfigToolApp.UI.UserControls
                         seenNonZero = false;
 
                         // Handle an empty section, ie two "." in a row
-                        if (formatted_ip.Substring(formatted_ip.Length - 2, 1) == ".")
+                        if (formatted_ip.Length == 1 || formatted_ip.Substring(formatted_ip.Length - 2, 1) == ".")
                         {
-                            formatted_ip = formatted_ip.Substring(0, formatted_ip.Length - 2) + "0";
+                            formatted_ip = formatted_ip.Substring(0, formatted_ip.Length - 1) + "0.";
                         }
                     }
 
