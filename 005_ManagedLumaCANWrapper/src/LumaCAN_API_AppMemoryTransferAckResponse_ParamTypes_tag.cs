@@ -19,7 +19,7 @@ public struct LumaCAN_API_AppMemoryTransferAckResponse_ParamTypes_tag
 
         set
         {
-            bitvector1 = (byte)((byte)((value) | (bitvector1)));
+            bitvector1 = (byte)((byte)((value) | (uint)((bitvector1) & (254))));
         }
     }
 
@@ -32,7 +32,7 @@ public struct LumaCAN_API_AppMemoryTransferAckResponse_ParamTypes_tag
 
         set
         {
-            bitvector1 = (byte)((byte)((byte)((value) * (2)) | (bitvector1)));
+            bitvector1 = (byte)((byte)((byte)((value) * (2)) | (uint)((bitvector1) & (253))));
         }
     }
 
