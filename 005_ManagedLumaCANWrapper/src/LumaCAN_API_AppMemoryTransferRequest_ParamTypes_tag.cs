@@ -17,7 +17,7 @@ public struct LumaCAN_API_AppMemoryTransferRequest_ParamTypes_tag
 
         set
         {
-            bitvector1 = (byte)((byte)((value) | (bitvector1)));
+            bitvector1 = (byte)((byte)((value) & (1)) | (byte)((bitvector1) & (254)));
         }
     }
 
