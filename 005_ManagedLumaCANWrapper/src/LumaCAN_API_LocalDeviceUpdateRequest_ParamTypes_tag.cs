@@ -18,7 +18,7 @@ public struct LumaCAN_API_LocalDeviceUpdateRequest_ParamTypes_tag
 
         set
         {
-            bitvector1 = (byte)((byte)((value) | (bitvector1)));
+            bitvector1 = (byte)((byte)(((value) & 1u) | ((bitvector1) & 0xFEu)));
         }
     }
 }
