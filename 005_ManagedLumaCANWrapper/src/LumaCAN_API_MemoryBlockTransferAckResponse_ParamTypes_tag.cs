@@ -19,7 +19,7 @@ public struct LumaCAN_API_MemoryBlockTransferAckResponse_ParamTypes_tag
 
         set
         {
-            bitvector1 = (byte)((byte)((value) | (bitvector1)));
+            bitvector1 = (byte)((byte)(((value) & (1u)) | (uint)((bitvector1) & (254))));
         }
     }
 
