@@ -20,7 +20,7 @@ public struct LumaCAN_API_MemoryBlockTransferRequest_ParamTypes_tag
 
         set
         {
-            bitvector1 = (byte)((byte)((value) | (bitvector1)));
+            bitvector1 = (byte)((byte)((value) | (bitvector1 & ~1u)));
         }
     }
 
