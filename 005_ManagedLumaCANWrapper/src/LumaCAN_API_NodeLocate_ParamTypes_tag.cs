@@ -18,7 +18,7 @@ public struct LumaCAN_API_NodeLocate_ParamTypes_tag
 
         set
         {
-            bitvector1 = (byte)((byte)((value) | (bitvector1)));
+            bitvector1 = (byte)((byte)(((value) & (1)) | ((bitvector1) & (254u))));
         }
     }
 
