@@ -19,7 +19,7 @@ public struct LumaCAN_API_PropertyWriteAckResponse_ParamTypes_tag
 
         set
         {
-            bitvector1 = (byte)((byte)((value) | (bitvector1)));
+            bitvector1 = (byte)((byte)((value) | (bitvector1 & ~7u)));
         }
     }
 }
