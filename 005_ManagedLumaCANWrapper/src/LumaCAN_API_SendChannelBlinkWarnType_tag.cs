@@ -28,7 +28,7 @@ public struct LumaCAN_API_SendChannelBlinkWarnType_tag
 
         set
         {
-            bitvector1 = (byte)((byte)((value) | (bitvector1)));
+            bitvector1 = (byte)((byte)((bitvector1) & ~3u) | ((value) & 3u));
         }
     }
 }
