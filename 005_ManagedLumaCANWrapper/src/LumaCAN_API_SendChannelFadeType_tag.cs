@@ -20,7 +20,7 @@ public struct LumaCAN_API_SendChannelFadeType_tag
 
         set
         {
-            bitvector1 = (byte)((byte)((value) | (bitvector1)));
+            bitvector1 = (byte)((byte)((value) | (byte)((bitvector1) & ~1u)));
         }
     }
 
@@ -33,7 +33,7 @@ public struct LumaCAN_API_SendChannelFadeType_tag
 
         set
         {
-            bitvector1 = (byte)((byte)((byte)((value) * (2)) | (bitvector1)));
+            bitvector1 = (byte)((byte)((byte)((value) * (2)) | (byte)((bitvector1) & ~2u)));
         }
     }
 
@@ -46,7 +46,7 @@ public struct LumaCAN_API_SendChannelFadeType_tag
 
         set
         {
-            bitvector1 = (byte)((byte)((byte)((value) * (4)) | (bitvector1)));
+            bitvector1 = (byte)((byte)((byte)((value) * (4)) | (byte)((bitvector1) & ~4u)));
         }
     }
 
@@ -63,7 +63,7 @@ public struct LumaCAN_API_SendChannelFadeType_tag
 
         set
         {
-            bitvector1 = (byte)((byte)((byte)((value) * (8)) | (bitvector1)));
+            bitvector1 = (byte)((byte)((byte)((value) * (8)) | (byte)((bitvector1) & ~8u)));
         }
     }
 }
