@@ -34,7 +34,7 @@ public struct LumaCAN_API_SendChannelRelinquishType_tag
 
         set
         {
-            bitvector1 = (byte)((byte)((byte)((value) * (2)) | (bitvector1)));
+            bitvector1 = (byte)((byte)((byte)((value) * (2)) | (byte)((bitvector1) & ~(2))));
         }
     }
 
@@ -50,7 +50,7 @@ public struct LumaCAN_API_SendChannelRelinquishType_tag
 
         set
         {
-            bitvector1 = (byte)((byte)((byte)((value) * (4)) | (bitvector1)));
+            bitvector1 = (byte)((byte)((byte)((value) * (4)) | (byte)((bitvector1) & ~(4))));
         }
     }
 }
