@@ -51,7 +51,7 @@ public struct LumaCAN_API_SendChannelStatusResponseType_tag
 
         set
         {
-            bitvector1 = (byte)((byte)((byte)((value) * (4)) | (bitvector1)));
+            bitvector1 = (byte)((byte)((bitvector1) & ~12) | (byte)((byte)((value) * (4)) & (12)));
         }
     }
 }
