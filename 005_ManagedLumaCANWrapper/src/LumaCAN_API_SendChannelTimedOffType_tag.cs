@@ -25,7 +25,7 @@ public struct LumaCAN_API_SendChannelTimedOffType_tag
 
         set
         {
-            bitvector1 = (byte)((byte)((value) | (bitvector1)));
+            bitvector1 = (byte)((byte)((value) | (byte)((bitvector1) & ~1)));
         }
     }
 
@@ -38,7 +38,7 @@ public struct LumaCAN_API_SendChannelTimedOffType_tag
 
         set
         {
-            bitvector1 = (byte)((byte)((byte)((value) * (2)) | (bitvector1)));
+            bitvector1 = (byte)((byte)((byte)((value) * (2)) | (byte)((bitvector1) & ~2)));
         }
     }
 
@@ -51,7 +51,7 @@ public struct LumaCAN_API_SendChannelTimedOffType_tag
 
         set
         {
-            bitvector1 = (byte)((byte)((byte)((value) * (4)) | (bitvector1)));
+            bitvector1 = (byte)((byte)((byte)((value) * (4)) | (byte)((bitvector1) & ~4)));
         }
     }
 
@@ -64,7 +64,7 @@ public struct LumaCAN_API_SendChannelTimedOffType_tag
 
         set
         {
-            bitvector1 = (byte)((byte)((byte)((value) * (8)) | (bitvector1)));
+            bitvector1 = (byte)((byte)((byte)((value) * (8)) | (byte)((bitvector1) & ~8)));
         }
     }
 
@@ -77,7 +77,7 @@ public struct LumaCAN_API_SendChannelTimedOffType_tag
 
         set
         {
-            bitvector1 = (byte)((byte)((byte)((value) * (16)) | (bitvector1)));
+            bitvector1 = (byte)((byte)((byte)((value) * (16)) | (byte)((bitvector1) & ~16)));
         }
     }
 
@@ -90,7 +90,7 @@ public struct LumaCAN_API_SendChannelTimedOffType_tag
 
         set
         {
-            bitvector1 = (byte)((byte)((byte)((value) * (32)) | (bitvector1)));
+            bitvector1 = (byte)((byte)((byte)((value) * (32)) | (byte)((bitvector1) & ~32)));
         }
     }
 
@@ -107,7 +107,7 @@ public struct LumaCAN_API_SendChannelTimedOffType_tag
 
         set
         {
-            bitvector1 = (byte)((byte)((byte)((value) * (64)) | (bitvector1)));
+            bitvector1 = (byte)((byte)((byte)((value) * (64)) | (byte)((bitvector1) & ~64)));
         }
     }
 }
