@@ -24,7 +24,7 @@ public struct LumaCAN_API_SystemTimeResponse_ParamTypes_tag
         // the getter.
         set
         {
-            bitvector1 = (byte)(value + bitvector1);
+            bitvector1 = (byte)((bitvector1 & 0xFEu) | (value & 1));
             wDaylightSavingsActive = (byte)value;
         }
     }
@@ -38,7 +38,7 @@ public struct LumaCAN_API_SystemTimeResponse_ParamTypes_tag
 
         set
         {
-            bitvector1 = (byte)(((value) * (2)) + bitvector1);
+            bitvector1 = (byte)((bitvector1 & 0xFDu) | ((value & 1) * 2));
             wDaylightSavingsType = (byte)value;
         }
     }
