@@ -74,7 +74,7 @@ namespace ManagedLumaCANWrapper
     public uint absOrRel
     {
       get {return (uint) ((this.bitvector1 & 1));}
-      set { this.bitvector1 |= (byte)value;}
+      set { this.bitvector1 = (byte)((this.bitvector1 & 0xFE) | ((byte)value & 1));}
     }
     /// <summary>
     /// Bit 1 of bitvector1. The getter divides by 2 to return 0 or 1.
@@ -82,7 +82,7 @@ namespace ManagedLumaCANWrapper
     public uint fadeType
     {
       get {return (uint) (((this.bitvector1 & 2)/2));}
-      set { this.bitvector1 |= (byte)(((2)*(byte)value)&(byte)0xFF);}
+      set { this.bitvector1 = (byte)((this.bitvector1 & 0xFD) | (((byte)value & 1) * 2));}
     }
     /// <summary>
     /// Bit 2 of bitvector1.
@@ -135,6 +135,13 @@ namespace ManagedLumaCANWrapper
       localworkers.extract_from_unmanaged(paramPtr.channelListPtr, 
                paramPtr.channelListCount, channelList);
     }
+    ~ExposedLumaCAN_API_SendChannelTimedOffType()
+    {
+      if(unmanaged_data != System.IntPtr.Zero)
+      {
+          Marshal.FreeHGlobal(unmanaged_data);
+      }
+    }
     /// <summary>
     /// Same ownership rule as the fade message: a non-empty list allocates an HGlobal block whose
     /// address is kept in unmanaged_data.
@@ -160,7 +167,7 @@ namespace ManagedLumaCANWrapper
     public uint absOrRel
     {
       get {return (uint) ((this.bitvector1 & 1));}
-      set { this.bitvector1 |= (byte)value;}
+      set { this.bitvector1 = (byte)((this.bitvector1 & 0xFE) | ((byte)value & 1));}
     }
     public uint fadeType
     {
@@ -233,6 +240,13 @@ namespace ManagedLumaCANWrapper
       localworkers.extract_from_unmanaged(paramPtr.channelListPtr, 
                paramPtr.channelListCount, channelList);
     }
+    ~ExposedLumaCAN_API_SendChannelBlinkWarnType()
+    {
+      if(unmanaged_data != System.IntPtr.Zero)
+      {
+          Marshal.FreeHGlobal(unmanaged_data);
+      }
+    }
     public LumaCAN_API_SendChannelBlinkWarnType_tag CreateUnmanaged()
     {
       LumaCAN_API_SendChannelBlinkWarnType_tag localdata = new LumaCAN_API_SendChannelBlinkWarnType_tag();
@@ -256,7 +270,7 @@ namespace ManagedLumaCANWrapper
     public uint blinkWarnMessageType
     {
       get {return (uint) ((this.bitvector1 & 3));}
-      set { this.bitvector1 |= (byte)value;}
+      set { this.bitvector1 = (byte)((this.bitvector1 & 0xFC) | ((byte)value & 3));}
     }
   }
 
@@ -317,7 +331,7 @@ namespace ManagedLumaCANWrapper
     public uint fadeType
     {
       get {return (uint) (((this.bitvector1 & 2)/2));}
-      set { this.bitvector1 |= (byte)(((2)*(byte)value)&(byte)0xFF);}
+      set { this.bitvector1 = (byte)((this.bitvector1 & 0xFD) | (((byte)value & 1) * 2));}
     }
     public uint waitForGo
     {
@@ -347,6 +361,13 @@ namespace ManagedLumaCANWrapper
       localworkers.extract_from_unmanaged(paramPtr.channelListPtr, 
                paramPtr.channelListCount, channelList);
     }
+    ~ExposedLumaCAN_API_SendChannelStatusQueryType()
+    {
+      if(unmanaged_data != System.IntPtr.Zero)
+      {
+          Marshal.FreeHGlobal(unmanaged_data);
+      }
+    }
     public LumaCAN_API_SendChannelStatusQueryType_tag CreateUnmanaged()
     {
       LumaCAN_API_SendChannelStatusQueryType_tag localdata = new LumaCAN_API_SendChannelStatusQueryType_tag();
@@ -362,7 +383,7 @@ namespace ManagedLumaCANWrapper
     public uint channelStatusType
     {
       get {return (uint) ((this.bitvector1 & 1));}
-      set { this.bitvector1 |= (byte)value;}
+      set { this.bitvector1 = (byte)((this.bitvector1 & 0xFE) | ((byte)value & 1));}
     }
   }
 
@@ -420,7 +441,7 @@ namespace ManagedLumaCANWrapper
     public uint blinkwarnStatus
     {
       get {return (uint) (((this.bitvector1 & 12)/4));}
-      set { this.bitvector1 |= (byte)(((4)*(byte)value)&(byte)0xFF);}
+      set { this.bitvector1 = (byte)((this.bitvector1 & 0xF3) | (((byte)value & 3) * 4));}
     }
   }
 
