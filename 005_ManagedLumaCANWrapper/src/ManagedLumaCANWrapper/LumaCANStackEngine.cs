@@ -809,6 +809,120 @@ namespace ManagedLumaCANWrapper
                     if (LumaCAN_API_CB_ReceiveTimeResponseEvent != null)
                         LumaCAN_API_CB_ReceiveTimeResponseEvent(ref param.ReturnedCommon, ref paramPtr);
                 }
+                if (param.ReturnedParameter.GetType() == typeof(ExposedLumaCAN_API_SendChannelTimedOffType))
+                {
+                    ExposedLumaCAN_API_SendChannelTimedOffType paramPtr = (ExposedLumaCAN_API_SendChannelTimedOffType)param.ReturnedParameter;
+                    if (ExposedLumaCAN_API_CB_ChannelTimedOffEvent != null)
+                        ExposedLumaCAN_API_CB_ChannelTimedOffEvent(ref param.ReturnedCommon, ref paramPtr);
+                }
+                if (param.ReturnedParameter.GetType() == typeof(LumaCAN_API_SendGroupFadeType_tag))
+                {
+                    LumaCAN_API_SendGroupFadeType_tag paramPtr = (LumaCAN_API_SendGroupFadeType_tag)param.ReturnedParameter;
+                    if (LumaCAN_API_CB_GroupFadeEvent != null)
+                        LumaCAN_API_CB_GroupFadeEvent(ref param.ReturnedCommon, ref paramPtr);
+                }
+                if (param.ReturnedParameter.GetType() == typeof(LumaCAN_API_SendGroupTimedOffType_tag))
+                {
+                    LumaCAN_API_SendGroupTimedOffType_tag paramPtr = (LumaCAN_API_SendGroupTimedOffType_tag)param.ReturnedParameter;
+                    if (LumaCAN_API_CB_GroupTimedOffEvent != null)
+                        LumaCAN_API_CB_GroupTimedOffEvent(ref param.ReturnedCommon, ref paramPtr);
+                }
+                if (param.ReturnedParameter.GetType() == typeof(LumaCAN_API_SendGroupBlinkWarnType_tag))
+                {
+                    LumaCAN_API_SendGroupBlinkWarnType_tag paramPtr = (LumaCAN_API_SendGroupBlinkWarnType_tag)param.ReturnedParameter;
+                    if (LumaCAN_API_CB_GroupBlinkWarnEvent != null)
+                        LumaCAN_API_CB_GroupBlinkWarnEvent(ref param.ReturnedCommon, ref paramPtr);
+                }
+                if (param.ReturnedParameter.GetType() == typeof(LumaCAN_API_SendGroupRelinquishType_tag))
+                {
+                    LumaCAN_API_SendGroupRelinquishType_tag paramPtr = (LumaCAN_API_SendGroupRelinquishType_tag)param.ReturnedParameter;
+                    if (LumaCAN_API_CB_GroupRelinquishEvent != null)
+                        LumaCAN_API_CB_GroupRelinquishEvent(ref param.ReturnedCommon, ref paramPtr);
+                }
+                if (param.ReturnedParameter.GetType() == typeof(LumaCAN_API_SendGroupStatusQueryType_tag))
+                {
+                    LumaCAN_API_SendGroupStatusQueryType_tag paramPtr = (LumaCAN_API_SendGroupStatusQueryType_tag)param.ReturnedParameter;
+                    if (LumaCAN_API_CB_GroupStatusQueryEvent != null)
+                        LumaCAN_API_CB_GroupStatusQueryEvent(ref param.ReturnedCommon, ref paramPtr);
+                }
+                if (param.ReturnedParameter.GetType() == typeof(LumaCAN_API_SendGroupStatusResponseType_tag))
+                {
+                    LumaCAN_API_SendGroupStatusResponseType_tag paramPtr = (LumaCAN_API_SendGroupStatusResponseType_tag)param.ReturnedParameter;
+                    if (LumaCAN_API_CB_GroupStatusResponseEvent != null)
+                        LumaCAN_API_CB_GroupStatusResponseEvent(ref param.ReturnedCommon, ref paramPtr);
+                }
+                if (param.ReturnedParameter.GetType() == typeof(LumaCAN_API_SendGroupBlinkType_tag))
+                {
+                    LumaCAN_API_SendGroupBlinkType_tag paramPtr = (LumaCAN_API_SendGroupBlinkType_tag)param.ReturnedParameter;
+                    if (LumaCAN_API_CB_GroupBlinkEvent != null)
+                        LumaCAN_API_CB_GroupBlinkEvent(ref param.ReturnedCommon, ref paramPtr);
+                }
+                if (param.ReturnedParameter.GetType() == typeof(LumaCAN_API_AppMemoryTransferRequest_ParamTypes_tag))
+                {
+                    LumaCAN_API_AppMemoryTransferRequest_ParamTypes_tag paramPtr = (LumaCAN_API_AppMemoryTransferRequest_ParamTypes_tag)param.ReturnedParameter;
+                    if (LumaCAN_API_CB_ReceiveAppCodeMemTransferRequestEvent != null)
+                        LumaCAN_API_CB_ReceiveAppCodeMemTransferRequestEvent(ref param.ReturnedCommon, ref paramPtr);
+                }
+                if (param.ReturnedParameter.GetType() == typeof(LumaCAN_API_AppMemoryTransferAckResponse_ParamTypes_tag))
+                {
+                    LumaCAN_API_AppMemoryTransferAckResponse_ParamTypes_tag paramPtr = (LumaCAN_API_AppMemoryTransferAckResponse_ParamTypes_tag)param.ReturnedParameter;
+                    if (LumaCAN_API_CB_ReceiveAppCodeMemTransferAckEvent != null)
+                        LumaCAN_API_CB_ReceiveAppCodeMemTransferAckEvent(ref param.ReturnedCommon, ref paramPtr);
+                }
+                if (param.ReturnedParameter.GetType() == typeof(LumaCAN_API_FileMemoryTransferRequest_ParamTypes_tag))
+                {
+                    LumaCAN_API_FileMemoryTransferRequest_ParamTypes_tag paramPtr = (LumaCAN_API_FileMemoryTransferRequest_ParamTypes_tag)param.ReturnedParameter;
+                    if (LumaCAN_API_CB_ReceiveFileMemTransferRequestEvent != null)
+                        LumaCAN_API_CB_ReceiveFileMemTransferRequestEvent(ref param.ReturnedCommon, ref paramPtr);
+                }
+                if (param.ReturnedParameter.GetType() == typeof(LumaCAN_API_FileMemoryTransferAckResponse_ParamTypes_tag))
+                {
+                    LumaCAN_API_FileMemoryTransferAckResponse_ParamTypes_tag paramPtr = (LumaCAN_API_FileMemoryTransferAckResponse_ParamTypes_tag)param.ReturnedParameter;
+                    if (LumaCAN_API_CB_ReceiveFileMemTransferAckEvent != null)
+                        LumaCAN_API_CB_ReceiveFileMemTransferAckEvent(ref param.ReturnedCommon, ref paramPtr);
+                }
+                if (param.ReturnedParameter.GetType() == typeof(LumaCAN_API_LocalDeviceUpdateRequest_ParamTypes_tag))
+                {
+                    LumaCAN_API_LocalDeviceUpdateRequest_ParamTypes_tag paramPtr = (LumaCAN_API_LocalDeviceUpdateRequest_ParamTypes_tag)param.ReturnedParameter;
+                    if (LumaCAN_API_CB_ReceiveLocalDeviceUpdateRequestEvent != null)
+                        LumaCAN_API_CB_ReceiveLocalDeviceUpdateRequestEvent(ref param.ReturnedCommon, ref paramPtr);
+                }
+                if (param.ReturnedParameter.GetType() == typeof(LumaCAN_API_LocalDeviceUpdateAck_ParamTypes_tag))
+                {
+                    LumaCAN_API_LocalDeviceUpdateAck_ParamTypes_tag paramPtr = (LumaCAN_API_LocalDeviceUpdateAck_ParamTypes_tag)param.ReturnedParameter;
+                    if (LumaCAN_API_CB_ReceiveLocalDeviceUpdateAckEvent != null)
+                        LumaCAN_API_CB_ReceiveLocalDeviceUpdateAckEvent(ref param.ReturnedCommon, ref paramPtr);
+                }
+                if (param.ReturnedParameter.GetType() == typeof(LumaCAN_API_MemoryBlockTransferRequest_ParamTypes_tag))
+                {
+                    LumaCAN_API_MemoryBlockTransferRequest_ParamTypes_tag paramPtr = (LumaCAN_API_MemoryBlockTransferRequest_ParamTypes_tag)param.ReturnedParameter;
+                    if (LumaCAN_API_CB_ReceiveMemBlockTransferRequestEvent != null)
+                        LumaCAN_API_CB_ReceiveMemBlockTransferRequestEvent(ref param.ReturnedCommon, ref paramPtr);
+                }
+                if (param.ReturnedParameter.GetType() == typeof(LumaCAN_API_MemoryBlockTransferAckResponse_ParamTypes_tag))
+                {
+                    LumaCAN_API_MemoryBlockTransferAckResponse_ParamTypes_tag paramPtr = (LumaCAN_API_MemoryBlockTransferAckResponse_ParamTypes_tag)param.ReturnedParameter;
+                    if (LumaCAN_API_CB_ReceiveMemBlockTransferAckEvent != null)
+                        LumaCAN_API_CB_ReceiveMemBlockTransferAckEvent(ref param.ReturnedCommon, ref paramPtr);
+                }
+                if (param.ReturnedParameter.GetType() == typeof(LumaCAN_API_PropertyWriteRequest_ParamTypes_tag))
+                {
+                    LumaCAN_API_PropertyWriteRequest_ParamTypes_tag paramPtr = (LumaCAN_API_PropertyWriteRequest_ParamTypes_tag)param.ReturnedParameter;
+                    if (LumaCAN_API_CB_PropertyWriteEvent != null)
+                        LumaCAN_API_CB_PropertyWriteEvent(ref param.ReturnedCommon, ref paramPtr);
+                }
+                if (param.ReturnedParameter.GetType() == typeof(LumaCAN_API_SubnetQuery_ParamTypes_tag))
+                {
+                    LumaCAN_API_SubnetQuery_ParamTypes_tag paramPtr = (LumaCAN_API_SubnetQuery_ParamTypes_tag)param.ReturnedParameter;
+                    if (LumaCAN_API_CB_ReceiveSubnetQueryEvent != null)
+                        LumaCAN_API_CB_ReceiveSubnetQueryEvent(ref param.ReturnedCommon, ref paramPtr);
+                }
+                if (param.ReturnedParameter.GetType() == typeof(LumaCAN_API_SubnetPublish_ParamTypes_tag))
+                {
+                    LumaCAN_API_SubnetPublish_ParamTypes_tag paramPtr = (LumaCAN_API_SubnetPublish_ParamTypes_tag)param.ReturnedParameter;
+                    if (LumaCAN_API_CB_ReceiveSubnetPublishEvent != null)
+                        LumaCAN_API_CB_ReceiveSubnetPublishEvent(ref param.ReturnedCommon, ref paramPtr);
+                }
             }
         }
         /// <summary>
@@ -818,6 +932,7 @@ namespace ManagedLumaCANWrapper
         private e_returnType_tag LumaCAN_API_CB_PropertyPublish(ref ObvavanCAN_ApplicationCallbackTypes_tag controlPtr, ref LumaCAN_API_PropertyQueryPublish_ParamTypes_tag paramPtr)
         {
             bool releaseWait = false;
+            WaitElement waitEntry = null;
             lock (replylist)
             {
                 if (replylist.ContainsKey(controlPtr.returnAckNumber))
@@ -834,17 +949,20 @@ namespace ManagedLumaCANWrapper
                     if (replylist[controlPtr.returnAckNumber].ExpectedAppReplys.Contains(controlPtr.Address.D16.Source))
                         replylist[controlPtr.returnAckNumber].ExpectedAppReplys.Remove(controlPtr.Address.D16.Source);
                     if (replylist[controlPtr.returnAckNumber].ExpectedAppReplys.Count == 0)
+                    {
                         releaseWait = true;
+                        waitEntry = replylist[controlPtr.returnAckNumber];
+                    }
                 }
             }
             // The public event is raised outside the lock, so subscriber code cannot block other
             // reply callbacks.
             if (LumaCAN_API_CB_PropertyPublishEvent != null)
                 LumaCAN_API_CB_PropertyPublishEvent(ref controlPtr, ref paramPtr);
-            // The waiter is released only after subscribers have run. This looks up the entry
-            // again without the lock, so it relies on the entry still being present.
+            // The waiter is released only after subscribers have run. It uses the entry taken
+            // under the lock, so it does not rely on the entry still being present.
             if (releaseWait)
-                replylist[controlPtr.returnAckNumber].Waiter.Set();
+                waitEntry.Waiter.Set();
             return e_returnType_tag.LC3_SUCCESS;
         }
 
@@ -855,6 +973,7 @@ namespace ManagedLumaCANWrapper
         private e_returnType_tag LumaCAN_API_CB_PropertyWriteAck(ref ObvavanCAN_ApplicationCallbackTypes_tag controlPtr, ref LumaCAN_API_PropertyWriteAckResponse_ParamTypes_tag paramPtr)
         {
             bool releaseWait = false;
+            WaitElement waitEntry = null;
             lock (replylist)
             {
                 if (replylist.ContainsKey(controlPtr.returnAckNumber))
@@ -872,13 +991,16 @@ namespace ManagedLumaCANWrapper
                     // Unlike a publish, a write ack releases the waiter only if the network acks
                     // are also complete.
                     if (replylist[controlPtr.returnAckNumber].ExpectedAppReplys.Count == 0 && replylist[controlPtr.returnAckNumber].ExpectedReplys.Count == 0)
+                    {
                         releaseWait = true;
+                        waitEntry = replylist[controlPtr.returnAckNumber];
+                    }
                 }
             }
             if (LumaCAN_API_CB_PropertyWriteAckEvent != null)
                 LumaCAN_API_CB_PropertyWriteAckEvent(ref controlPtr, ref paramPtr);
             if (releaseWait)
-                replylist[controlPtr.returnAckNumber].Waiter.Set();
+                waitEntry.Waiter.Set();
             return e_returnType_tag.LC3_SUCCESS;
         }
   
