@@ -24,7 +24,7 @@ public struct ObvavanCAN_ApplicationCommonTypes_tag
 
         set
         {
-            bitvector1 = (byte)((byte)((value) | (bitvector1)));
+            bitvector1 = (byte)((byte)(((value) & (1)) | ((bitvector1) & (~1u))));
         }
     }
 }
