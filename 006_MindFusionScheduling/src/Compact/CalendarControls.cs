@@ -147,7 +147,7 @@ namespace MindFusion.Scheduling.Compact
 				{
 					int laneCount = 1;
 
-					if( settings.CellSettings.HeaderSize > 0 )
+					if( settings.CellSettings.HeaderSize >= 0 )
 					{
 						if( settings.Orientation == Orientation.Horizontal )
 						{
