@@ -593,10 +593,9 @@ namespace MindFusion.Scheduling.Compact
 					}
 
 					bool enableSnapping = true;
-					// This flag is true when the list view's EnableSnapping setting is Disabled;
-					// the name and the setting are inverted.
+					// In the list view this flag follows the EnableSnapping setting.
 					if (_calendar.CurrentView == CalendarView.List)
-						 enableSnapping = (_calendar.ListViewSettings.EnableSnapping == State.Disabled);
+						 enableSnapping = (_calendar.ListViewSettings.EnableSnapping == State.Enabled);
 
 					if (item.AffectsLayout)
 					{
