@@ -40,7 +40,7 @@ namespace MindFusion.Scheduling.Compact
 				return false;
 
 			if (item0.RecurrenceState == RecurrenceState.None)
-				return item1.RecurrenceState == RecurrenceState.None;
+				return object.ReferenceEquals(item0, item1);
 
 			if (item1.RecurrenceState == RecurrenceState.None)
 				return false;
