@@ -692,8 +692,8 @@ namespace MindFusion.Scheduling.Compact
 							break;
 						case ItemToolAction.ResizeEnd:
 							newEnd = item.StartTime + resPart;
-							if (newEnd.Hour != 0 && 
-								newEnd.Minute != 0 && 
+							if ((newEnd.Hour != 0 || 
+								newEnd.Minute != 0) && 
 								item.AllDayEvent)
 							{
 								item.AllDayEvent = false;
