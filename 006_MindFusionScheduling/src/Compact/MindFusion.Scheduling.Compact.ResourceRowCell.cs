@@ -1438,7 +1438,7 @@ namespace MindFusion.Scheduling.Compact
 
         _headerBounds.Height = requestedHeight;
 
-        remaining.Y = requestedHeight;
+        remaining.Y += requestedHeight;
         remaining.Height -= requestedHeight;
       }
 
