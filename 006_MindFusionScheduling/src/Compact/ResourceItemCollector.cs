@@ -398,10 +398,10 @@ namespace MindFusion.Scheduling.Compact
 
 						if (!expand)
 						{
-							// Y is counted from 0 and not from laneRect.Top. The height is taken
+							// Y is counted from laneRect.Top. The height is taken
 							// from rounded edges less the spacing, so the rows do not drift apart.
-							itemRect.Y = (int)(currLane * itemHeight);
-							itemRect.Height = (int)((currLane + 1) * itemHeight) - itemRect.Y - itemSettings.Spacing;
+							itemRect.Y = laneRect.Top + (int)(currLane * itemHeight);
+							itemRect.Height = laneRect.Top + (int)((currLane + 1) * itemHeight) - itemRect.Y - itemSettings.Spacing;
 
 							info.ItemRect = itemRect;
 						}
