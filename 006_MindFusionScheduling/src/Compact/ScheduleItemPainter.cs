@@ -274,8 +274,8 @@ namespace MindFusion.Scheduling.Compact
 						if(width < 0)
 							width = 0;
 
-						// In right-to-left layout no points are built, so points stays null when
-						// it reaches FillPolygon.
+						// In right-to-left layout no points are built, so points stays null and
+						// no mark is drawn.
 						if(!Calendar.IsRightToLeft)
 						{
 
@@ -291,7 +291,7 @@ namespace MindFusion.Scheduling.Compact
 						}
 					}
 
-					if(ShouldDraw)
+					if(ShouldDraw && points != null)
 					{
 						graphics.FillPolygon(brush, points);
 						graphics.DrawPolygon(pen, points);
