@@ -96,7 +96,8 @@ namespace MindFusion.Scheduling.Compact
 				// instead of being shaded.
 				if (presence == ScheduleItemPresence.Inside)
 					isVisible = true;
-				else if (settings.EnableDayItems == State.Disabled)
+				else if (settings.EnableDayItems == State.Disabled &&
+					presence == ScheduleItemPresence.WholeDay)
 					isVisible = true;
 
 				bool isShaded = false;
@@ -638,12 +639,12 @@ namespace MindFusion.Scheduling.Compact
 				startCell -= cellStart;
 
 				int endCell = to;
-				// Here the end is clipped against dayEndCell, while the collision-laid items above
-				// use cellEnd.
-				if (endCell >= dayEndCell)
+				// Here the end is clipped against cellEnd, as for the collision-laid items
+				// above.
+				if (endCell >= cellEnd)
 				{
 					endsHere = false;
-					endCell = dayEndCell - 1;
+					endCell = cellEnd - 1;
 				}
 				endCell -= cellStart;
 
