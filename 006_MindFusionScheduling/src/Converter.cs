@@ -430,7 +430,7 @@ namespace MindFusion.Scheduling
 		/// <param name="s">String value to be converted.</param>
 		public static Color ToColor(string s) 
 		{
-			int r,g,b;
+			int a,r,g,b;
 
 			// "Empty" mirrors the output of FromColor for Color.Empty.
 			if(s == "Empty")
@@ -453,9 +453,9 @@ namespace MindFusion.Scheduling
 
 			try
 			{
-				// The alpha pair is parsed so that a bad value there also falls back to black, but
-				// it is not applied: FromArgb(r,g,b) always gives an opaque colour.
-				int tmp   = Int32.Parse(s.Substring(1,2),NumberStyles.AllowHexSpecifier);
+				// The alpha pair is parsed along with the colour bytes, and a bad value in any
+				// pair falls back to black.
+				a = Int32.Parse(s.Substring(1,2),NumberStyles.AllowHexSpecifier);
 				r = Int32.Parse(s.Substring(3,2),NumberStyles.AllowHexSpecifier);
 				g = Int32.Parse(s.Substring(5,2),NumberStyles.AllowHexSpecifier);
 				b = Int32.Parse(s.Substring(7,2),NumberStyles.AllowHexSpecifier);
@@ -465,7 +465,7 @@ namespace MindFusion.Scheduling
 				return Color.Black;
 			}
 
-			return Color.FromArgb(r,g,b);
+			return Color.FromArgb(a,r,g,b);
 		}
 
 		/// <summary>
