@@ -288,10 +288,9 @@ namespace MindFusion.Drawing
                         while (r.Width > maxWidth)
                         {
                             int last = line.LastIndexOfAny(wordSplitters);
-                            // When an over-wide line has no space or tab left, wrapping stops and
-                            // only the lines built so far are returned; the remaining text is
-                            // dropped.
-                            if (last == -1) return lines;
+                            // When an over-wide line has no space or tab left, it is kept whole as
+                            // its own line and wrapping continues with the remaining text.
+                            if (last == -1) break;
                             char wordSplitter = line[last];
                             // Re-inserts the separator that was removed on the previous pass, so
                             // the words carried into rest stay separated.
