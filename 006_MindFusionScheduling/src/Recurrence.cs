@@ -400,11 +400,11 @@ namespace MindFusion.Scheduling
 					endMonth += (endYear - startYear) * 12;
 					if (endMonth > startMonth)
 					{
-						index = 1 + (endMonth - startMonth - 1) / _months;
-						// Unlike ByDayNumber, this branch uses index - 1, so it returns the start
-						// of the month on or before the requested date. Later steps move forward
+						index = (endMonth - startMonth - 1) / _months;
+						// Unlike ByDayNumber, this branch rounds down, so it returns the occurrence
+						// in the month on or before the requested date. Later steps move forward
 						// from there to the matching weekday.
-						endMonth = startMonth + (index - 1) * _months;
+						endMonth = startMonth + index * _months;
 						endYear = startYear + (endMonth - 1) / 12;
 						endMonth = (endMonth - 1) % 12 + 1;
 						// The first of the month is passed so that only the year and month affect
@@ -1170,10 +1170,6 @@ namespace MindFusion.Scheduling
 			get { return _daysOfWeek; }
 			set 
 			{ 
-				// This checks the current value, not the new one.
-				if (_daysOfWeek == DaysOfWeek.None) 
-					return; 
-
 				if (_daysOfWeek == value)
 					return;
 
