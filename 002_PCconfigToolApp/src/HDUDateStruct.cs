@@ -41,9 +41,9 @@ namespace PCconfigToolApp
             if (monthDiff != 0)
                 return monthDiff;
 
-            // Days count only when both years are known, so 3/5 and 3/9 without years compare
-            // equal.
-            if (Year.HasValue && hduDate.Year.HasValue)
+            // Days count whenever both days are known, so 3/5 and 3/9 without years compare
+            // by day.
+            if (Day.HasValue && hduDate.Day.HasValue)
                 return dayDiff;
 
             return 0;
