@@ -3,6 +3,7 @@ using System.Windows.Forms;
 using System.Drawing;
 using System.Data;
 using System.Collections.Generic;
+using System.Text.RegularExpressions;
 using PCconfigToolApp.Entities;
 using PCconfigToolApp.UI.StringResources;
 using PCconfigToolApp.Exceptions;
@@ -267,15 +268,14 @@ namespace PCconfigToolApp.UI.Configuring
 
             // Replace Old Node Id from Description of Input Board if it was previously generated based on Node Id
             HandheldUpDownItem shortId = (HandheldUpDownItem)this.domainUpDownNodeId.Items[this.domainUpDownNodeId.SelectedIndex];
-            // A description that contains the old node id as text has that text replaced with the
-            // new id. Any matching digits are replaced, not only a generated suffix. For example,
-            // with node 12 changing to 14, "Board 12" becomes "Board 14", and "Hall 112" becomes
-            // "Hall 114".
+            // A description that contains the old node id as a number of its own has it replaced
+            // with the new id. For example, with node 12 changing to 14, "Board 12" becomes
+            // "Board 14", and "Hall 112" stays as it is.
             if (AIBoard.Description.Contains(AIBoard.NodeId.ToString()))
             {
                 // ShortKey of the selected item becomes the new node id and replaces the old one
                 // in the description.
-                AIBoard.Description = AIBoard.Description.Replace(AIBoard.NodeId.ToString(), shortId.ShortKey.ToString());
+                AIBoard.Description = Regex.Replace(AIBoard.Description, @"\b" + AIBoard.NodeId.ToString() + @"\b", shortId.ShortKey.ToString());
             }// if (AIBoard.Description.Contains(AIBoard.NodeId.ToString()))
             // The description is rewritten before NodeId is changed, because the replacement above
             // searches for the old id.
