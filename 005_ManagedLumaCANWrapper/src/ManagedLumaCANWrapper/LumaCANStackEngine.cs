@@ -774,8 +774,7 @@ namespace ManagedLumaCANWrapper
             lock (syncLock)
             {
                 // Only Replyelement payloads are handled. Each type check below raises its event
-                // only for a payload of that exact type. Types with no branch here are queued but
-                // never raised.
+                // only for a payload of that exact type.
                 if (parameters.GetType() != typeof(Replyelement))
                     return;
                 Replyelement param = (Replyelement)parameters;
@@ -922,6 +921,54 @@ namespace ManagedLumaCANWrapper
                     LumaCAN_API_SubnetPublish_ParamTypes_tag paramPtr = (LumaCAN_API_SubnetPublish_ParamTypes_tag)param.ReturnedParameter;
                     if (LumaCAN_API_CB_ReceiveSubnetPublishEvent != null)
                         LumaCAN_API_CB_ReceiveSubnetPublishEvent(ref param.ReturnedCommon, ref paramPtr);
+                }
+                if (param.ReturnedParameter.GetType() == typeof(ExposedLumaCAN_API_SendChannelBlinkWarnType))
+                {
+                    ExposedLumaCAN_API_SendChannelBlinkWarnType paramPtr = (ExposedLumaCAN_API_SendChannelBlinkWarnType)param.ReturnedParameter;
+                    if (ExposedLumaCAN_API_CB_ChannelBlinkWarnEvent != null)
+                        ExposedLumaCAN_API_CB_ChannelBlinkWarnEvent(ref param.ReturnedCommon, ref paramPtr);
+                }
+                if (param.ReturnedParameter.GetType() == typeof(ExposedLumaCAN_API_SendChannelRelinquishType))
+                {
+                    ExposedLumaCAN_API_SendChannelRelinquishType paramPtr = (ExposedLumaCAN_API_SendChannelRelinquishType)param.ReturnedParameter;
+                    if (ExposedLumaCAN_API_CB_ChannelRelinquishEvent != null)
+                        ExposedLumaCAN_API_CB_ChannelRelinquishEvent(ref param.ReturnedCommon, ref paramPtr);
+                }
+                if (param.ReturnedParameter.GetType() == typeof(ExposedLumaCAN_API_SendChannelStatusQueryType))
+                {
+                    ExposedLumaCAN_API_SendChannelStatusQueryType paramPtr = (ExposedLumaCAN_API_SendChannelStatusQueryType)param.ReturnedParameter;
+                    if (ExposedLumaCAN_API_CB_ChannelStatusQueryEvent != null)
+                        ExposedLumaCAN_API_CB_ChannelStatusQueryEvent(ref param.ReturnedCommon, ref paramPtr);
+                }
+                if (param.ReturnedParameter.GetType() == typeof(ExposedLumaCAN_API_SendChannelBlinkType))
+                {
+                    ExposedLumaCAN_API_SendChannelBlinkType paramPtr = (ExposedLumaCAN_API_SendChannelBlinkType)param.ReturnedParameter;
+                    if (ExposedLumaCAN_API_CB_ChannelBlinkEvent != null)
+                        ExposedLumaCAN_API_CB_ChannelBlinkEvent(ref param.ReturnedCommon, ref paramPtr);
+                }
+                if (param.ReturnedParameter.GetType() == typeof(LumaCAN_API_PropertyQueryRequest_ParamTypes_tag))
+                {
+                    LumaCAN_API_PropertyQueryRequest_ParamTypes_tag paramPtr = (LumaCAN_API_PropertyQueryRequest_ParamTypes_tag)param.ReturnedParameter;
+                    if (LumaCAN_API_CB_PropertyQueryEvent != null)
+                        LumaCAN_API_CB_PropertyQueryEvent(ref param.ReturnedCommon, ref paramPtr);
+                }
+                if (param.ReturnedParameter.GetType() == typeof(LumaCAN_API_InputDeviceRequest_ParamTypes_tag))
+                {
+                    LumaCAN_API_InputDeviceRequest_ParamTypes_tag paramPtr = (LumaCAN_API_InputDeviceRequest_ParamTypes_tag)param.ReturnedParameter;
+                    if (LumaCAN_API_CB_ReceiveInputDeviceQueryEvent != null)
+                        LumaCAN_API_CB_ReceiveInputDeviceQueryEvent(ref param.ReturnedCommon, ref paramPtr);
+                }
+                if (param.ReturnedParameter.GetType() == typeof(LumaCAN_API_SystemTimeRequest_ParamTypes_tag))
+                {
+                    LumaCAN_API_SystemTimeRequest_ParamTypes_tag paramPtr = (LumaCAN_API_SystemTimeRequest_ParamTypes_tag)param.ReturnedParameter;
+                    if (LumaCAN_API_CB_ReceiveTimeQueryEvent != null)
+                        LumaCAN_API_CB_ReceiveTimeQueryEvent(ref param.ReturnedCommon, ref paramPtr);
+                }
+                if (param.ReturnedParameter.GetType() == typeof(LumaCAN_API_SystemDateRequest_ParamTypes_tag))
+                {
+                    LumaCAN_API_SystemDateRequest_ParamTypes_tag paramPtr = (LumaCAN_API_SystemDateRequest_ParamTypes_tag)param.ReturnedParameter;
+                    if (LumaCAN_API_CB_ReceiveDateQueryEvent != null)
+                        LumaCAN_API_CB_ReceiveDateQueryEvent(ref param.ReturnedCommon, ref paramPtr);
                 }
             }
         }
