@@ -49,7 +49,7 @@ public struct LumaCAN_API_AppMemoryTransferAckResponse_ParamTypes_tag
 
         set
         {
-            bitvector1 = (byte)((byte)((byte)((value) * (4)) | (bitvector1)));
+            bitvector1 = (byte)((byte)((byte)((value) * (4)) | (byte)((bitvector1) & (3))));
         }
     }
 }

@@ -19,7 +19,7 @@ public struct LumaCAN_API_FileMemoryTransferAckResponse_ParamTypes_tag
 
         set
         {
-            bitvector1 = (byte)((byte)((value) | (bitvector1)));
+            bitvector1 = (byte)((byte)((value) | (byte)((bitvector1) & (254))));
         }
     }
 
@@ -32,7 +32,7 @@ public struct LumaCAN_API_FileMemoryTransferAckResponse_ParamTypes_tag
 
         set
         {
-            bitvector1 = (byte)((byte)((byte)((value) * (2)) | (bitvector1)));
+            bitvector1 = (byte)((byte)((byte)((value) * (2)) | (byte)((bitvector1) & (253))));
         }
     }
 
@@ -49,7 +49,7 @@ public struct LumaCAN_API_FileMemoryTransferAckResponse_ParamTypes_tag
 
         set
         {
-            bitvector1 = (byte)((byte)((byte)((value) * (4)) | (bitvector1)));
+            bitvector1 = (byte)((byte)((byte)((value) * (4)) | (byte)((bitvector1) & (3))));
         }
     }
 }

@@ -31,7 +31,7 @@ public struct LumaCAN_API_LocalDeviceUpdateAck_ParamTypes_tag
 
         set
         {
-            bitvector1 = (byte)((byte)((byte)((value) * (8)) | (bitvector1)));
+            bitvector1 = (byte)((byte)((byte)((value) * (8)) | (byte)((bitvector1) & (7))));
         }
     }
 }

@@ -33,7 +33,7 @@ public struct LumaCAN_API_MemoryBlockTransferRequest_ParamTypes_tag
 
         set
         {
-            bitvector1 = (byte)((byte)((byte)((value) * (2)) | (bitvector1)));
+            bitvector1 = (byte)((byte)((byte)((value) * (2)) | (byte)((bitvector1) & (253))));
         }
     }
 }

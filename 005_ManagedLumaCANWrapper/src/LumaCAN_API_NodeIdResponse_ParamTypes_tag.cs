@@ -21,7 +21,7 @@ public struct LumaCAN_API_NodeIdResponse_ParamTypes_tag
 
         set
         {
-            bitvector1 = (byte)((byte)((value) | (bitvector1)));
+            bitvector1 = (byte)((byte)((value) | (byte)((bitvector1) & (254))));
         }
     }
 
@@ -38,7 +38,7 @@ public struct LumaCAN_API_NodeIdResponse_ParamTypes_tag
 
         set
         {
-            bitvector1 = (byte)((byte)((byte)((value) * (2)) | (bitvector1)));
+            bitvector1 = (byte)((byte)((byte)((value) * (2)) | (byte)((bitvector1) & (1))));
         }
     }
 }

@@ -34,7 +34,7 @@ public struct LumaCAN_API_NodeLocate_ParamTypes_tag
 
         set
         {
-            bitvector1 = (byte)((byte)((byte)((value) * (2)) | (bitvector1)));
+            bitvector1 = (byte)((byte)((byte)((value) * (2)) | (byte)((bitvector1) & (1))));
         }
     }
 }

@@ -21,7 +21,7 @@ public struct LumaCAN_API_SendChannelRelinquishType_tag
 
         set
         {
-            bitvector1 = (byte)((byte)((value) | (bitvector1)));
+            bitvector1 = (byte)((byte)((value) | (byte)((bitvector1) & (254))));
         }
     }
 

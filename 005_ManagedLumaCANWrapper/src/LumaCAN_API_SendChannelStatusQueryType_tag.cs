@@ -18,7 +18,7 @@ public struct LumaCAN_API_SendChannelStatusQueryType_tag
 
         set
         {
-            bitvector1 = (byte)((byte)((value) | (bitvector1)));
+            bitvector1 = (byte)((byte)((value) | (byte)((bitvector1) & (254))));
         }
     }
 }

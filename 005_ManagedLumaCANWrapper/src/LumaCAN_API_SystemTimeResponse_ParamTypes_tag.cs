@@ -55,7 +55,7 @@ public struct LumaCAN_API_SystemTimeResponse_ParamTypes_tag
 
         set
         {
-            bitvector1 = (byte)((byte)((byte)((value) * (16)) | (bitvector1)));
+            bitvector1 = (byte)((byte)((byte)((value) * (16)) | (byte)((bitvector1) & (15))));
         }
     }
 }

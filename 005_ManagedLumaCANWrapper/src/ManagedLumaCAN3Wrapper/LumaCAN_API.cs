@@ -25,9 +25,7 @@ using System.Runtime.InteropServices; // StructLayout
         //        8	Daylight Savings Type	0/1	0 – Dst Default, 1 – Other Dst
         public byte messageNum;
         /// <summary>
-        /// Holds packed flags; the daylightSavingsActive, daylightSavingsType and dayOftheWeek
-        /// setters add into it, and the reservedFlags setter ORs into it, so it never clears bits
-        /// once set.
+        /// Holds packed flags; each setter replaces only its own bits.
         /// </summary>
         public byte bitvector1;
         public byte year;
@@ -40,22 +38,18 @@ using System.Runtime.InteropServices; // StructLayout
 
 
         // Access to bit-vector
-        public uint daylightSavingsActive { get { return wDaylightSavingsActive; } set { bitvector1 = (byte)(value + bitvector1); wDaylightSavingsActive = (byte)(value); } }
-        /// <summary>
-        /// Setter adds value*2 into bitvector1 rather than OR, so setting it twice or setting 1
-        /// over an existing 1 carries into bit 2: 0x02 + 0x02 gives 0x04.
-        /// </summary>
-        public uint daylightSavingsType { get { return wDaylightSavingsType; } set { bitvector1 = (byte)((value * 2) + bitvector1); wDaylightSavingsType = (byte)(value); } }
+        public uint daylightSavingsActive { get { return wDaylightSavingsActive; } set { bitvector1 = (byte)((bitvector1 & 254u) | (value & 1)); wDaylightSavingsActive = (byte)(value); } }
+        public uint daylightSavingsType { get { return wDaylightSavingsType; } set { bitvector1 = (byte)((bitvector1 & 253u) | ((value & 1) * 2)); wDaylightSavingsType = (byte)(value); } }
         /// <summary>
         /// Multiplies by 16, so the day lands in bits 4-7, not the bits 2-3 listed above; Sunday
         /// (7) adds 0x70. The getter reads the separate byte, not bitvector1.
         /// </summary>
-        public uint dayOftheWeek { get { return wDayOftheWeek; } set { bitvector1 = (byte)((value * 16) + bitvector1); wDayOftheWeek = (byte)(value); } }
+        public uint dayOftheWeek { get { return wDayOftheWeek; } set { bitvector1 = (byte)((bitvector1 & 15u) | ((value * 16) & 240u)); wDayOftheWeek = (byte)(value); } }
         /// <summary>
         /// Reads and writes bit 7 only; the cast to byte drops anything above bit 0 of value once
-        /// shifted, so value 2 writes nothing.
+        /// shifted, so value 2 writes 0.
         /// </summary>
-        public uint reservedFlags { get { return (uint)((uint)(bitvector1 & 128)) / 128; } set { bitvector1 = (byte)((value * 128) | bitvector1); } }
+        public uint reservedFlags { get { return (uint)((uint)(bitvector1 & 128)) / 128; } set { bitvector1 = (byte)((value * 128) | (bitvector1 & 127u)); } }
 
 
 
@@ -96,28 +90,24 @@ using System.Runtime.InteropServices; // StructLayout
 
 
 
-        /// <summary>
-        /// Each setter in this struct ORs a shifted value into bitvector1, so a flag can be set but
-        /// never cleared through these accessors; zero the byte to reset.
-        /// </summary>
-        public uint prepareForTransition { get { return (byte)(bitvector1 & 1); } set { bitvector1 = (byte)(value | bitvector1); } }
+        public uint prepareForTransition { get { return (byte)(bitvector1 & 1); } set { bitvector1 = (byte)(value | (bitvector1 & 254u)); } }
         /// <summary>
         /// value must be 0 or 1; a larger value spills into higher flags, e.g. 2*2 sets bit 2
         /// (timeSwitchDelayIncluded) as well.
         /// </summary>
-        public uint advancedTimeIncluded { get { return (uint)(bitvector1 & 2) / 2; } set { bitvector1 = (byte)(value * 2 | bitvector1); } }
-        public uint timeSwitchDelayIncluded { get { return (uint)(bitvector1 & 4) / 4; } set { bitvector1 = (byte)(value * 4 | bitvector1); } }
-        public uint occSensorDelayIncluded { get { return (uint)(bitvector1 & 8) / 8; } set { bitvector1 = (byte)(value * 8 | bitvector1); } }
-        public uint photocellDelayIncluded { get { return (uint)(bitvector1 & 16) / 16; } set { bitvector1 = (byte)(value * 16 | bitvector1); } }
+        public uint advancedTimeIncluded { get { return (uint)(bitvector1 & 2) / 2; } set { bitvector1 = (byte)(value * 2 | (bitvector1 & 253u)); } }
+        public uint timeSwitchDelayIncluded { get { return (uint)(bitvector1 & 4) / 4; } set { bitvector1 = (byte)(value * 4 | (bitvector1 & 251u)); } }
+        public uint occSensorDelayIncluded { get { return (uint)(bitvector1 & 8) / 8; } set { bitvector1 = (byte)(value * 8 | (bitvector1 & 247u)); } }
+        public uint photocellDelayIncluded { get { return (uint)(bitvector1 & 16) / 16; } set { bitvector1 = (byte)(value * 16 | (bitvector1 & 239u)); } }
         /// <summary>
         /// Bit 5 here; the layout comment above lists bit 4 as unused, which matters when matching
         /// bits to the native side.
         /// </summary>
-        public uint blinkwarnOverrideTimeIncluded { get { return (uint)(bitvector1 & 32) / 32; } set { bitvector1 = (byte)(value * 32 | bitvector1); } }
+        public uint blinkwarnOverrideTimeIncluded { get { return (uint)(bitvector1 & 32) / 32; } set { bitvector1 = (byte)(value * 32 | (bitvector1 & 223u)); } }
         /// <summary>
         /// Bit 6 is the highest flag in use; bit 7 has no accessor.
         /// </summary>
-        public uint blinkwarnBlinkDelayTimeIncluded { get { return (uint)(bitvector1 & 64) / 64; } set { bitvector1 = (byte)(value * 64 | bitvector1); } }
+        public uint blinkwarnBlinkDelayTimeIncluded { get { return (uint)(bitvector1 & 64) / 64; } set { bitvector1 = (byte)(value * 64 | (bitvector1 & 191u)); } }
 
     }
 
@@ -164,17 +154,13 @@ using System.Runtime.InteropServices; // StructLayout
         public UInt32 bitvector2;
 
         // bitvector 1
-        public uint isRelativeLevel { get { return (byte)(bitvector1 & 1); } set { bitvector1 = (byte)(value | bitvector1); } }
-        /// <summary>
-        /// Setters here OR only, so a struct reused between sends keeps earlier flags; reset
-        /// bitvector1 to 0 before building a new command.
-        /// </summary>
-        public uint isFadeRate { get { return (uint)(bitvector1 & 2) / 2; } set { bitvector1 = (byte)(value * 2 | bitvector1); } }
-        public uint isWaitForGo { get { return (uint)(bitvector1 & 4) / 4; } set { bitvector1 = (byte)(value * 4 | bitvector1); } }
-        public uint isHighestTakePrecedence { get { return (uint)(bitvector1 & 8) / 8; } set { bitvector1 = (byte)(value * 8 | bitvector1); } }
+        public uint isRelativeLevel { get { return (byte)(bitvector1 & 1); } set { bitvector1 = (byte)(value | (bitvector1 & 254u)); } }
+        public uint isFadeRate { get { return (uint)(bitvector1 & 2) / 2; } set { bitvector1 = (byte)(value * 2 | (bitvector1 & 253u)); } }
+        public uint isWaitForGo { get { return (uint)(bitvector1 & 4) / 4; } set { bitvector1 = (byte)(value * 4 | (bitvector1 & 251u)); } }
+        public uint isHighestTakePrecedence { get { return (uint)(bitvector1 & 8) / 8; } set { bitvector1 = (byte)(value * 8 | (bitvector1 & 247u)); } }
 
         // bitvector 2 - as well
-        public uint isMoreGroup { get { return (byte)(bitvector2 & 1); } set { bitvector2 = (byte)(value | bitvector2); } }
+        public uint isMoreGroup { get { return (byte)(bitvector2 & 1); } set { bitvector2 = (byte)(value | (bitvector2 & 254u)); } }
 
     }
 
@@ -234,20 +220,20 @@ using System.Runtime.InteropServices; // StructLayout
         public UInt32 bitvector2;
 
         // bitvector 1
-        public uint isRelativeLevel { get { return (byte)(bitvector1 & 1); } set { bitvector1 = (byte)(value | bitvector1); } }
-        public uint isFadeRate { get { return (uint)(bitvector1 & 2) / 2; } set { bitvector1 = (byte)(value * 2 | bitvector1); } }
-        public uint isWaitForGo { get { return (uint)(bitvector1 & 4) / 4; } set { bitvector1 = (byte)(value * 4 | bitvector1); } }
-        public uint isHighestTakePrecedence { get { return (uint)(bitvector1 & 8) / 8; } set { bitvector1 = (byte)(value * 8 | bitvector1); } }
-        public uint isInitialStateRelinquish { get { return (uint)(bitvector1 & 16) / 16; } set { bitvector1 = (byte)(value * 16 | bitvector1); } }
-        public uint isDelayedStateRelinquish { get { return (uint)(bitvector1 & 32) / 32; } set { bitvector1 = (byte)(value * 32 | bitvector1); } }
+        public uint isRelativeLevel { get { return (byte)(bitvector1 & 1); } set { bitvector1 = (byte)(value | (bitvector1 & 254u)); } }
+        public uint isFadeRate { get { return (uint)(bitvector1 & 2) / 2; } set { bitvector1 = (byte)(value * 2 | (bitvector1 & 253u)); } }
+        public uint isWaitForGo { get { return (uint)(bitvector1 & 4) / 4; } set { bitvector1 = (byte)(value * 4 | (bitvector1 & 251u)); } }
+        public uint isHighestTakePrecedence { get { return (uint)(bitvector1 & 8) / 8; } set { bitvector1 = (byte)(value * 8 | (bitvector1 & 247u)); } }
+        public uint isInitialStateRelinquish { get { return (uint)(bitvector1 & 16) / 16; } set { bitvector1 = (byte)(value * 16 | (bitvector1 & 239u)); } }
+        public uint isDelayedStateRelinquish { get { return (uint)(bitvector1 & 32) / 32; } set { bitvector1 = (byte)(value * 32 | (bitvector1 & 223u)); } }
         /// <summary>
         /// Bit 6, the last flag in this vector; value must be 0 or 1 or it spills into bit 7 and
         /// beyond.
         /// </summary>
-        public uint isDelayedBlinkWarnEnabled { get { return (uint)(bitvector1 & 64) / 64; } set { bitvector1 = (byte)(value * 64 | bitvector1); } }
+        public uint isDelayedBlinkWarnEnabled { get { return (uint)(bitvector1 & 64) / 64; } set { bitvector1 = (byte)(value * 64 | (bitvector1 & 191u)); } }
 
         // bitvector 2
-        public uint isMoreGroup { get { return (byte)(bitvector2 & 1); } set { bitvector2 = (byte)(value | bitvector2); } }
+        public uint isMoreGroup { get { return (byte)(bitvector2 & 1); } set { bitvector2 = (byte)(value | (bitvector2 & 254u)); } }
 
     }
 
@@ -284,10 +270,10 @@ using System.Runtime.InteropServices; // StructLayout
         public UInt32 bitvector2;
 
         // bitvector 1
-        public uint currentBlinkWarnState { get { return (byte)(bitvector1 & 3); } set { bitvector1 = (byte)(value | bitvector1); } }
+        public uint currentBlinkWarnState { get { return (byte)(bitvector1 & 3); } set { bitvector1 = (byte)(value | (bitvector1 & 252u)); } }
 
         // bitvector 2 
-        public uint isMoreGroup { get { return (byte)(bitvector2 & 1); } set { bitvector2 = (byte)(value | bitvector2); } }
+        public uint isMoreGroup { get { return (byte)(bitvector2 & 1); } set { bitvector2 = (byte)(value | (bitvector2 & 254u)); } }
 
     }
 
@@ -318,15 +304,15 @@ using System.Runtime.InteropServices; // StructLayout
         public UInt32 bitvector2;
 
         // bitvector 1
-        public uint reserved { get { return (byte)(bitvector1 & 1); } set { bitvector1 = (byte)(value | bitvector1); } }
+        public uint reserved { get { return (byte)(bitvector1 & 1); } set { bitvector1 = (byte)(value | (bitvector1 & 254u)); } }
         /// <summary>
         /// Bit 0 is exposed as reserved here, so relative level cannot be set through this struct.
         /// </summary>
-        public uint isFadeRate { get { return (uint)(bitvector1 & 2) / 2; } set { bitvector1 = (byte)(value * 2 | bitvector1); } }
-        public uint isWaitForGo { get { return (uint)(bitvector1 & 4) / 4; } set { bitvector1 = (byte)(value * 4 | bitvector1); } }
+        public uint isFadeRate { get { return (uint)(bitvector1 & 2) / 2; } set { bitvector1 = (byte)(value * 2 | (bitvector1 & 253u)); } }
+        public uint isWaitForGo { get { return (uint)(bitvector1 & 4) / 4; } set { bitvector1 = (byte)(value * 4 | (bitvector1 & 251u)); } }
 
         // bitvector 2 - as well
-        public uint isMoreGroup { get { return (byte)(bitvector2 & 1); } set { bitvector2 = (byte)(value | bitvector2); } }
+        public uint isMoreGroup { get { return (byte)(bitvector2 & 1); } set { bitvector2 = (byte)(value | (bitvector2 & 254u)); } }
 
     }
 
@@ -374,10 +360,10 @@ using System.Runtime.InteropServices; // StructLayout
         public UInt32 bitvector2;
 
         // bitvector 1
-        public uint isLevelWithFade { get { return (byte)(bitvector1 & 1); } set { bitvector1 = (byte)(value | bitvector1); } }
+        public uint isLevelWithFade { get { return (byte)(bitvector1 & 1); } set { bitvector1 = (byte)(value | (bitvector1 & 254u)); } }
 
         // bitvector 2 - as well
-        public uint isMoreGroup { get { return (byte)(bitvector2 & 1); } set { bitvector2 = (byte)(value | bitvector2); } }
+        public uint isMoreGroup { get { return (byte)(bitvector2 & 1); } set { bitvector2 = (byte)(value | (bitvector2 & 254u)); } }
 
     }
 
@@ -419,15 +405,15 @@ using System.Runtime.InteropServices; // StructLayout
 
 
         // bitvector 1
-        public uint isLevelWithFade { get { return (byte)(bitvector1 & 1); } set { bitvector1 = (byte)(value | bitvector1); } }
-        public uint isFadeRate { get { return (uint)(bitvector1 & 2) / 2; } set { bitvector1 = (byte)(value * 2 | bitvector1); } }
+        public uint isLevelWithFade { get { return (byte)(bitvector1 & 1); } set { bitvector1 = (byte)(value | (bitvector1 & 254u)); } }
+        public uint isFadeRate { get { return (uint)(bitvector1 & 2) / 2; } set { bitvector1 = (byte)(value * 2 | (bitvector1 & 253u)); } }
         /// <summary>
         /// Reads bit 2 only, one bit; a two-bit blink warn state like the blink-warn command uses
         /// does not fit here.
         /// </summary>
-        public uint currentBlinkWarnState { get { return (uint)(bitvector1 & 4) / 4; } set { bitvector1 = (byte)(value * 4 | bitvector1); } }
+        public uint currentBlinkWarnState { get { return (uint)(bitvector1 & 4) / 4; } set { bitvector1 = (byte)(value * 4 | (bitvector1 & 251u)); } }
         // bitvector 2 - as well
-        public uint isMoreGroup { get { return (byte)(bitvector2 & 1); } set { bitvector2 = (byte)(value | bitvector2); } }
+        public uint isMoreGroup { get { return (byte)(bitvector2 & 1); } set { bitvector2 = (byte)(value | (bitvector2 & 254u)); } }
 
     }
 
@@ -473,7 +459,7 @@ using System.Runtime.InteropServices; // StructLayout
         public byte bitvector1;
 
         // bitvector 1 - as well 
-        public uint isMoreGroup { get { return (byte)(bitvector1 & 1); } set { bitvector1 = (byte)(value | bitvector1); } }
+        public uint isMoreGroup { get { return (byte)(bitvector1 & 1); } set { bitvector1 = (byte)(value | (bitvector1 & 254u)); } }
 
     }
 
@@ -509,12 +495,12 @@ using System.Runtime.InteropServices; // StructLayout
 
 
         // Access to bit-vector
-        public uint statusUpdateOrChange { get { return (byte)(bitvector1 & 1); } set { bitvector1 = (byte)(value | bitvector1); } }
+        public uint statusUpdateOrChange { get { return (byte)(bitvector1 & 1); } set { bitvector1 = (byte)(value | (bitvector1 & 254u)); } }
         /// <summary>
         /// Covers bits 1-7 as one value; the getter divides by 2, so a raw byte of 0x06 reads as 3.
-        /// The setter ORs value*2, and any bits past the byte are dropped.
+        /// The setter writes value*2 over bits 1-7, and any bits past the byte are dropped.
         /// </summary>
-        public uint reservedFlags { get { return (uint)((uint)(bitvector1 & 254)) / 2; } set { bitvector1 = (byte)((value * 2) | bitvector1); } }
+        public uint reservedFlags { get { return (uint)((uint)(bitvector1 & 254)) / 2; } set { bitvector1 = (byte)((value * 2) | (bitvector1 & 1u)); } }
 
     }
 

@@ -90,7 +90,7 @@ namespace ManagedLumaCANWrapper
     public uint waitForGo
     {
       get {return (uint) (((this.bitvector1 & 4)/4));}
-      set { this.bitvector1 |= (byte)(((4)*(byte)value)&(byte)0xFF);}
+      set { this.bitvector1 = (byte)((this.bitvector1 & 0xFB) | (((byte)value & 1) * 4));}
     }
     /// <summary>
     /// Bit 3 of bitvector1.
@@ -98,7 +98,7 @@ namespace ManagedLumaCANWrapper
     public uint precedence
     {
       get {return (uint) (((this.bitvector1 & 8)/8));}
-      set { this.bitvector1 |= (byte)(((8)*(byte)value)&(byte)0xFF);}
+      set { this.bitvector1 = (byte)((this.bitvector1 & 0xF7) | (((byte)value & 1) * 8));}
     }
   }
 
@@ -172,17 +172,17 @@ namespace ManagedLumaCANWrapper
     public uint fadeType
     {
       get {return (uint) (((this.bitvector1 & 2)/2));}
-      set { this.bitvector1 |= (byte)(((2)*(byte)value)&(byte)0xFF);}
+      set { this.bitvector1 = (byte)((this.bitvector1 & 0xFD) | (((byte)value & 1) * 2));}
     }
     public uint waitForGo
     {
       get {return (uint) (((this.bitvector1 & 4)/4));}
-      set { this.bitvector1 |= (byte)(((4)*(byte)value)&(byte)0xFF);}
+      set { this.bitvector1 = (byte)((this.bitvector1 & 0xFB) | (((byte)value & 1) * 4));}
     }
     public uint precedence
     {
       get {return (uint) (((this.bitvector1 & 8)/8));}
-      set { this.bitvector1 |= (byte)(((8)*(byte)value)&(byte)0xFF);}
+      set { this.bitvector1 = (byte)((this.bitvector1 & 0xF7) | (((byte)value & 1) * 8));}
     }
     /// <summary>
     /// Bit 4 of bitvector1.
@@ -190,7 +190,7 @@ namespace ManagedLumaCANWrapper
     public uint initialState
     {
       get {return (uint) (((this.bitvector1 & 16)/16));}
-      set { this.bitvector1 |= (byte)(((16)*(byte)value)&(byte)0xFF);}
+      set { this.bitvector1 = (byte)((this.bitvector1 & 0xEF) | (((byte)value & 1) * 16));}
     }
     /// <summary>
     /// Bit 5 of bitvector1.
@@ -198,7 +198,7 @@ namespace ManagedLumaCANWrapper
     public uint delayedState
     {
       get {return (uint) (((this.bitvector1 & 32)/32));}
-      set { this.bitvector1 |= (byte)(((32)*(byte)value)&(byte)0xFF);}
+      set { this.bitvector1 = (byte)((this.bitvector1 & 0xDF) | (((byte)value & 1) * 32));}
     }
     /// <summary>
     /// Bit 6 of bitvector1.
@@ -206,7 +206,7 @@ namespace ManagedLumaCANWrapper
     public uint delayedBW
     {
       get {return (uint) (((this.bitvector1 & 64)/64));}
-      set { this.bitvector1 |= (byte)(((64)*(byte)value)&(byte)0xFF);}
+      set { this.bitvector1 = (byte)((this.bitvector1 & 0xBF) | (((byte)value & 1) * 64));}
     }
   }
 
@@ -326,7 +326,7 @@ namespace ManagedLumaCANWrapper
     public uint reserved1
     {
       get {return (uint) ((this.bitvector1 & 1));}
-      set { this.bitvector1 |= (byte)value;}
+      set { this.bitvector1 = (byte)((this.bitvector1 & 0xFE) | ((byte)value & 1));}
     }
     public uint fadeType
     {
@@ -336,7 +336,7 @@ namespace ManagedLumaCANWrapper
     public uint waitForGo
     {
       get {return (uint) (((this.bitvector1 & 4)/4));}
-      set { this.bitvector1 |= (byte)(((4)*(byte)value)&(byte)0xFF);}
+      set { this.bitvector1 = (byte)((this.bitvector1 & 0xFB) | (((byte)value & 1) * 4));}
     }
   }
 
@@ -427,12 +427,12 @@ namespace ManagedLumaCANWrapper
     public uint channelStatusType
     {
       get {return (uint) ((this.bitvector1 & 1));}
-      set { this.bitvector1 |= (byte)value;}
+      set { this.bitvector1 = (byte)((this.bitvector1 & 0xFE) | ((byte)value & 1));}
     }
     public uint fadeType
     {
       get {return (uint) (((this.bitvector1 & 2)/2));}
-      set { this.bitvector1 |= (byte)(((2)*(byte)value)&(byte)0xFF);}
+      set { this.bitvector1 = (byte)((this.bitvector1 & 0xFD) | (((byte)value & 1) * 2));}
     }
     /// <summary>
     /// Two-bit field in bits 2 and 3. A stored 2 sets bit 3, and the getter returns (8 &amp; 12) /
