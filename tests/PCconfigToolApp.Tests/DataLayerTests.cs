@@ -83,10 +83,12 @@ namespace PCconfigToolApp.Tests
 
             Area storage = Area.Create("Storage", false);
             storage.AssignSchedule(Schedule.Create());
+            LoadShedTrigger.Create(AIBoard.Create(0, 20, 8, 1, 0, 0), 1, "Shed", 1, null).AssignToArea(storage);
             storage.Delete();
             Area kitchen = Area.Create("Kitchen", false);
             Assert.Equal(storage.Id, kitchen.Id);
             Assert.Empty(kitchen.Schedules);
+            Assert.Empty(kitchen.LoadShedTriggers);
 
             Group stairs = Group.Create();
             GroupChannelRange.Create(stairs.Id, 1, 4, 0);

@@ -238,6 +238,19 @@ namespace PCconfigToolApp.Tests
             Assert.Equal(defaults, shown());
         }
 
+        // Export of a project with no permanent time master is refused, and the export ends.
+        [Fact]
+        public void ExportWithNoTimeMasterIsRefusedAndEnds()
+        {
+            using (ExportProjectForm export = new ExportProjectForm() { projectToExport = Project.Current })
+            {
+                export.Show();
+                Assert.Equal(new[] { "Not able to export. This project does not have a Permanent Time Master." },
+                    DeviceBus.Messages(Click(export, "BtnDone_Click")));
+            }
+            Assert.False(ConfigurationMgr.isExportProcessing);
+        }
+
         // A line the stand-in printed.
         private bool Heard(string line)
         {

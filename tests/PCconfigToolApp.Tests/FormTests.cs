@@ -54,6 +54,23 @@ namespace PCconfigToolApp.Tests
             }
         }
     
+        // A node id in use on any subnet is not offered for a new panel.
+        [Fact]
+        public void NodeIdsInUseAreNotOfferedForANewPanel()
+        {
+            RelayPanel.Create(0, 10, 8, 2, 1, 0, null);
+            RelayPanel.Create(1, 10, 8, 2, 1, 0, null);
+            AIBoard.Create(0, 5, 8, 1, 0, 0);
+            using (RelayPanelAddForm form = new RelayPanelAddForm() { relayPanelCount = 2 })
+            {
+                form.Show();
+                var offered = Field<DomainUpDown>(form, "domainUpDownNodeId").Items.Cast<object>().Select(item => item.ToString()).ToList();
+                Assert.DoesNotContain("5", offered);
+                Assert.DoesNotContain("10", offered);
+                Assert.Contains("4", offered);
+            }
+        }
+
         // The range form of a group, opened by Add, given channels and OK'd; returns what it said.
         private static List<string> AddRange(GroupDetailForm form, int start, int stop)
         {

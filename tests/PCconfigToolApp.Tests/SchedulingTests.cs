@@ -78,6 +78,13 @@ namespace PCconfigToolApp.Tests
 
             Assert.DoesNotContain(new DateTime(2009, 3, 10, 9, 0, 0), dates);
             Assert.Equal(4, dates.Length);
+
+            // The first Monday of each month from January: April's, taken out, stays out of April alone.
+            var monthly = new Appointment { StartTime = new DateTime(2009, 1, 5, 9, 0, 0), EndTime = new DateTime(2009, 1, 5, 10, 0, 0) };
+            monthly.Recurrence = new Recurrence { Pattern = RecurrencePattern.Monthly, MonthlyRecurrence = MonthlyRecurrence.ByDayType,
+                Occurrence = Occurrence.First, Day = DayOfWeekType.Monday, StartDate = new DateTime(2009, 1, 5) };
+            monthly.Recurrence.MarkException(monthly.Recurrence.GenerateItems(new DateTime(2009, 1, 1), new DateTime(2009, 4, 30))[3], true);
+            Assert.Empty(monthly.Recurrence.GenerateItems(new DateTime(2009, 4, 1), new DateTime(2009, 4, 30)));
         }
 
         [Fact]
