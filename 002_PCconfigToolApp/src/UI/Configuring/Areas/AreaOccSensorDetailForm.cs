@@ -192,8 +192,10 @@ namespace PCconfigToolApp.UI.Configuring.Areas
         }
         #endregion
 
-        #region BtnSave_Click
-        private void BtnSave_Click(object sender, EventArgs e)
+        /// <summary>
+        /// Copies the values edited on the form into OccSensor.
+        /// </summary>
+        private void CopyEditsToOccSensor()
         {
             // The selected indices are set by PopulateData. An index of -1 here would throw when
             // reading the item.
@@ -216,7 +218,13 @@ namespace PCconfigToolApp.UI.Configuring.Areas
                 OccSensor.PartialOnLevel = Convert.ToByte(partOnLevelItem.ShortKey);
                 OccSensor.PartialOffLevel = Convert.ToByte(partOffLevelItem.ShortKey);
             }
-            
+        }
+
+        #region BtnSave_Click
+        private void BtnSave_Click(object sender, EventArgs e)
+        {
+            CopyEditsToOccSensor();
+
             // Only a lost LumaCAN message is caught. The form then stays open with the edits kept
             // in OccSensor, and any other exception from Save propagates.
             try
@@ -253,27 +261,10 @@ namespace PCconfigToolApp.UI.Configuring.Areas
             // group rows do nothing.
             if (bindingSourceRelaysGroups.Current is AddDelEntityListItem)
             {
-                HandheldUpDownItem delayItem = (HandheldUpDownItem)
-                    this.domainUpDownDelay.Items[this.domainUpDownDelay.SelectedIndex];
-                HandheldUpDownItem initialLevelItem = (HandheldUpDownItem)
-                       this.domainUpDownInitialLevel.Items[this.domainUpDownInitialLevel.SelectedIndex];
-
                 // The edited values are copied into OccSensor before the assignment form opens.
                 // Without this, PopulateData would reset the controls to the old values when this
                 // form is reactivated.
-                OccSensor.UserDefinedId = Convert.ToInt16(this.numericUpDownId.Value);
-                OccSensor.Description = this.tbDescription.Text.Trim();
-                OccSensor.Delay = Convert.ToByte(delayItem.ShortKey);
-                OccSensor.InitialLevel = Convert.ToByte(initialLevelItem.ShortKey);
-                if (Project.Current.isPartialOnOffAvailable)
-                {
-                    HandheldUpDownItem partOnLevelItem = (HandheldUpDownItem)
-                        this.domainUpDownPartialOnLvl.Items[this.domainUpDownPartialOnLvl.SelectedIndex];
-                    HandheldUpDownItem partOffLevelItem = (HandheldUpDownItem)
-                           this.domainUpDownPartialOffLvl.Items[this.domainUpDownPartialOffLvl.SelectedIndex];
-                    OccSensor.PartialOnLevel = Convert.ToByte(partOnLevelItem.ShortKey);
-                    OccSensor.PartialOffLevel = Convert.ToByte(partOffLevelItem.ShortKey);
-                }
+                CopyEditsToOccSensor();
                 AvailableAssignedForm form = new AvailableAssignedForm();
                 form.AreaForDevice = ConfigurationMgr.CurrentArea;
                 form.Device = OccSensor;
