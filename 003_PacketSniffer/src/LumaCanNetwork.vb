@@ -261,6 +261,8 @@ Public Class LumaCanNetwork
         ' The hardware time counts in units of 1/100 ms. For example, a time 250000 ticks past
         ' reftime_hw stamps the packet 2500 ms after reftime.
         packet.pkttime = reftime.AddMilliseconds(((time - reftime_hw) And &HFFFFFFFFFFFFFFFFL) / 100.0)
+        ' A UDP packet carries no hardware time: it is stamped with the time it arrived.
+        If eth Then packet.pkttime = System.DateTime.Now
         packet.process_packet()
         Me.SendPacketToQueue(packet)
     End Function
@@ -372,8 +374,7 @@ Public Class LumaCanNetwork
                 Dim lcid As Integer = EthData(18) + EthData(17) * 256 + EthData(16) * 65536 + EthData(15) * 16777216&
                 Dim eventdata(EthData(19) - 1) As Byte
                 Buffer.BlockCopy(EthData, 20, eventdata, 0, EthData(19))
-                ' UDP packets pass time 0. When lasttime is positive, this rebases the timestamp
-                ' reference to the current clock.
+                ' UDP packets pass time 0; rxpkt stamps them with the time they arrived.
                 rxpkt(lcid, eventdata, EthData(19), 0, True).ethsource = EthPeer.Address.ToString
 
 EndPacket:

@@ -36,4 +36,42 @@ Public Class LumaCanNetworkTests
         Assert.Equal(12, pkt.SourceID)
         Assert.Equal({"6", "1", "2", "3", "4"}, pkt.Raw.Split(","c).Skip(4).Take(5))
     End Sub
+
+    <Fact>
+    Public Sub UdpPacketsAreStampedWithTheTimeTheyArrived()
+        SynchronizationContext.SetSynchronizationContext(Nothing)
+        Dim net As New LumaCanNetwork(New ComponentModel.Container, "LumaCanUdp")
+        net.usingnetwork = True
+        net.EthernetPeer = New System.Net.IPEndPoint(System.Net.IPAddress.Loopback, 47812)
+        net.InitializeNetwork()
+
+        ' A parameter value response (&H78) from node 13 as LumaCAN over UDP lays it out: the
+        ' identifier in bytes 15 to 18, the data length in 19, the data from 20 and one trailing byte.
+        Dim id As Integer = (&H78 << 19) Or (5 << 13) Or (13 << 5) Or 31
+        Dim datagram() As Byte = {&H81, 11, 0, 28, 1, 0, 16, 4, 9, &H6F, 25, 1, 46, 101, 7, 0, 0, 0, 0, 7, 0, 0, 6, 1, 2, 3, 4, &H2F}
+        Array.Copy(BitConverter.GetBytes(id).Reverse().ToArray(), 0, datagram, 15, 4)
+        Dim heard As Func(Of List(Of LumaCanPacket)) =
+            Function()
+                SyncLock GenericNetwork.testque
+                    Return GenericNetwork.testque.OfType(Of LumaCanPacket).Where(Function(p) p.FromEth).ToList()
+                End SyncLock
+            End Function
+        Using sender As New System.Net.Sockets.UdpClient()
+            ' The network binds its port on a worker of its own: the datagram goes again until it is heard.
+            For i As Integer = 1 To 100
+                sender.Send(datagram, datagram.Length, "127.0.0.1", 47808)
+                Thread.Sleep(100)
+                If heard().Count > 0 Then Exit For
+            Next
+            Thread.Sleep(1000)
+            Dim count As Integer = heard().Count
+            sender.Send(datagram, datagram.Length, "127.0.0.1", 47808)
+            For i As Integer = 1 To 50
+                If heard().Count > count Then Exit For
+                Thread.Sleep(100)
+            Next
+        End Using
+
+        Assert.True(heard().Last().pkttime > heard().First().pkttime)
+    End Sub
 End Class
