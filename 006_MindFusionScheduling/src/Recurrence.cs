@@ -285,12 +285,22 @@ namespace MindFusion.Scheduling
 				break;
 
 			case RecurrencePattern.Weekly:
-				int weeksTopass = (date - _startDate).Days;
+				// The cycles are counted from the first occurrence, the first selected day on or
+				// after the start (in the next week when the start's week has none left), as the
+				// scan counts them. Each cycle from an occurrence holds exactly one of each
+				// selected day.
+				DateTime firstOccurrence = _startDate;
+				if (!GetNextOccurrence(ref firstOccurrence))
+				{
+					firstOccurrence += TimeSpans.Day;
+					GetNextOccurrence(ref firstOccurrence);
+				}
+				int weeksTopass = (date - firstOccurrence).Days;
 				if (weeksTopass >= _weeks * 7)
 				{
 					// Snaps back to a whole number of repeat cycles. For example, with _weeks = 2
-					// and a gap of 30 days the cycle is 14 days, so 28 days remain and the index
-					// is 2 times the number of selected weekdays.
+					// and a gap of 30 days from the first occurrence the cycle is 14 days, so 28
+					// days remain and the index is 2 times the number of selected weekdays.
 					int weeks = weeksTopass - weeksTopass % (_weeks * 7);
 					int daysOfWeek = 0;
 					if ((_daysOfWeek & MindFusion.Scheduling.DaysOfWeek.Monday) > 0)
@@ -308,7 +318,7 @@ namespace MindFusion.Scheduling
 					if ((_daysOfWeek & MindFusion.Scheduling.DaysOfWeek.Sunday) > 0)
 						daysOfWeek++;
 					index = (weeks / (_weeks * 7)) * daysOfWeek;
-					return _startDate + TimeSpans.FromDays(weeks);
+					return firstOccurrence + TimeSpans.FromDays(weeks);
 				}
 				break;
 

@@ -85,6 +85,12 @@ namespace PCconfigToolApp.Tests
                 Occurrence = Occurrence.First, Day = DayOfWeekType.Monday, StartDate = new DateTime(2009, 1, 5) };
             monthly.Recurrence.MarkException(monthly.Recurrence.GenerateItems(new DateTime(2009, 1, 1), new DateTime(2009, 4, 30))[3], true);
             Assert.Empty(monthly.Recurrence.GenerateItems(new DateTime(2009, 4, 1), new DateTime(2009, 4, 30)));
+
+            // Every 2 weeks on Monday and Thursday from a Friday: a later window has the days the full list has there.
+            var fortnightly = Weekly(new DateTime(2025, 10, 3, 9, 0, 0), DaysOfWeek.Monday | DaysOfWeek.Thursday);
+            fortnightly.Recurrence.Weeks = 2;
+            Assert.Equal("10-20,10-23,11-03,11-06,11-17,11-20", string.Join(",",
+                Dates(fortnightly.Recurrence.GenerateItems(new DateTime(2025, 10, 17), new DateTime(2025, 11, 26))).Select(d => d.ToString("MM-dd"))));
         }
 
         [Fact]
