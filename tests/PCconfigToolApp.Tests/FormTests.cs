@@ -162,6 +162,12 @@ namespace PCconfigToolApp.Tests
             return string.Join(",", tree.Nodes[0].Nodes.Cast<TreeNode>().SelectMany(panel => panel.Nodes.Cast<TreeNode>()).Select(node => node.Text));
         }
 
+        // The relay node of a tree with the text given.
+        private static TreeNode Node(TreeView tree, string text)
+        {
+            return tree.Nodes[0].Nodes.Cast<TreeNode>().SelectMany(panel => panel.Nodes.Cast<TreeNode>()).Single(node => node.Text == text);
+        }
+
         [Fact]
         public void RelaysMovedToAnAreaLeaveAvailableAndOneComesBack()
         {
@@ -170,24 +176,33 @@ namespace PCconfigToolApp.Tests
             {
                 Relay.Create(panel.Id, 0, 10, port, 1, 0, 2, 1);
             }
-            // Relays go to an area that has a schedule.
-            Area.Create("Hall", false).AssignSchedule(Schedule.Create());
+            // A DRC smart pack and its relay on channel 8, as the inventory makes them.
+            DRCRelay.CREATE(DRCSmartPack.Create(0, 40, 1, null, 9, 1, 2, 0).Id, 0, 40, 8);
+            // Relays go to an area that has a schedule and an occupancy sensor.
+            Area hall = Area.Create("Hall", false);
+            hall.AssignSchedule(Schedule.Create());
+            AIBoard.Create(0, 20, 8, 1, 0, 0);
+            OccSensor.Create(AIBoard.GetAllAIBoards().Single(), 1, "Hall sensor", 3, 1, DeviceType.OccupancySensor, 50).AssignToArea(hall);
             using (AvailableAssignedForm form = new AvailableAssignedForm() { Area = Area.GetAllAreas().Single() })
             {
                 form.Show();
                 PCconfigToolBaseTreeView available = Field<PCconfigToolBaseTreeView>(form, "treeViewAvailable");
                 PCconfigToolBaseTreeView assigned = Field<PCconfigToolBaseTreeView>(form, "treeViewAssigned");
-                TreeNodeCollection relays = available.Nodes[0].Nodes[0].Nodes;
-                // Relays 01 to 03, as a click and two Ctrl+clicks select them.
-                available.SelectedNode = relays[0];
-                available.allNodesSelected.Add(relays[1]);
-                available.allNodesSelected.Add(relays[2]);
+                // Relays 01 to 03 and the DRC relay, as a click and three Ctrl+clicks select them.
+                available.SelectedNode = Node(available, "Relay 01");
+                available.allNodesSelected.Add(Node(available, "Relay 02"));
+                available.allNodesSelected.Add(Node(available, "Relay 03"));
+                available.allNodesSelected.Add(Node(available, "DRC Relay 9"));
                 DeviceJobsTests.Click(form, "rightArrow_Click")();
 
                 Assert.Equal("Relay 04", Relays(available));
-                Assert.Equal("Relay 01,Relay 02,Relay 03", Relays(assigned));
+                Assert.Equal("DRC Relay 9,Relay 01,Relay 02,Relay 03", Relays(assigned));
+                Area area = Area.GetAllAreas().Single();
+                Assert.Equal(3, area.Relays.Count);
+                area.OccSensors.Single().AssignDRCRelay(area.DRCRelays.Values.Single());
 
-                assigned.SelectedNode = assigned.Nodes[0].Nodes[0].Nodes[1];
+                assigned.SelectedNode = Node(assigned, "Relay 02");
+                assigned.allNodesSelected.Add(Node(assigned, "DRC Relay 9"));
                 // The form asks before a relay leaves an area: Yes.
                 Timer yes = new Timer() { Interval = 100 };
                 yes.Tick += delegate
@@ -202,9 +217,10 @@ namespace PCconfigToolApp.Tests
                 DeviceJobsTests.Click(form, "leftArrow_Click")();
 
                 Assert.Equal("Relay 01,Relay 03", Relays(assigned));
-                Assert.Equal("Relay 02,Relay 04", Relays(available));
+                Assert.Equal("DRC Relay 9,Relay 02,Relay 04", Relays(available));
             }
             Assert.Equal(2, Area.GetAllAreas().Single().Relays.Count);
+            Assert.Empty(Area.GetAllAreas().Single().OccSensors.Single().DRCRelays);
         }
     
         // Devices tab: the row clicked (port 3) gets the device that Update opens.

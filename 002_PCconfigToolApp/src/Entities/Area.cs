@@ -1311,7 +1311,7 @@ namespace PCconfigToolApp.Entities
                 // Device DRC relay lists are keyed by description plus Id with no pack prefix.
                 if (eachSwitchButton.DRCRelays.ContainsKey(drcRelayToUnassign.Description + drcRelayToUnassign.Id))
                 {
-                    eachSwitchButton.UnassignRelay(drcRelayToUnassign);
+                    eachSwitchButton.UnassignDRCRelay(drcRelayToUnassign);
 
                     if (ConfigurationMgr.isNetworkInventoryProcessing)
                     {
@@ -1323,7 +1323,7 @@ namespace PCconfigToolApp.Entities
             {
                 if (eachOccSensor.DRCRelays.ContainsKey(drcRelayToUnassign.Description + drcRelayToUnassign.Id))
                 {
-                    eachOccSensor.UnassignRelay(drcRelayToUnassign);
+                    eachOccSensor.UnassignDRCRelay(drcRelayToUnassign);
                     if (ConfigurationMgr.isNetworkInventoryProcessing)
                     {
                         eachOccSensor.UpdateTimestamp();
@@ -1336,7 +1336,7 @@ namespace PCconfigToolApp.Entities
                 {
                     if (pcZone.DRCRelays.ContainsKey(drcRelayToUnassign.Description + drcRelayToUnassign.Id))
                     {
-                        pcZone.UnassignRelay(drcRelayToUnassign);
+                        pcZone.UnassignDRCRelay(drcRelayToUnassign);
 
                         if (ConfigurationMgr.isNetworkInventoryProcessing)
                         {
@@ -1351,7 +1351,7 @@ namespace PCconfigToolApp.Entities
                 {
                     if (eachPhotocell.DRCRelays.ContainsKey(drcRelayToUnassign.Description + drcRelayToUnassign.Id))
                     {
-                        eachPhotocell.UnassignRelay(drcRelayToUnassign);
+                        eachPhotocell.UnassignDRCRelay(drcRelayToUnassign);
                         if (ConfigurationMgr.isNetworkInventoryProcessing)
                         {
                             eachPhotocell.UpdateTimestamp();

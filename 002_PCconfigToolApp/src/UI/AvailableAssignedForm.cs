@@ -275,8 +275,9 @@ namespace PCconfigToolApp.UI
         /// </summary>
         private void Assign()
         {
-            // Validation uses only the first selected node's type. Every branch below assumes the
-            // whole selection has that type, because each node's Tag is cast without a check.
+            // The branch is chosen by the first selected node's type. The relay branch takes plain
+            // and DRC relays each by its own type; every other branch assumes the whole selection
+            // has that type, because each node's Tag is cast without a check.
             TreeNode firstSelectedNode = treeViewAvailable.allNodesSelected[0];
             string nodeName = String.Empty;
             // Ensure restrictions
@@ -326,14 +327,16 @@ namespace PCconfigToolApp.UI
             }
 
             // DRCRelay is tested inside the Relay branch, so DRC relays count as relays for the
-            // limits above. Each branch runs all its checks over the whole selection first and
-            // assigns only in a second loop, so a refusal leaves nothing half-assigned.
+            // limits above. Each selected node is checked with the checks of its own type, plain
+            // or DRC, and assigned by that type. All the checks run over the whole selection
+            // first and the assigning only in a second loop, so a refusal leaves nothing
+            // half-assigned.
             if (firstSelectedNode.Tag is Relay)
             {
-                if (firstSelectedNode.Tag is DRCRelay)
+                nodeName = StringResources.ConfigResources.Panels;
+                foreach (TreeNode node in treeViewAvailable.allNodesSelected)
                 {
-                    nodeName = StringResources.ConfigResources.Panels;
-                    foreach (TreeNode node in treeViewAvailable.allNodesSelected)
+                    if (node.Tag is DRCRelay)
                     {
                         DRCRelay relay = (DRCRelay)node.Tag;
                         // DRC relay keys use DRCSmartPackId, not RelayPanelId. The key must be
@@ -436,27 +439,7 @@ namespace PCconfigToolApp.UI
 
                         }
                     }
-
-                    foreach (TreeNode node in treeViewAvailable.allNodesSelected)
-                    {
-                        DRCRelay relay = (DRCRelay)node.Tag;
-                        string key = relay.RelayPanelDescription + relay.DRCSmartPackId + relay.Description + relay.Id;
-                        if (area != null)
-                        {
-                            area.AssignDRCRelay(relay);
-                        }
-                        else if (device != null)
-                        {
-                            device.AssignDRCRelay(relay);
-                        }
-                        assignedItems.Add(key, relay);
-                        availableItems.Remove(key);
-                    }
-                }
-                else
-                {
-                    nodeName = StringResources.ConfigResources.Panels;
-                    foreach (TreeNode node in treeViewAvailable.allNodesSelected)
+                    else
                     {
                         Relay relay = (Relay)node.Tag;
                         string key = relay.RelayPanelDescription + relay.RelayPanelId + relay.Description + relay.Id;
@@ -548,7 +531,25 @@ namespace PCconfigToolApp.UI
                             }
                         }
                     }
-                    foreach (TreeNode node in treeViewAvailable.allNodesSelected)
+                }
+                foreach (TreeNode node in treeViewAvailable.allNodesSelected)
+                {
+                    if (node.Tag is DRCRelay)
+                    {
+                        DRCRelay relay = (DRCRelay)node.Tag;
+                        string key = relay.RelayPanelDescription + relay.DRCSmartPackId + relay.Description + relay.Id;
+                        if (area != null)
+                        {
+                            area.AssignDRCRelay(relay);
+                        }
+                        else if (device != null)
+                        {
+                            device.AssignDRCRelay(relay);
+                        }
+                        assignedItems.Add(key, relay);
+                        availableItems.Remove(key);
+                    }
+                    else
                     {
                         Relay relay = (Relay)node.Tag;
                         string key = relay.RelayPanelDescription + relay.RelayPanelId + relay.Description + relay.Id;
