@@ -493,7 +493,7 @@ Class BLDecryptErrorCodes
 					errormsg = "Unable to allocate memory for LumaCan message to GUI (Ballast Detected with an Unassigned Short Address). Code 155"
 					
 				Case 156
-					errormsg = "Response Error Reading Ballast Property 15 (Power On Restore). "
+					errormsg = "Response Error Reading Ballast Property 15 (Power On Restore). Code 156"
 					
 				' 220 and 221 describe the node's online state rather than a fault, so their text
 				' has no code suffix.
