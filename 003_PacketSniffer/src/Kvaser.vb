@@ -257,7 +257,10 @@ Friend Class Kvaser
         Dim RunOnce As Boolean = True
 
         ' Reopens after an earlier transmit or receive failure.
-        If ErrorOccured Then CHolder = Open()
+        If ErrorOccured Then
+            If CHolder >= 0 Then Canlib.canClose(CHolder)
+            CHolder = Open()
+        End If
 
         Try
 
@@ -288,17 +291,17 @@ Friend Class Kvaser
 
                 If (Flags And Canlib.canMSG_Error_FRAME) Then
                     RaiseEvent CanStackError("CanMsg_Error_Frame", 32)
-                    Canlib.canClose(stat)
+                    Canlib.canClose(CHolder)
                 End If
 
                 If (Flags And Canlib.canMSG_HW_OVERRUN) Then
                     RaiseEvent CanStackError("HardWareOverrun", 32)
-                    Canlib.canClose(stat)
+                    Canlib.canClose(CHolder)
                 End If
 
                 If (Flags And Canlib.canMSG_SW_OVERRUN) Then
                     RaiseEvent CanStackError("SoftwareOverrun", 32)
-                    Canlib.canClose(stat)
+                    Canlib.canClose(CHolder)
                 End If
             End If
 
@@ -320,6 +323,9 @@ Friend Class Kvaser
                 ' CHolder.
                 If stat = Canlib.canERR_INVHANDLE Then
                     CHolder = Open()
+                Else
+                    ErrorOccured = True
+                    RunOnce = False
                 End If
             End If
         End While
@@ -360,17 +366,17 @@ Friend Class Kvaser
                 If (Flags And Canlib.canMSG_Error_FRAME) Then
 
                     RaiseEvent CanStackError("CanMsg_Error_Frame", 32)
-                    Canlib.canClose(stat)
+                    Canlib.canClose(CHolder)
                 End If
 
                 If (Flags And Canlib.canMSG_HW_OVERRUN) Then
                     RaiseEvent CanStackError("HardWareOverrun", 32)
-                    Canlib.canClose(stat)
+                    Canlib.canClose(CHolder)
                 End If
 
                 If (Flags And Canlib.canMSG_SW_OVERRUN) Then
                     RaiseEvent CanStackError("SoftwareOverrun", 32)
-                    Canlib.canClose(stat)
+                    Canlib.canClose(CHolder)
                 End If
 
             End If
@@ -390,6 +396,9 @@ Friend Class Kvaser
 
                 If stat = Canlib.canERR_INVHANDLE Then
                     CHolder = Open()
+                Else
+                    ErrorOccured = True
+                    RunOnce = False
                 End If
             End If
 
