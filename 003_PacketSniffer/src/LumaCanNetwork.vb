@@ -112,7 +112,8 @@ Public Class LumaCanNetwork
         InitializeComponent()
     End Sub
     ''' <summary>
-    ''' Running workers are cancelled and waited on while DoEvents pumps messages. IsBusy clears
+    ''' Running workers are cancelled, the network receiver by closing its socket, and waited on
+    ''' while DoEvents pumps messages. IsBusy clears
     ''' only after the completion event runs on this thread.
     ''' </summary>
     Public Sub InitializeNetwork()
@@ -133,10 +134,9 @@ Public Class LumaCanNetwork
             End While
         End If
 
+        If Ethernetif IsNot Nothing Then Ethernetif.Close()
         If Networker.IsBusy Then
-            Networker.CancelAsync()
             While Networker.IsBusy
-                Networker.CancelAsync()
                 Application.DoEvents()
             End While
         End If
@@ -218,8 +218,8 @@ Public Class LumaCanNetwork
                 Next
             End If
 
-            ' For example, a time of "1.5" seconds becomes 1500000.
-            sysid = Convert.ToDouble(toks(4 + datalen)) * 1000000L
+            ' For example, a time of "1.5" seconds becomes 150000.
+            sysid = Convert.ToDouble(toks(4 + datalen)) * 100000L
 
             Me.rxpkt(id_CanKing, datat, datalen, sysid)
 
@@ -253,14 +253,16 @@ Public Class LumaCanNetwork
         End With
         ' The reference is rebased on the first packet and whenever time runs backwards. Transmit
         ' echoes pass lasttime itself, so they never rebase.
-        If reftime = System.DateTime.FromFileTimeUtc(0L) Or time < lasttime Then
-            reftime = System.DateTime.Now
-            reftime_hw = time
-        End If
-        lasttime = time
-        ' The hardware time counts in units of 1/100 ms. For example, a time 250000 ticks past
-        ' reftime_hw stamps the packet 2500 ms after reftime.
-        packet.pkttime = reftime.AddMilliseconds(((time - reftime_hw) And &HFFFFFFFFFFFFFFFFL) / 100.0)
+        SyncLock time_lock
+            If reftime = System.DateTime.FromFileTimeUtc(0L) Or time < lasttime Then
+                reftime = System.DateTime.Now
+                reftime_hw = time
+            End If
+            lasttime = time
+            ' The hardware time counts in units of 1/100 ms. For example, a time 250000 ticks past
+            ' reftime_hw stamps the packet 2500 ms after reftime.
+            packet.pkttime = reftime.AddMilliseconds(((time - reftime_hw) And &HFFFFFFFFFFFFFFFFL) / 100.0)
+        End SyncLock
         ' A UDP packet carries no hardware time: it is stamped with the time it arrived.
         If eth Then packet.pkttime = System.DateTime.Now
         packet.process_packet()
@@ -272,9 +274,8 @@ Public Class LumaCanNetwork
 
     Private Sub TXWorker_DoWork(ByVal sender As System.Object, ByVal e As System.ComponentModel.DoWorkEventArgs) Handles TXWorker.DoWork
 
-        Try
-
-            Do
+        Do
+            Try
                 ' The 1000 ms timeout lets the loop see cancellation at least once a second when
                 ' nothing is signalled.
                 SignalSend.WaitOne(1000, True)
@@ -346,11 +347,10 @@ Public Class LumaCanNetwork
                         End If
                     End While
                 End SyncLock
-            Loop While Not TXWorker.CancellationPending
-
-        Catch ex As Exception
-
-        End Try
+            Catch ex As Exception
+                rxerror(ex.Message, 0)
+            End Try
+        Loop While Not TXWorker.CancellationPending
     End Sub
 
     Private Sub Networker_DoWork(sender As Object, e As System.ComponentModel.DoWorkEventArgs) Handles Networker.DoWork

@@ -44,6 +44,9 @@ Public Class LumaCanNetworkTests
         net.usingnetwork = True
         net.EthernetPeer = New System.Net.IPEndPoint(System.Net.IPAddress.Loopback, 47812)
         net.InitializeNetwork()
+        ' A second start closes the first socket and binds the port again.
+        Thread.Sleep(500)
+        net.InitializeNetwork()
 
         ' A parameter value response (&H78) from node 13 as LumaCAN over UDP lays it out: the
         ' identifier in bytes 15 to 18, the data length in 19, the data from 20 and one trailing byte.
