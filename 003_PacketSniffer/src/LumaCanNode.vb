@@ -122,6 +122,7 @@ Public Class LumaCanNode
                     property1.readval = pkt.PropertyValue
                 End If
                 property1.rdcount += 1
+                propertydata.publish(property1, pkt.propertyaddress)
             ElseIf (datalen = LumaCanPacket.t_cmd.CANPARAM_SET_VALUE_NO_RESPONSE) Then
                 property1 = propertydata.SearchProp(pkt.propertyaddress)
                 If property1 Is Nothing Then
