@@ -127,8 +127,8 @@ Public Class LumanetNode
                                     parent.sendcmd(LumanetPacket.t_cmd.CMD_REQ_MEM_XFER, GenericPacket.check_type.c_NONE, xferdone)
                                 Else
                                     ' Byte 0 (65) equals the number of bytes after it: 64 data
-                                    ' bytes plus the checksum in byte 65. The &HFF fill is always
-                                    ' overwritten.
+                                    ' bytes plus the checksum in byte 65. The &HFF fill stays only
+                                    ' where the last block is shorter than 64 bytes.
                                     flashpacket = New Byte() {65, _
                                         &HFF, &HFF, &HFF, &HFF, &HFF, &HFF, &HFF, &HFF, &HFF, &HFF, &HFF, &HFF, &HFF, &HFF, &HFF, &HFF, _
                                         &HFF, &HFF, &HFF, &HFF, &HFF, &HFF, &HFF, &HFF, &HFF, &HFF, &HFF, &HFF, &HFF, &HFF, &HFF, &HFF, _
@@ -138,8 +138,10 @@ Public Class LumanetNode
                                     tablepos = .Memory_Block
                                     checksum = 0
                                     For i = 0 To 63
-                                        ' Each row sent must hold at least 64 bytes.
-                                        flashpacket(i + 1) = flashmem.Rows(tablepos)("Data")(i)
+                                        ' A shorter last row keeps the &HFF fill for its missing bytes.
+                                        If i < flashmem.Rows(tablepos)("Data").Length Then
+                                            flashpacket(i + 1) = flashmem.Rows(tablepos)("Data")(i)
+                                        End If
                                         ' The checksum is the total count of 1 bits over the data,
                                         ' kept to its low 8 bits. Example: 64 bytes of &HFF give
                                         ' 512, sent as 0.
@@ -203,12 +205,15 @@ Public Class LumanetNode
                                     ' With no primary key, LoadDataRow appends rows in arrival
                                     ' order. getbyte only finds the right bytes when blocks arrive
                                     ' in order, as Query_EEPROM requests them. The Address column
-                                    ' here holds the byte address.
-                                    eeprom.LoadDataRow(New Object() {tablepos, eepromwords}, True)
-                                    tablepos = tablepos + 16
+                                    ' here holds the byte address. Only the next block in order is
+                                    ' stored, so a repeated reply adds no rows.
+                                    If eeprom.Rows.Count = .Memory_Block * 2 Then
+                                        eeprom.LoadDataRow(New Object() {tablepos, eepromwords}, True)
+                                        tablepos = tablepos + 16
 
-                                    Array.Copy(.packetdata, 16, eepromwords2, 0, 16)
-                                    eeprom.LoadDataRow(New Object() {tablepos, eepromwords2}, True)
+                                        Array.Copy(.packetdata, 16, eepromwords2, 0, 16)
+                                        eeprom.LoadDataRow(New Object() {tablepos, eepromwords2}, True)
+                                    End If
 
                                     ' Set last, because Query_EEPROM takes a matching lastEErx to
                                     ' mean the block is stored.
@@ -508,6 +513,7 @@ Public Class LumanetNode
     Sub Query_EEPROM()
         Dim pkt(4) As Byte
         Dim a As Integer
+        Dim retryblock As Integer = -1
         pkt(0) = &H4
         pkt(1) = &H0
         pkt(2) = &H4
@@ -519,7 +525,8 @@ Public Class LumanetNode
         Query_ID()
         Threading.Thread.Sleep(500)
         ' 1024 blocks of 32 bytes. On timeout (100 Wait(1) calls) a is stepped back and Next
-        ' returns it to the same block, which is requested again with no retry limit.
+        ' returns it to the same block, which is requested once more. A second timeout on that
+        ' block ends the query.
         For a = 0 To 1023
 
             pkt(3) = (a \ 256) Mod 256
@@ -532,6 +539,10 @@ Public Class LumanetNode
                 parent.Wait(1)
                 timeout = timeout - 1
                 If timeout = 0 Then
+                    If retryblock = a Then
+                        Return
+                    End If
+                    retryblock = a
                     a = a - 1
                     lastEErx = a
                 End If
@@ -619,23 +630,24 @@ Public Class LumanetNode
 
     Public Sub loadflash(ByVal file As String)
 
-        Dim s As New IO.StreamReader(file)
-        Dim reader As New IO.BinaryReader(s.BaseStream)
-        Dim dat(64) As Byte
-        Dim a As UInt32
-        a = 0
+        Using s As New IO.StreamReader(file)
+            Dim reader As New IO.BinaryReader(s.BaseStream)
+            Dim dat(64) As Byte
+            Dim a As UInt32
+            a = 0
 
 
-        flashmem.Clear()
-        ' dat starts with 65 bytes only to enter the loop. The empty array read at end of file is
-        ' stored too, so the table always ends with an empty row. Address here is the block
-        ' number, not a byte address.
-        While dat.Length <> 0
-            dat = reader.ReadBytes(64)
-            flashmem.LoadDataRow(New Object() {a, dat}, True)
-            a = a + 1
+            flashmem.Clear()
+            ' dat starts with 65 bytes only to enter the loop. The empty array read at end of file is
+            ' stored too, so the table always ends with an empty row. Address here is the block
+            ' number, not a byte address.
+            While dat.Length <> 0
+                dat = reader.ReadBytes(64)
+                flashmem.LoadDataRow(New Object() {a, dat}, True)
+                a = a + 1
 
-        End While
+            End While
+        End Using
     End Sub
     Private lastEErx As Short
     Enum Key_flags
