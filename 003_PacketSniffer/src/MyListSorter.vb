@@ -20,8 +20,8 @@ Public Class MyListSorter
         If (coltosort = 0) Then
             Dim AddrArrX As String() = listviewX.SubItems(coltosort).Text.Split(":"c)
             Dim AddrArrY As String() = listviewY.SubItems(coltosort).Text.Split(":"c)
-            Dim AddressXInt As Integer = 0
-            Dim AddressYInt As Integer = 0
+            Dim AddressXInt As Long = 0
+            Dim AddressYInt As Long = 0
 
             For Each innerAddr As String In AddrArrX
                 Try
@@ -39,7 +39,7 @@ Public Class MyListSorter
                 End Try
             Next
 
-            compareResult = AddressXInt - AddressYInt
+            compareResult = AddressXInt.CompareTo(AddressYInt)
         Else
             compareResult = objectcompare.Compare(listviewX.SubItems(coltosort).Text, listviewY.SubItems(coltosort).Text)
         End If
