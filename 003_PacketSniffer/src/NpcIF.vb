@@ -264,6 +264,8 @@ Friend Class NpcIF
                 End Try
             Else
                 ' A dropped connection is rebuilt, and the request is sent again as part of that.
+                If npcstream IsNot Nothing Then npcstream.Close()
+                npcsocket.Close()
                 open_connection()
             End If
         End If
@@ -275,7 +277,7 @@ Friend Class NpcIF
 
                 ' yes
                 ' read the report - first of all, lets get the message length
-                npcstream.Read(dtBuffer, 0, 2)
+                readExact(dtBuffer, 2)
                 ' Only lengths under 256 are accepted. A length above 9 leaves at least 2 payload
                 ' bytes after the 8 header bytes.
                 If dtBuffer(0) = 0 And dtBuffer(1) > 9 Then
@@ -283,11 +285,11 @@ Friend Class NpcIF
                     ' read the message length
                     recievedMsgSize = dtBuffer(1) - 8
                     ' get the rest of the header
-                    npcstream.Read(dtBuffer, 0, 8)
+                    readExact(dtBuffer, 8)
 
                     If (recievedMsgSize > 0) Then
                         ReDim rtnStr((recievedMsgSize - 1))
-                        npcstream.Read(rtnStr, 0, recievedMsgSize)
+                        readExact(rtnStr, recievedMsgSize)
                         ' dtBuffer(2) holds packet byte 4. The payload is kept only when it equals
                         ' 4.
                         If dtBuffer(2) <> &H4S Then
@@ -300,7 +302,8 @@ Friend Class NpcIF
                     End If
                 Else
                     ' this is something else so far
-                    npcstream.Flush()
+                    Dim skip(CInt(dtBuffer(0)) * 256 + dtBuffer(1) - 1) As Byte
+                    readExact(skip, skip.Length)
                 End If
             Else
                 'gives time to update the ui
@@ -313,5 +316,15 @@ Friend Class NpcIF
         ' bytes.
         Return rtnStr
     End Function
+
+    Private Sub readExact(ByVal buf() As Byte, ByVal count As Integer)
+        Dim got As Integer = 0
+        Dim n As Integer
+        Do While got < count
+            n = npcstream.Read(buf, got, count - got)
+            If n = 0 Then Exit Do
+            got += n
+        Loop
+    End Sub
 
 End Class

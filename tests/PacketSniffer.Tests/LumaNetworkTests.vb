@@ -21,7 +21,10 @@ Public Class LumaNetworkTests
         Using bridge As Sockets.TcpClient = accept.Result
             ' Length 16, eight header bytes (the third, dest domain, is 4), then a button press.
             Dim report() As Byte = {0, 16, 0, 5, 4, 8, 10, 0, 3, 1, &H20, &HDF, 5, 5, 7, 1, 0, 0}
-            bridge.GetStream().Write(report, 0, report.Length)
+            ' It arrives in two pieces, split inside the header.
+            bridge.GetStream().Write(report, 0, 6)
+            Thread.Sleep(300)
+            bridge.GetStream().Write(report, 6, report.Length - 6)
             For i As Integer = 1 To 50
                 SyncLock GenericNetwork.testque
                     pkt = GenericNetwork.testque.OfType(Of LumanetPacket).FirstOrDefault(Function(p) p.network Is net)
