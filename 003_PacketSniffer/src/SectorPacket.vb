@@ -132,7 +132,7 @@ Public Class SectorPacket
     Public MyDTR1 As Byte
     Public Next_P_state As P_state
     Private Start_time_str As String
-    Private Shared Last_End As Single
+    Private Shared Last_End As Double
     Private MyLast_End As Double
     Private End_Variance_str As String
     Private Edgecount As Integer
@@ -365,10 +365,10 @@ Public Class SectorPacket
 
         If Me.cmd = t_cmd.DIRECT_ARC_POWER_CONTROL Then
             i_data_store(1) = i_data_store(1) And &HFES
-        ElseIf Me.cmd > t_cmd.S_TERMINATE Then
+        ElseIf Me.cmd >= t_cmd.S_TERMINATE Then
             ' This is the inverse of the special decoding: &H201 gives (&H51 * 2) + 1 = &HA3, and
             ' the &H50 base sets the Y bit.
-            i_data_store(1) = ((&H50S + (Me.cmd And &HFS)) * 2) + 1
+            i_data_store(1) = ((&H50S + (Me.cmd And &HFS)) * 2) + If((Me.cmd And &H10S) = 0, 1, 0)
         Else
             i_data_store(1) = i_data_store(1) Or &H1S
             i_data_store(2) = Me.cmd And &HFFS
@@ -686,7 +686,7 @@ Public Class SectorPacket
                     Case t_cmd.S_SEARCHADDRL
                         output = output + " = " + Me.Data_pkt.ToString()
                     Case t_cmd.S_PGM_SHORT_ADDRESS
-                        output = output + " Addr = " + (Me.Data_pkt / 2).ToString()
+                        output = output + " Addr = " + (Me.Data_pkt \ 2).ToString()
                     Case t_cmd.S_SET_DTR1
                         output = output + " = " + Me.Data_pkt.ToString()
                     Case t_cmd.S_SET_FIRE_LEVEL2
