@@ -50,12 +50,13 @@ Public Class NodeComboBox : Inherits ComboBox
         ' Captured before Items.Clear, which resets the selection.
         Dim selectedNode As GenericNode = CType(SelectedItem, GenericNode)
 
+        ' The node-list event is shared by all networks, so only a change to this box's network
+        ' empties and refills it.
+        If Not Me.Network Is net Then Exit Sub
         Me.Items.Clear()
 
 
-        ' The node-list event is shared by all networks, so only a change to this box's network
-        ' refills it.
-        If Network Is Nothing OrElse Not Me.Network Is net Then Exit Sub
+        If Network Is Nothing Then Exit Sub
 
         For Each node As KeyValuePair(Of Integer, GenericNode) In Me.Network.nodes
             Me.Items.Add(node.Value)
@@ -91,6 +92,11 @@ Public Class NodeComboBox : Inherits ComboBox
 
     End Sub
 
+    Protected Overrides Sub Dispose(ByVal disposing As Boolean)
+        RemoveHandler GenericNetwork.eL3_nodelistchange, AddressOf update_nodes
+        MyBase.Dispose(disposing)
+    End Sub
+
 End Class
 Public Class NetworkComboBox : Inherits ComboBox
     Public Event network_changed(ByVal net As GenericNetwork)
@@ -100,7 +106,7 @@ Public Class NetworkComboBox : Inherits ComboBox
         RaiseEvent network_changed(CType(Me.SelectedItem, GenericNetwork))
     End Sub
 
-    Private Sub Networkchange()
+    Private Sub Networkchange(ByVal network As GenericNetwork)
         Dim selectedNet As GenericNetwork = CType(SelectedItem(), GenericNetwork)
 
         Me.Items.Clear()
@@ -135,7 +141,9 @@ Public Class NetworkComboBox : Inherits ComboBox
         e.DrawFocusRectangle()
 
 
-        e.Graphics.DrawString(v.ToString, e.Font, New SolidBrush(e.ForeColor), e.Bounds)
+        Using brush As New SolidBrush(e.ForeColor)
+            e.Graphics.DrawString(v.ToString, e.Font, brush, e.Bounds)
+        End Using
 
 
 
@@ -152,6 +160,11 @@ Public Class NetworkComboBox : Inherits ComboBox
 
         AddHandler GenericNetwork.eL3_network_change, AddressOf Networkchange
 
+    End Sub
+
+    Protected Overrides Sub Dispose(ByVal disposing As Boolean)
+        RemoveHandler GenericNetwork.eL3_network_change, AddressOf Networkchange
+        MyBase.Dispose(disposing)
     End Sub
 
 
