@@ -3,6 +3,7 @@ Option Explicit On
 
 Imports Custom_Controls
 Imports canlibCLSNET
+Imports System.Runtime.InteropServices
 
 ''' <summary>
 ''' Imports from the TMCTL library. TmInitialize, TmSend and TmFinish load from the Resources
@@ -61,6 +62,14 @@ Module tmctl
     "TmGetStatusByte" (ByVal id As Integer, ByRef sts As Byte) As Integer
     Declare Function TmFinish Lib "Resources\tmctl.dll" Alias _
     "TmFinish" (ByVal id As Integer) As Integer
+    Private Declare Function TmReceiveBlockDataS Lib "tmctl.dll" Alias _
+    "TmReceiveBlockData" (ByVal id As Integer, <[In](), Out()> ByVal buf() As Short, ByVal blen As Integer, ByRef rlen As Integer, ByRef ed As Integer) As Integer
+    Private Declare Function TmSendByLenArr Lib "tmctl.dll" Alias _
+    "TmSendByLength" (ByVal id As Integer, ByVal msg() As Byte, ByVal blen As Integer) As Integer
+    Private Declare Function TmReceiveBlockDataB Lib "tmctl.dll" Alias _
+    "TmReceiveBlockData" (ByVal id As Integer, <[In](), Out()> ByVal buf() As Byte, ByVal blen As Integer, ByRef rlen As Integer, ByRef ed As Integer) As Integer
+    Private Declare Function TmSendOnlyArr Lib "tmctl.dll" Alias _
+    "TmSendOnly" (ByVal id As Integer, ByVal msg() As Byte, ByVal blen As Integer, ByVal ed As Integer) As Integer
 
     ''' <summary>
     ''' The string is boxed for the Object parameter, and whatever the call leaves in the box is
@@ -82,23 +91,18 @@ Module tmctl
     End Function
 
     ''' <summary>
-    ''' Only buf(0) is boxed and written back. An empty array throws before the call, and CShort
-    ''' throws if the returned value is outside Short range.
+    ''' The whole buf is passed to the call and filled in place.
     ''' </summary>
     Function TmReceiveBlock(ByVal id As Integer, ByRef buf() As Short, ByVal blen As Integer, ByRef rlen As Integer, ByRef ed As Integer) As Object
-        Dim temp As Object = buf(0)
-        Dim retval As Integer = TmReceiveBlockData(id, temp, blen, rlen, ed)
-        buf(0) = CShort(temp)
+        Dim retval As Integer = TmReceiveBlockDataS(id, buf, blen, rlen, ed)
         Return retval
     End Function
 
     ''' <summary>
-    ''' Same as TmReceiveBlock, but CByte throws unless the returned value fits 0 to 255.
+    ''' Same as TmReceiveBlock, for a Byte buffer.
     ''' </summary>
     Function TmReceiveBlockB(ByVal id As Integer, ByRef buf() As Byte, ByVal blen As Integer, ByRef rlen As Integer, ByRef ed As Integer) As Object
-        Dim temp As Object = buf(0)
-        Dim retVal As Integer = TmReceiveBlockData(id, temp, blen, rlen, ed)
-        buf(0) = CByte(temp)
+        Dim retVal As Integer = TmReceiveBlockDataB(id, buf, blen, rlen, ed)
         Return retVal
     End Function
 
@@ -113,12 +117,10 @@ Module tmctl
     End Function
 
     ''' <summary>
-    ''' An empty buf throws before the call, because only its first element is boxed.
+    ''' The whole buf is passed to the call, with blen as given.
     ''' </summary>
     Function TmSendByLengthB(ByVal id As Integer, ByRef buf() As Byte, ByVal blen As Integer) As Integer
-        Dim temp As Object = buf(0)
-        Dim retVal As Integer = TmSendByLen(id, temp, blen)
-        buf(0) = CByte(temp)
+        Dim retVal As Integer = TmSendByLenArr(id, buf, blen)
         Return retVal
     End Function
 
@@ -130,9 +132,7 @@ Module tmctl
     End Function
 
     Function TmSendOnlyB(ByVal id As Integer, ByRef buf() As Byte, ByVal blen As Integer, ByVal ed As Integer) As Integer
-        Dim temp As Object = buf(0)
-        Dim retVal As Integer = TmSendOnlyBin(id, temp, blen, ed)
-        buf(0) = CByte(temp)
+        Dim retVal As Integer = TmSendOnlyArr(id, buf, blen, ed)
         Return retVal
     End Function
 
