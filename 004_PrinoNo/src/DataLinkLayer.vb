@@ -36,6 +36,7 @@ Friend Class DataLinkLayer
     Private Shared inputBufferDequeueCount As Integer
     Private Shared outputBufferDequeueCount As Integer
     Private dllProcessorName As String = String.Empty
+    Private multiRetrySent As Boolean = False
 
 #End Region
 
@@ -256,7 +257,7 @@ Exitsub:
         Try
             netLayer.MSGTypeErrorTrigger(MsgDesc, ErrorCode)
         Catch Exp As Exception
-            subNetErrorTrigger("Error In subNetErrorTrigger: " & Exp.ToString, 0)
+            Console.WriteLine("Error In subNetErrorTrigger: " & Exp.ToString)
         End Try
     End Sub
 
@@ -511,10 +512,12 @@ Exitsub:
             If ob.SG_ReplyAddresses.Count > 1 Then
                 For Each exp As DataLLFilter In ob.expectedReplyFrames
                     For Each repadd As LumaCanAddress In exp.ExpectedReplies
-                        If Not exp.HasResponded(repadd) Then
+                        If Not multiRetrySent AndAlso Not exp.HasResponded(repadd) Then
                             For Each eachFrame As DataLLMSG In ob.outgoingMessageFrames
+                                Dim origDest As LumaCanAddress = eachFrame.Destination
                                 eachFrame.Destination = repadd
                                 objsubnetparent.transmit(eachFrame)
+                                eachFrame.Destination = origDest
                             Next
                         End If
                     Next
@@ -570,6 +573,7 @@ Exitsub:
                 If DidSendTransmition(ob, Add.LastTimeSent, Add.RetryAttempts) Then
                     Add.LastTimeSent = Date.Now
                     Add.RetryAttempts = System.Threading.Interlocked.Increment(Add.RetryAttempts)
+                    multiRetrySent = True
                     ' Fires once per address, after the second retransmission. It names the first
                     ' expected reply node of the first filter, not necessarily this address.
                     If Add.RetryAttempts = 2 Then
@@ -584,10 +588,14 @@ Exitsub:
                                             ". Message type: " & commandName & _
                                             ". Message collection: " & ob.ToString & ". Expected Reply Node: " & ob.expectedReplyFrames(0).ExpectedReplies(0).NodeId)
                     End If
+                ElseIf Not WaitingOutstandingMSG.Contains(ob) Then
+                    Exit For
                 End If
             Next
         Catch Exp As Exception
             subNetErrorTrigger("Error In SendUniMultiRetry: " & Exp.ToString, 0)
+        Finally
+            multiRetrySent = False
         End Try
     End Sub
     Private Function IncreaseIdleTime(ByVal IdleTime As Integer, ByVal RetryAttempts As Integer) As Integer
