@@ -189,7 +189,7 @@ Friend Class NetworkLayer
 
         Dim PAYLOAD As New LumaCAN_API_NodeLocate_ParamTypes_tag
         PAYLOAD.deviceNumber = CUShort(DeviceNumber)
-        PAYLOAD.locateEnableOrDisable = CUInt(Enable)
+        PAYLOAD.locateEnableOrDisable = CUInt(Convert.ToInt32(Enable))
 
         LC3if.TransmitNodeLocate(pakt, PAYLOAD)
     End Sub
@@ -529,9 +529,9 @@ Friend Class NetworkLayer
             End If
             failedApplicationReplies.AddRange(failedPanelsReturn)
         End If
-        ' Only panels still lacking a network acknowledgement after the last attempt are returned.
-        ' An empty list means none remained.
-        Return failedPanelsReturn
+        ' Panels still lacking a network or application acknowledgement after the last attempt are
+        ' returned. An empty list means none remained.
+        Return failedApplicationReplies
     End Function
 
     Private Function GetSequenceNumber(ByVal NumFrames As Integer, ByVal FrameNumber As Integer) As Integer
