@@ -84,6 +84,7 @@ Public Class Serial
     Private Shared ISCreated As Boolean = False
 
     Private Shared lockObject As New Object
+    Private Shared writeLock As New Object
     Private Shared waitObj As New System.Threading.AutoResetEvent(False)
     Private consumerThread As System.Threading.Thread
     Private producerThread As System.Threading.Thread
@@ -129,8 +130,8 @@ Public Class Serial
 
     Public Shared Function GetObject() As Serial
         If ISCreated = False Then
-            objSingle = New Serial()
             currentReceivedDatagram.Payload = New List(Of Byte)
+            objSingle = New Serial()
             ISCreated = True
         End If
 
@@ -157,6 +158,7 @@ Public Class Serial
         Catch ex As System.IO.IOException
             RaiseEvent CanStackError("Error opening serial port for CAN communication: " & ex.Message, 0)
             SerialPortInstance = Nothing
+            Throw New Exception("Error opening serial port for CAN communication: " & ex.Message, ex)
         End Try
     End Sub
 #End Region
@@ -182,7 +184,7 @@ Public Class Serial
                 ' bytes, which stays within dataRead(32).
                 If bytesAvailable > 31 Then bytesAvailable = 31   ' !-- Buffer runs out of memory
                 ' Read all bytes into the byte array
-                If bytesAvailable > 0 Then SerialPortInstance.Read(dataRead, 1, bytesAvailable)
+                If bytesAvailable > 0 Then bytesAvailable = SerialPortInstance.Read(dataRead, 1, bytesAvailable)
 
                 ' Enqueue the bytes available
                 SyncLock lockObject
@@ -197,8 +199,11 @@ Public Class Serial
 
             Catch ex As Threading.ThreadAbortException
                 Exit While
-            Catch ex As Exception
+            Catch ex As TimeoutException
 
+            Catch ex As Exception
+                RaiseEvent CanStackError("Error Serial.Producer(): " & ex.Message, 0)
+                Exit While
             End Try
         End While
     End Sub
@@ -351,7 +356,11 @@ Public Class Serial
                                         lastMessageSequence = currentReceivedDatagram.Sequence
 
                                         ' Identifier extraction from Payload (first four bytes)
-                                        If currentReceivedDatagram.Payload.Count < 4 Then Throw New Exception("Invalid message received on serial port...discarding")
+                                        If currentReceivedDatagram.Payload.Count < 4 Then
+                                            RaiseEvent CanStackError("Invalid message received on serial port...discarding", 1)
+                                            currentSerialParseState = SerialParsingState.EndOfTransmission
+                                            Continue For
+                                        End If
 
                                         ' Get CAN identifier
                                         IdentifierBytes(0) = currentReceivedDatagram.Payload(0)
@@ -363,7 +372,7 @@ Public Class Serial
                                         ' 18. BitConverter uses the machine's byte order.
                                         Identifier = BitConverter.ToInt32(IdentifierBytes, 0)
                                         ' Get message body
-                                        Body = currentReceivedDatagram.Payload
+                                        Body = New List(Of Byte)(currentReceivedDatagram.Payload)
                                         Body.RemoveRange(0, 4)
 
                                         'New message received confirmation for bus idle time count
@@ -412,7 +421,9 @@ Public Class Serial
             LastTime = GetCurrent_Time
             ' Set transmition buffer and send
             Dim transmitionBytes() As Byte = myBytes.ToArray()
-            SerialPortInstance.Write(transmitionBytes, 0, transmitionBytes.Length)
+            SyncLock writeLock
+                SerialPortInstance.Write(transmitionBytes, 0, transmitionBytes.Length)
+            End SyncLock
             sentFrameCount += 1
 
         Catch ex As System.IO.IOException
@@ -504,7 +515,9 @@ Public Class Serial
 
         ' Set transmition buffer and send
         Dim transmitionBytes() As Byte = myBytes.ToArray()
-        SerialPortInstance.Write(transmitionBytes, 0, transmitionBytes.Length)
+        SyncLock writeLock
+            SerialPortInstance.Write(transmitionBytes, 0, transmitionBytes.Length)
+        End SyncLock
         ' The reply is parsed on the consumer thread, and this only waits 50 ms. If the reply has
         ' not been parsed by then, the previously stored version, or Nothing, is returned.
         Threading.Thread.Sleep(50)
@@ -530,7 +543,9 @@ Public Class Serial
         Message(4) = 0
 
         ' Send acknowledgment
-        SerialPortInstance.Write(Message, 0, 5)
+        SyncLock writeLock
+            SerialPortInstance.Write(Message, 0, 5)
+        End SyncLock
     End Sub
 
 #End Region
@@ -601,6 +616,7 @@ Public Class Serial
             producerThread.Abort()
             producerThread.Join()
             SerialPortInstance.Close()
+            ISCreated = False
         End If
     End Sub
 
