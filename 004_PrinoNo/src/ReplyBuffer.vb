@@ -127,7 +127,7 @@ Class ReplyBuffer
             Dim Dest_Type As Byte = CByte((ID >> 19) And &HF)
 
             'CAN message ExcludedMessage
-            If Priority = 4 Or Priority = 8 And Dest_Type = 2 Then      'Msg Pri low HR2       'this is the HR timer calibration message
+            If (Priority = 4 Or Priority = 8) And Dest_Type = 2 Then      'Msg Pri low HR2       'this is the HR timer calibration message
                 Return True
             End If
 
