@@ -376,6 +376,7 @@ Friend Class clsSRecordFile
 
         Catch ex As Exception
 
+            Throw
         Finally
             ' Finally releases the reader even when an exception stops the read early.
             If _SRecordFile IsNot Nothing Then _SRecordFile.Dispose()
