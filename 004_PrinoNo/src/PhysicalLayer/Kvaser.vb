@@ -128,7 +128,7 @@ Public Class Kvaser
                 ' On any exception the error is raised, a channel is reopened into CHolder, and 0
                 ' is returned.
                 RaiseEvent CanStackError("Error In GetBusIdleTime", CanStackErrorType.wait)
-                Canlib.canClose(stat)
+                Canlib.canClose(CHolder)
                 CHolder = Open()
                 Return 0
             End Try
@@ -317,6 +317,7 @@ Public Class Kvaser
         Dim pending As New Object
         ' Reopens the channel after an earlier TX or RX failure before reading.
         If (ErrorOccured) Then
+            If CHolder >= 0 Then Canlib.canClose(CHolder)
             CHolder = Open()
         End If
         Try
@@ -352,15 +353,15 @@ Public Class Kvaser
                 End If
                 If Flags And Canlib.canMSG_ERROR_FRAME Then
                     RaiseEvent CanStackError("CanMsg_Error_Frame", CanStackErrorType.fault)
-                    Canlib.canClose(pending)
+                    Canlib.canClose(CHolder)
                 End If
                 If Flags And 512 Then
                     RaiseEvent CanStackError("HardWareOverrun", CanStackErrorType.fault)
-                    Canlib.canClose(pending)
+                    Canlib.canClose(CHolder)
                 End If
                 If Flags And 1024 Then
                     RaiseEvent CanStackError("SoftwareOverrun", CanStackErrorType.fault)
-                    Canlib.canClose(pending)
+                    Canlib.canClose(CHolder)
                 End If
 
 
@@ -376,10 +377,13 @@ Public Class Kvaser
                 done = False
             ElseIf pending < 0 Then
                 RaiseEvent CanStackError("RX Error: ERR" + pending.ToString, CanStackErrorType.fault)
-                ' Only an invalid handle triggers a reopen here; other negative statuses keep the
-                ' loop reading.
+                ' An invalid handle triggers a reopen here; any other negative status ends the loop,
+                ' and the next call reopens.
                 If pending = Canlib.canERR_INVHANDLE Then
                     CHolder = Open()
+                Else
+                    ErrorOccured = True
+                    done = False
                 End If
             End If
         End While
