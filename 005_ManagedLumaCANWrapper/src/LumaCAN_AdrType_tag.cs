@@ -8,5 +8,5 @@ using System.Runtime.InteropServices;
 public struct LumaCAN_AdrType_tag
 {
     [FieldOffset(0)] public ushort Full;
-    [FieldOffset(0)] public Anonymous_ba7ea99c_0008_4a37_a2c5_a082999fc82f Split;
+    [FieldOffset(0)] public LumaCAN_AdrSplitType_tag Split;
 }

@@ -6,7 +6,7 @@ using System.Runtime.InteropServices;
 /// Four one-byte address parts, 4 bytes in total.
 /// </summary>
 [StructLayout(LayoutKind.Sequential)]
-public struct Anonymous_a46efbc3_9dff_4fd0_b832_0d623d020c51 
+public struct ObvavanCAN_Layer5SourceDest8Types_tag
 {
     public System.Byte SourceSubnet;
     public System.Byte SourceNode;
@@ -20,7 +20,7 @@ public struct Anonymous_a46efbc3_9dff_4fd0_b832_0d623d020c51
 /// Two LumaCAN_AdrType_tag values, source then destination.
 /// </summary>
 [StructLayout(LayoutKind.Sequential)]
-public struct Anonymous_8f3a60fb_78e7_4954_89ef_d20bec821c98 
+public struct ObvavanCAN_Layer5SourceDest16Types_tag
 {
     public LumaCAN_AdrType_tag Source;
     public LumaCAN_AdrType_tag Destination;
@@ -34,8 +34,8 @@ public struct Anonymous_8f3a60fb_78e7_4954_89ef_d20bec821c98
 [StructLayout(LayoutKind.Explicit)]
 public struct ObvavanCAN_Layer5SourceDestTypes_tag
 {
-    [FieldOffset(0)]public Anonymous_a46efbc3_9dff_4fd0_b832_0d623d020c51 D8;
-    [FieldOffset(0)]public Anonymous_8f3a60fb_78e7_4954_89ef_d20bec821c98 D16;
+    [FieldOffset(0)]public ObvavanCAN_Layer5SourceDest8Types_tag D8;
+    [FieldOffset(0)]public ObvavanCAN_Layer5SourceDest16Types_tag D16;
     [FieldOffset(0)]public System.UInt32 D32;
 
 
@@ -94,7 +94,7 @@ public struct ObvavanCAN_MessageDispatchType_tag
 /// Two one-byte fields, subnet then node.
 /// </summary>
 [StructLayout(LayoutKind.Sequential)]
-public struct Anonymous_ba7ea99c_0008_4a37_a2c5_a082999fc82f 
+public struct LumaCAN_AdrSplitType_tag
 {
     public System.Byte Subnet;
     public System.Byte Node;
