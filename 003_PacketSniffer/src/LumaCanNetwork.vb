@@ -135,11 +135,9 @@ Public Class LumaCanNetwork
         End If
 
         If Ethernetif IsNot Nothing Then Ethernetif.Close()
-        If Networker.IsBusy Then
-            While Networker.IsBusy
-                Application.DoEvents()
-            End While
-        End If
+        While Networker.IsBusy
+            Application.DoEvents()
+        End While
 
 
 

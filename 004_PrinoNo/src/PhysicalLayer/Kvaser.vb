@@ -37,7 +37,6 @@ Public Class Kvaser
     Private PrinoNoSubNet As Integer
     Private SyberioNodeID As Integer
     Private Shared CAN_Handle As Integer
-    Private Shared stat As Integer
     Private Shared id As Integer  ' Message identifier
     Private Shared dlc As Integer  ' length of message
     Private Shared msgP(7) As Byte  ' Message text
