@@ -238,6 +238,20 @@ namespace PCconfigToolApp.Tests
             Assert.Equal(defaults, shown());
         }
 
+        // An import whose query goes unanswered ends, and Import is offered again.
+        [Fact]
+        public void ImportWithALostMessageCanBeTriedAgain()
+        {
+            using (ImportProjectForm import = new ImportProjectForm())
+            {
+                import.Show();
+                // The time master it asks is not on the bus.
+                ConfigurationMgr.currentPTM = new List<PrinoNo.LumaCanAddress>() { new PrinoNo.LumaCanAddress() { Subnet = 0, NodeId = 99 } };
+                DeviceBus.Run(Click(import, "BtnImport_Click"), () => !ConfigurationMgr.isImportProcessing, 60);
+                Assert.True(FormTests.Field<Button>(import, "btnImport").Visible);
+            }
+        }
+
         // Export of a project with no permanent time master is refused, and the export ends.
         [Fact]
         public void ExportWithNoTimeMasterIsRefusedAndEnds()
@@ -353,6 +367,15 @@ namespace PCconfigToolApp.Tests
                     FormTests.Field<DomainUpDown>(form, "cbRealyCabinates").Text = "11";
                     // IsTimeMaster of node 11 (0B) set, of node 10 (0A) cleared.
                     DeviceBus.Run(Click(form, "btnSetPTM_Click_1"), () => Heard("FC-00-0B-00-64-93 = 01") && Heard("FC-00-0A-00-64-93 = 00"), 10);
+                    // With a panel that is gone among the active ones, setting again fails.
+                    ConfigurationMgr.setActiveMpuList(new List<PrinoNo.LumaCanAddress>() { new PrinoNo.LumaCanAddress() { Subnet = 0, NodeId = 12 } });
+                    Assert.ThrowsAny<Exception>(Click(form, "btnSetPTM_Click_1"));
+                }
+                // The dialog loads again, showing no time master.
+                using (ChangeTimeMasterForm form = new ChangeTimeMasterForm())
+                {
+                    Click(form, "ChangeTimeMaster_Load")();
+                    Assert.Equal("", FormTests.Field<Label>(form, "lblTempPTMVal").Text);
                 }
             }
             finally

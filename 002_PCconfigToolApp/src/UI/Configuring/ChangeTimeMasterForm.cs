@@ -92,8 +92,10 @@ namespace PCconfigToolApp.UI.Configuring
                     CommunicationMgr.DetectedGuid.ToByteArray(), lumacan);
             CommunicationMgr.lumacan_local = lumacan;
 
-            // Cleared before the writes. If one of them throws, the project keeps no time master.
+            // Cleared before the writes, with its flag. If one of them throws, the project keeps no
+            // time master and the dialog shows none.
             Project.Current.PermanentTimeMaster = null;
+            Project.IsTempPTMSet = false;
 
             //First to be set time master
             CommunicationMgr.WriteDeviceConfigValue(0x00,

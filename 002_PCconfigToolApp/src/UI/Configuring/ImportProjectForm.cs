@@ -85,7 +85,7 @@ namespace PCconfigToolApp.UI.Configuring
             this.lblWarn.Visible = false;
             this.btnCancel.Visible = false;
             // This flag is set for the duration of the import. It is cleared on the already-exists
-            // path and on completion, but not when a lost-message error occurs.
+            // path, on a lost-message error and on completion.
             ConfigurationMgr.isImportProcessing = true;
 
             this.lblImportingProject.Text = ConfigResources.ImportingProject;
@@ -305,9 +305,11 @@ namespace PCconfigToolApp.UI.Configuring
             }
             catch (LumaCANMessageLostException)
             {
-                // On a lost message the method returns without restoring the Import or Cancel
-                // buttons or clearing isImportProcessing, so the form stays in its importing
-                // state.
+                // On a lost message Import and Cancel are shown again and isImportProcessing is
+                // cleared, so the user can retry or leave.
+                this.btnImport.Visible = true;
+                this.btnCancel.Visible = true;
+                ConfigurationMgr.isImportProcessing = false;
                 MessageBox.Show(ConfigurationMgr.GetLumaCanErrorMessage(), string.Empty, MessageBoxButtons.OK, MessageBoxIcon.Error, MessageBoxDefaultButton.Button1);
                 return;
             }
