@@ -135,6 +135,31 @@ namespace PCconfigToolApp.Tests
             }
         }
 
+        // A monthly range whose end is day 31 alone is bold up to the 30th of a 30-day month.
+        [Fact]
+        public void RangeEndingOnThe31stFillsA30DayMonth()
+        {
+            using (CalendarDetailForm form = new CalendarDetailForm())
+            {
+                form.Show();
+                DeviceJobsTests.Click(form, "BtnAddQuickFill_Click")();
+                using (Form fill = Application.OpenForms.OfType<CalendarQuickFillForm>().Single())
+                {
+                    DateRangeUC range = Field<DateRangeUC>(fill, "dateRangeUCRange");
+                    range.StartDate = new HDUDateStruct() { Day = 1 };
+                    range.EndDate = new HDUDateStruct() { Day = 31 };
+                    DeviceJobsTests.Click(fill, "BtnUpdate_Click")();
+                }
+                var calendar = Field<MindFusion.Scheduling.Compact.Calendar>(form, "calendarMindFusion");
+                calendar.DayStyles.Clear();
+                // On to April 2027 by the calendar's month button.
+                calendar.Date = new DateTime(2027, 3, 1);
+                calendar.GetType().GetMethod("MoveMonths", BindingFlags.Instance | BindingFlags.NonPublic).Invoke(calendar, new object[] { 1 });
+                Assert.Equal(new[] { "1-30" }, calendar.DayStyles.Cast<MindFusion.Scheduling.Compact.DateStyle>()
+                    .Where(style => style.Style.HeaderFont.Bold).Select(style => style.From.Day + "-" + style.To.Day).Distinct());
+            }
+        }
+
         // The language chosen is the one selected when the form is opened again.
         [Fact]
         public void LanguageChosenIsShownAgain()
@@ -160,6 +185,21 @@ namespace PCconfigToolApp.Tests
         private static string Relays(TreeView tree)
         {
             return string.Join(",", tree.Nodes[0].Nodes.Cast<TreeNode>().SelectMany(panel => panel.Nodes.Cast<TreeNode>()).Select(node => node.Text));
+        }
+
+        // The next message box is answered Yes.
+        private static void AnswerYes()
+        {
+            Timer yes = new Timer() { Interval = 100 };
+            yes.Tick += delegate
+            {
+                foreach (Form box in Application.OpenForms.Cast<Form>().Where(f => f.GetType().Name == "MessageBoxForm").ToList())
+                {
+                    yes.Stop();
+                    box.Controls.OfType<Button>().First(button => button.Text.Replace("&", "") == "Yes").PerformClick();
+                }
+            };
+            yes.Start();
         }
 
         // The relay node of a tree with the text given.
@@ -204,16 +244,7 @@ namespace PCconfigToolApp.Tests
                 assigned.SelectedNode = Node(assigned, "Relay 02");
                 assigned.allNodesSelected.Add(Node(assigned, "DRC Relay 9"));
                 // The form asks before a relay leaves an area: Yes.
-                Timer yes = new Timer() { Interval = 100 };
-                yes.Tick += delegate
-                {
-                    foreach (Form box in Application.OpenForms.Cast<Form>().Where(f => f.GetType().Name == "MessageBoxForm").ToList())
-                    {
-                        yes.Stop();
-                        box.Controls.OfType<Button>().First(button => button.Text.Replace("&", "") == "Yes").PerformClick();
-                    }
-                };
-                yes.Start();
+                AnswerYes();
                 DeviceJobsTests.Click(form, "leftArrow_Click")();
 
                 Assert.Equal("Relay 01,Relay 03", Relays(assigned));
@@ -223,6 +254,42 @@ namespace PCconfigToolApp.Tests
             Assert.Empty(Area.GetAllAreas().Single().OccSensors.Single().DRCRelays);
         }
     
+        // A relay goes to an area that has no schedule yet.
+        [Fact]
+        public void RelayGoesToAnAreaWithNoSchedule()
+        {
+            Relay.Create(RelayPanel.Create(0, 10, 8, 2, 1, 0, null).Id, 0, 10, 1, 1, 0, 2, 1);
+            Area.Create("Hall", false);
+            using (AvailableAssignedForm form = new AvailableAssignedForm() { Area = Area.GetAllAreas().Single() })
+            {
+                form.Show();
+                PCconfigToolBaseTreeView available = Field<PCconfigToolBaseTreeView>(form, "treeViewAvailable");
+                available.SelectedNode = Node(available, "Relay 01");
+                DeviceJobsTests.Click(form, "rightArrow_Click")();
+                Assert.Equal("Relay 01", Relays(Field<PCconfigToolBaseTreeView>(form, "treeViewAssigned")));
+            }
+        }
+
+        // The group selected is the one deleted.
+        [Fact]
+        public void DeleteRemovesTheSelectedGroup()
+        {
+            foreach (string name in new[] { "Stairs", "Hall" })
+            {
+                Group group = Group.Create();
+                group.Description = name;
+                group.Save();
+            }
+            using (GroupListForm form = new GroupListForm())
+            {
+                form.Show();
+                Field<BindingSource>(form, "bindingSourceGroups").Position = 1;
+                AnswerYes();
+                DeviceJobsTests.Click(form, "BtnDelete_Click")();
+            }
+            Assert.Equal("Stairs", Group.GetAllGroups().Single().Description);
+        }
+
         // Devices tab: the row clicked (port 3) gets the device that Update opens.
         [Fact]
         public void DeviceSetThroughTheDevicesTabLandsOnThePortChosen()

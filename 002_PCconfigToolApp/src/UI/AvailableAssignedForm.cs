@@ -345,10 +345,9 @@ namespace PCconfigToolApp.UI
                         string key = relay.RelayPanelDescription + relay.DRCSmartPackId + relay.Description + relay.Id;
                         if (area != null)
                         {
-                            // First() throws on an empty collection, so an area getting relays
-                            // here must already have at least one schedule. Only the first
-                            // schedule's behavior is checked.
-                            if (!Relay.IsDimmingRelayType(relay) && area.Schedules.Values.First().UsesPartialOnOffBehavior())
+                            // An area with no schedule yet takes any relay. Otherwise only the
+                            // first schedule's behavior is checked.
+                            if (!Relay.IsDimmingRelayType(relay) && area.Schedules.Count > 0 && area.Schedules.Values.First().UsesPartialOnOffBehavior())
                             {
                                 treeViewAvailable.doNotUnSelect = true;
                                 MessageBoxHelper.PrepToCenterMessageBoxOnForm(this);
@@ -357,7 +356,7 @@ namespace PCconfigToolApp.UI
                                 treeViewAvailable.doNotUnSelect = false;
                                 return;
                             }
-                            else if (Relay.IsDimmingRelayType(relay) && area.Schedules.Values.First().UsesStrictNonDimmingBehavior())
+                            else if (Relay.IsDimmingRelayType(relay) && area.Schedules.Count > 0 && area.Schedules.Values.First().UsesStrictNonDimmingBehavior())
                             {
                                 MessageBox.Show("Can not use a dimming relay in an area whose schedule has Behavior 12.", string.Empty, MessageBoxButtons.OK, MessageBoxIcon.Error,
                                     MessageBoxDefaultButton.Button1);
@@ -445,7 +444,7 @@ namespace PCconfigToolApp.UI
                         string key = relay.RelayPanelDescription + relay.RelayPanelId + relay.Description + relay.Id;
                         if (area != null)
                         {
-                            if (!Relay.IsDimmingRelayType(relay) && area.Schedules.Values.First().UsesPartialOnOffBehavior())
+                            if (!Relay.IsDimmingRelayType(relay) && area.Schedules.Count > 0 && area.Schedules.Values.First().UsesPartialOnOffBehavior())
                             {
                                 treeViewAvailable.doNotUnSelect = true;
                                 MessageBoxHelper.PrepToCenterMessageBoxOnForm(this);
@@ -454,7 +453,7 @@ namespace PCconfigToolApp.UI
                                 treeViewAvailable.doNotUnSelect = false;
                                 return;
                             }
-                            else if (Relay.IsDimmingRelayType(relay) && area.Schedules.Values.First().UsesStrictNonDimmingBehavior())
+                            else if (Relay.IsDimmingRelayType(relay) && area.Schedules.Count > 0 && area.Schedules.Values.First().UsesStrictNonDimmingBehavior())
                             {
                                 MessageBox.Show("Can not use a dimming relay in an area whose schedule has Behavior 12.", string.Empty, MessageBoxButtons.OK, MessageBoxIcon.Error,
                                     MessageBoxDefaultButton.Button1);
@@ -637,16 +636,16 @@ namespace PCconfigToolApp.UI
                         
                         if (group.IsDimmingGroup)
                         {
-                            // AreaForDevice must be set and must have at least one schedule,
-                            // because First() throws otherwise.
-                            if (AreaForDevice.Schedules.Values.First().UsesStrictNonDimmingBehavior())
+                            // AreaForDevice must be set. With no schedule yet, it takes any
+                            // group.
+                            if (AreaForDevice.Schedules.Count > 0 && AreaForDevice.Schedules.Values.First().UsesStrictNonDimmingBehavior())
                             {
                                 MessageBox.Show("Can not use a dimming group in an area whose schedule has Behavior 12", string.Empty, MessageBoxButtons.OK, MessageBoxIcon.Warning,
                                     MessageBoxDefaultButton.Button1);
                                 return;
                             }
                         }
-                        else if (AreaForDevice.Schedules.Values.First().UsesPartialOnOffBehavior())
+                        else if (AreaForDevice.Schedules.Count > 0 && AreaForDevice.Schedules.Values.First().UsesPartialOnOffBehavior())
                         {
                             MessageBox.Show(UI.StringResources.ConfigResources.InvalidPartialOnOffGroupInArea, string.Empty, MessageBoxButtons.OK, MessageBoxIcon.Warning,
                                 MessageBoxDefaultButton.Button1);

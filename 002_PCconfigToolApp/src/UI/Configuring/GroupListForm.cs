@@ -323,6 +323,9 @@ namespace PCconfigToolApp.UI.Configuring
 			// to select the delete action
 			if (bindingSourceGroups.Count > 0)
 			{
+				// The selection is read before the prompt: closing the prompt activates the form,
+				// whose Activated handler reloads the list and moves the current row to the first.
+				Group selectedGroup = (Group)bindingSourceGroups.Current;
 				MessageBoxHelper.PrepToCenterMessageBoxOnForm(this);
 				// Button2 is No, so pressing Enter on the prompt does not delete.
 				DialogResult result = MessageBox.Show(CommonResources.ConfirmQuestion,string.Empty, 
@@ -333,9 +336,6 @@ namespace PCconfigToolApp.UI.Configuring
 					// Delete the group, showing the IndeterminateProgressForm while doing so
 					try
 					{
-                        // The selection is read before the progress call, so the delete acts on
-                        // the row that was current when the user confirmed.
-                        Group selectedGroup = (Group)bindingSourceGroups.Current;
 						ProcessWithIndeterminateProgress(delegate()
 						{
 							selectedGroup.Delete();

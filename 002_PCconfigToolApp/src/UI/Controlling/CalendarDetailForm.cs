@@ -230,12 +230,12 @@ namespace PCconfigToolApp.UI.Controlling
                 }
                 else if (endDate.Month == null && endDate.Day != null && endDate.Year == null)
                 {
-                    if (endDate.Day > lastVisible.Day)
+                    if (endDate.Day < firstVisible.Day)
                         retval = false;
                 }
                 else if (endDate.Month == null && endDate.Day != null && endDate.Year != null)
                 {
-                    if (endDate.Day > lastVisible.Day ||
+                    if (endDate.Day < firstVisible.Day ||
                         endDate.Year < firstVisible.Year)
                         retval = false;
                 }
