@@ -169,7 +169,7 @@ namespace PCconfigToolApp
                     
                     // On any failure the channel is reopened and 0 is reported as the idle time.
                     CanStackError("Error In GetBusIdleTime - " + e.Message, 2);
-                    canlibCLSNET.Canlib.canClose(stat);
+                    canlibCLSNET.Canlib.canClose(CHolder);
                     CHolder = Open();
                     return 0;
 
@@ -437,6 +437,7 @@ namespace PCconfigToolApp
 
             if (ErrorOccured)
             {
+                if (CHolder >= 0) canlibCLSNET.Canlib.canClose(CHolder);
                 CHolder = Open();
             }
 
@@ -472,23 +473,25 @@ namespace PCconfigToolApp
                         // shared buffer. For example, dlc 3 gives a 3-byte array.
                         byte[] temp = new byte[dlc];
                         Array.Copy(msg, temp, dlc);
-                        ce(id, temp);
+                        // No handler may be attached yet: the receive thread starts in the
+                        // constructor.
+                        ce?.Invoke(id, temp);
                     }
                     //handling errors
                     if ((Flags & canlibCLSNET.Canlib.canMSG_ERROR_FRAME) != 0)
                     {
                         CanStackError("CanMsg_Error_Frame", 32);
-                        canlibCLSNET.Canlib.canClose(stat);
+                        canlibCLSNET.Canlib.canClose(CHolder);
                     }
                     if ((Flags & canlibCLSNET.Canlib.canMSG_HW_OVERRUN) != 0)
                     {
                         CanStackError("HardWareOverrun", 32);
-                        canlibCLSNET.Canlib.canClose(stat);
+                        canlibCLSNET.Canlib.canClose(CHolder);
                     }
                     if ((Flags & canlibCLSNET.Canlib.canMSG_SW_OVERRUN) != 0)
                     {
                         CanStackError("SoftwareOverrun", 32);
-                        canlibCLSNET.Canlib.canClose(stat);
+                        canlibCLSNET.Canlib.canClose(CHolder);
                     }
                 }
 
@@ -512,11 +515,17 @@ namespace PCconfigToolApp
                 {
                     CanStackError("RX Error: ERR" + stat.ToString(), 32);
                     // An invalid handle means the channel is gone, so it is reopened before the
-                    // next read.
+                    // next read. Any other error ends the loop, and the next call reopens.
                     if (stat == (int)canlibCLSNET.Canlib.canStatus.canERR_INVHANDLE) CHolder = Open();
+                    else
+                    {
+                        ErrorOccured = true;
+                        flushData = false;
+                    }
                 }
 
-                // The drain loop exits only when a read reports canERR_NOMSG.
+                // The drain loop exits when a read reports canERR_NOMSG or an error other than
+                // an invalid handle.
                 if (!flushData) break;
             }
 
