@@ -288,8 +288,9 @@ Public Class LumaNetwork
 
                 ' The packet time is the wall clock at the first reference plus the hardware ticks
                 ' since then, taken as milliseconds. With reftime_hw 131072 and timestamp 131344,
-                ' this is 272 ms after reftime.
-                NestedPacket_rx.pkttime = reftime.AddMilliseconds(timestamp - reftime_hw)
+                ' this is 272 ms after reftime. The difference is signed, so a timestamp below
+                ' reftime_hw gives a time before reftime.
+                NestedPacket_rx.pkttime = reftime.AddMilliseconds(CLng(timestamp) - reftime_hw)
                 rxstate = rx_states.GET_DATA
 
 
@@ -442,9 +443,10 @@ Public Class LumaNetwork
         End Select
 
         ' A status of 81 sends the last smart command again. 81 (&H51) also has bits &H10 and 1
-        ' set, so the Case Else above reports a parity error first.
+        ' set, so the Case Else above reports a parity error first. txque is held, as the
+        ' transmit worker holds it while it sends, so the two never write the port at once.
         If inbyte(0) = 81 Then
-            SyncLock lastcmddata
+            SyncLock txque
                 Smartsend(lastcmd, lastcmddata)
             End SyncLock
         End If
@@ -574,8 +576,8 @@ Public Class LumaNetwork
 
     Private Sub TXWorker_DoWork(ByVal sender As System.Object, ByVal e As System.ComponentModel.DoWorkEventArgs) Handles TXWorker.DoWork
         'Implements classic Lumanet Package 
-        Try
-            Do
+        Do
+            Try
                 ' The one-second timeout makes sure cancellation is checked even when nothing is
                 ' sent.
                 SignalSend.WaitOne(1000, True)
@@ -608,9 +610,11 @@ Public Class LumaNetwork
                             End Select
                     Loop
                 End SyncLock
-            Loop Until TXWorker.CancellationPending
-        Catch ex As Exception
-        End Try
+                ' A failed send is reported and the loop goes on with the packets queued after it.
+            Catch ex As Exception
+                portmsg(ex.Message)
+            End Try
+        Loop Until TXWorker.CancellationPending
 
 
     End Sub

@@ -38,4 +38,74 @@ Public Class LumaNetworkTests
         Assert.Equal("CMD_BUTTON_PRESS", pkt.Text)
         Assert.Equal("20-DF-05-05-07-01-00-00", pkt.Raw)
     End Sub
+
+    ' A Lumanet network in the mode given on one end of a socat serial pair; the test gets the
+    ' network, the other end's path and socat, and the pair is closed after it.
+    Private Shared Sub OnSerialPair(ByVal mode As LumaNetwork.i_ifmode, ByVal test As Action(Of LumaNetwork, String, Process))
+        SynchronizationContext.SetSynchronizationContext(Nothing)
+        Dim dir As String = IO.Path.Combine(IO.Path.GetTempPath(), Guid.NewGuid().ToString("N"))
+        IO.Directory.CreateDirectory(dir)
+        Dim a As String = IO.Path.Combine(dir, "a"), b As String = IO.Path.Combine(dir, "b")
+        Dim socat As Process = Process.Start("socat", String.Format("pty,raw,echo=0,link={0} pty,raw,echo=0,link={1}", a, b))
+        Dim net As New LumaNetwork(New ComponentModel.Container, "Lumanet " & mode.ToString())
+        Try
+            For i As Integer = 1 To 50
+                If IO.File.Exists(a) AndAlso IO.File.Exists(b) Then Exit For
+                Thread.Sleep(100)
+            Next
+            net.ifmode = mode
+            net.SerialPort1.PortName = a
+            net.InitializeNetwork()
+            test(net, b, socat)
+        Finally
+            net.SerialPort1.Close()
+            If Not socat.HasExited Then socat.Kill()
+            IO.Directory.Delete(dir, True)
+        End Try
+    End Sub
+
+    ' The network's packets that pass keep, once there are as many as expected or 5 s have passed.
+    Private Shared Function Packets(ByVal net As LumaNetwork, ByVal keep As Func(Of GenericPacket, Boolean), ByVal expected As Integer) As List(Of GenericPacket)
+        Dim pkts As New List(Of GenericPacket)
+        For i As Integer = 1 To 50
+            SyncLock GenericNetwork.testque
+                pkts = GenericNetwork.testque.Cast(Of GenericPacket).Where(Function(p) p.network Is net AndAlso keep(p)).ToList()
+            End SyncLock
+            If pkts.Count >= expected Then Exit For
+            Thread.Sleep(100)
+        Next
+        Return pkts
+    End Function
+
+    <Fact>
+    Public Sub TimestampsGoOnAfterTheLowBitsWrap()
+        Dim pkts As List(Of GenericPacket) = Nothing
+        OnSerialPair(LumaNetwork.i_ifmode.i_smart_timer,
+            Sub(net, b, socat)
+                ' Button presses stamped &HFF00, then &H0010 once the low 16 bits have wrapped.
+                Using port As New IO.FileStream(b, IO.FileMode.Open, IO.FileAccess.Write)
+                    port.Write(New Byte() {&H20, &HDF, 0, &HFF, 5, 5, 7, 1, 0, 0, &H20, &HDF, &H10, 0, 5, 5, 7, 1, 0, 0}, 0, 20)
+                End Using
+                pkts = Packets(net, Function(p) p.Text = "CMD_BUTTON_PRESS", 2)
+            End Sub)
+
+        Assert.Equal(2, pkts.Count)
+        Assert.Equal(&HFF00 - &H10, (pkts(0).pkttime - pkts(1).pkttime).TotalMilliseconds)
+    End Sub
+
+    <Fact>
+    Public Sub FailedSendIsReportedAndTheNextIsTried()
+        Dim failures As List(Of GenericPacket) = Nothing
+        OnSerialPair(LumaNetwork.i_ifmode.i_smart,
+            Sub(net, b, socat)
+                ' The other end of the pair goes away, so each write fails.
+                socat.Kill()
+                socat.WaitForExit()
+                net.sendcmd(LumanetPacket.t_cmd.CMD_BUTTON_PRESS, GenericPacket.check_type.c_NONE, 5, 5)
+                net.sendcmd(LumanetPacket.t_cmd.CMD_BUTTON_PRESS, GenericPacket.check_type.c_NONE, 5, 6)
+                failures = Packets(net, Function(p) p.cmd = GenericPacket.command.portname AndAlso Not p.Text.StartsWith("Smart TX"), 2)
+            End Sub)
+
+        Assert.Equal(2, failures.Count)
+    End Sub
 End Class
