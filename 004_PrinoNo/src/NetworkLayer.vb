@@ -348,7 +348,7 @@ Friend Class NetworkLayer
 
         Dim pakt As New ObvavanCAN_ApplicationCommonTypes_tag
         Dim propValue As New LumaCAN_API_PropertyQueryRequest_ParamTypes_tag
-        Dim sendPayload(SubProps.Length + 2) As Byte
+        Dim sendPayload(SubProps.Length + 1) As Byte
 
 
         pakt.Address.D8.DestinationNode = CType(DestinationAddress.NodeId, Byte)
@@ -360,9 +360,9 @@ Friend Class NetworkLayer
             pakt.serviceType = 65
         End If
 
-        ' The sub-properties are copied to the front of the buffer, and the two property-number
-        ' bytes then overwrite positions 0 and 1. The length counts SubProps.Length + 3 bytes.
-        Array.Copy(SubProps, sendPayload, SubProps.Count)
+        ' The two property-number bytes come first and the sub-properties follow, as in
+        ' PropertyWriteSync. The length counts SubProps.Length + 2 bytes.
+        Array.Copy(SubProps, 0, sendPayload, 2, SubProps.Count)
         sendPayload(0) = PropertyNumberByteOne
         sendPayload(1) = PropertyNumberByteTwo
         propValue.propertySubPropertyLength = CByte(sendPayload.Count)
