@@ -197,8 +197,9 @@ namespace ManagedLumaCANWrapper
 
         /// <summary>
         /// Routes errors to subscribers of StackError. With no subscriber attached, the message is
-        /// thrown as an exception on the calling thread instead, which may be a worker or native
-        /// callback thread.
+        /// thrown as an exception on the calling thread instead, which may be a native callback
+        /// thread. The worker loops catch it and report what they catch only to subscribers, so
+        /// the throw never leaves a worker thread.
         /// </summary>
         public void ErrorEventReporter(string MsgDesc, int ErrorCode)
         {
@@ -296,7 +297,7 @@ namespace ManagedLumaCANWrapper
                     }
                     catch (Exception ex)
                     {
-                        ErrorEventReporter("LumaCANStackEngine Layer2RX: " + ex.ToString(), 0);
+                        if (stackErrorHandler != null) ErrorEventReporter("LumaCANStackEngine Layer2RX: " + ex.ToString(), 0);
                     }
                 }
             }
@@ -332,7 +333,7 @@ namespace ManagedLumaCANWrapper
                     }
                     catch (Exception ex)
                     {
-                        ErrorEventReporter("LumaCANStackEngine Layer2TX: " + ex.ToString(), 0);
+                        if (stackErrorHandler != null) ErrorEventReporter("LumaCANStackEngine Layer2TX: " + ex.ToString(), 0);
                     }
                 }
             }
@@ -370,7 +371,7 @@ namespace ManagedLumaCANWrapper
                     }
                     catch (Exception ex)
                     {
-                        ErrorEventReporter("LumaCANStackEngine Layer4: " + ex.ToString(), 0);
+                        if (stackErrorHandler != null) ErrorEventReporter("LumaCANStackEngine Layer4: " + ex.ToString(), 0);
                     }
                 }
             }
@@ -450,7 +451,7 @@ namespace ManagedLumaCANWrapper
                     }
                     catch (Exception err)
                     {
-                        ErrorEventReporter("LumaCANStackEngine Layer2_InstanceRxTimeouts: " + err.ToString(), 0);
+                        if (stackErrorHandler != null) ErrorEventReporter("LumaCANStackEngine Layer2_InstanceRxTimeouts: " + err.ToString(), 0);
                     }
                     try
                     {
@@ -462,7 +463,7 @@ namespace ManagedLumaCANWrapper
                     }
                     catch (Exception err)
                     {
-                        ErrorEventReporter("LumaCANStackEngine Layer4_Timeouts: " + err.ToString(), 0);
+                        if (stackErrorHandler != null) ErrorEventReporter("LumaCANStackEngine Layer4_Timeouts: " + err.ToString(), 0);
                     }
                     Thread.Sleep((int)Deltatime);
                 }
