@@ -24,10 +24,10 @@ namespace MindFusion.Scheduling.Compact
 		public ListColumnCell(Calendar calendar, ICell parent, Rectangle bounds, DateTime date, Resource reference, int index, TimeUnit type)
 			: base(calendar, parent)
 		{
-			// The date is truncated to midnight, so every child cell starts on a day boundary even
-			// when a time of day is passed in.
+			// The date is truncated to midnight for day and longer units, so their child cells
+			// start on a day boundary; hour, minute and second cells start at the time passed in.
 			_type = type;
-			_date = date.Date;
+			_date = type < TimeUnit.Day ? date : date.Date;
 			_reference = reference;
 			_index = index;
 			
@@ -186,19 +186,18 @@ namespace MindFusion.Scheduling.Compact
 			DateTime date = child.GetFirstDate();
 			ListViewSettings settings = Calendar.ListViewSettings;
 
-			// Even week numbers get OddWeeksBrush and odd week numbers get EvenWeeksBrush;
-			// whichever brush is set and matches wins, with the first check taking priority.
+			// Odd week numbers get OddWeeksBrush and even week numbers get EvenWeeksBrush.
 			if( settings.OddWeeksBrush != null )
 			{
 				int week = Calendar.GetWeekOfYear(date);
-				if( week % 2 == 0 )
+				if( week % 2 == 1 )
 					return new DrawContext(context.Target, (Style)null, settings.OddWeeksBrush);
 			}
 
 			if( settings.EvenWeeksBrush != null )
 			{
 				int week = Calendar.GetWeekOfYear(date);
-				if( week % 2 == 1 )
+				if( week % 2 == 0 )
 					return new DrawContext(context.Target, (Style)null, settings.EvenWeeksBrush);
 			}
 
@@ -650,9 +649,9 @@ namespace MindFusion.Scheduling.Compact
 						}
 						break;
 					case TimeUnit.Year :
-						// Year steps keep month and day; a 29 February start throws for a non-leap
-						// year.
-						d = new DateTime( _date.Year + i, _date.Month, _date.Day ); 
+						// Year steps keep month and day; a 29 February start falls on 28 February
+						// in a non-leap year.
+						d = _date.AddYears( i ); 
 						break;
 				}
 				_cells.Add(new UnitCell(Calendar, this, Rectangle.Empty, d, _reference, _type));
