@@ -36,7 +36,6 @@ namespace PCconfigToolApp
 
         public Thread rxthread;
 
-        private static int stat = 0;
         private static int id = 0;
         private static byte[] msg = new byte[8];
         private static int dlc = 0;
